@@ -1,0 +1,66 @@
+using System.Xml;
+using System.Drawing;
+
+using SysaVo.WinForms.Internal;
+
+namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
+{
+	internal class VectorialRectangleReader : VectorialShapeReader
+	{
+		#region fields
+		private VectorialRectangleState m_state;
+		#endregion fields
+		#region constructors
+		public VectorialRectangleReader()
+		{
+			m_state = new VectorialRectangleState();
+		}
+		#endregion constructors
+		#region Properties
+		protected override VectorialShapeState State
+		{
+			get { return m_state; }
+		}
+		#endregion Properties
+
+
+		/// <summary>
+		/// The rectangle starts empty, so a missing x, y, width or height stays 0. Rect is assigned
+		/// once, after every attribute has been read.
+		/// </summary>
+		public override void ProcessSvg(XmlReader xmlReader, GroupInfo groupInfo)
+		{
+			m_state.SetId(groupInfo.Id);
+			if (!xmlReader.MoveToFirstAttribute())
+				return;
+			RectangleF rect = RectangleF.Empty;
+			do
+			{
+				string val = xmlReader.Value;
+				switch (xmlReader.Name)
+				{
+					case "x":
+						rect.X = float.Parse(val);
+						break;
+					case "y":
+						rect.Y = float.Parse(val);
+						break;
+					case "width":
+						rect.Width = float.Parse(val);
+						break;
+					case "height":
+						rect.Height = float.Parse(val);
+						break;
+					default:
+						// Attributes other than x, y, width and height, including any corner
+						// radii, go to the shared shape handling. RoundSize is never set here.
+						ProcessSvgAttribute(xmlReader.Name, xmlReader.Value, groupInfo);
+						break;
+				}
+			}
+			//loop through the attributes
+			while (xmlReader.MoveToNextAttribute());
+			m_state.Rect = rect;
+		}
+	}
+}

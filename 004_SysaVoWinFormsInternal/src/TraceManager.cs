@@ -1,0 +1,63 @@
+using System;
+using System.Diagnostics;
+
+namespace SysaVo.WinForms.Internal
+{
+    public static class TraceManager
+    {
+        /// <summary>
+        /// Volatile so that a source replaced by Initialize becomes visible to other threads.
+        /// </summary>
+        private volatile static TraceSource source;
+
+        internal static TraceSource Source
+        {
+            get
+            {
+                // Created lazily with Warning level under the name "SysaVo"; two threads may race
+                // here and each create a source, and either one may end up stored.
+                if (source == null)
+                {
+                    source = new TraceSource("SysaVo", SourceLevels.Warning);
+                }
+                return source;
+            }
+        }
+
+        /// <summary>
+        /// With Conditional("TRACE"), calls to these methods are removed from callers compiled
+        /// without the TRACE symbol, arguments included.
+        /// </summary>
+        [Conditional("TRACE")]
+        public static void Initialize(string name)
+        {
+            source = new TraceSource(name);
+        }
+
+        [Conditional("TRACE")]
+        public static void TraceEvent(TraceEventType eventType, int id, string format, params object[] args)
+        {
+            Source.TraceEvent(eventType, id, format, args);
+        }
+
+        [Conditional("TRACE")]
+        public static void TraceEvent(TraceEventType eventType, string format, params object[] args)
+        {
+            TraceEvent(eventType, 0, format, args);
+        }
+
+        [Conditional("TRACE")]
+        public static void TraceEvent(TraceEventType eventType, int id, Exception e, string titleFormat, params object[] args) 
+        {
+            // The exception text is appended to the format string, so any braces in it are read as
+            // format placeholders.
+            TraceEvent(eventType, id, titleFormat + "\n" + e.ToString(), args);
+        }
+
+        [Conditional("TRACE")]
+        public static void TraceEvent(TraceEventType eventType, Exception e, string titleFormat, params object[] args)
+        {
+            TraceEvent(eventType, 0, e, titleFormat, args);
+        }
+    }
+}
