@@ -67,7 +67,7 @@ namespace SysaVo.WinForms.Internal {
 			menu.Command = cmd;
 			menu.Title = title;
 			menu.MenuContext = context;
-			CommandMenuItem.ApplyStyle(cmdBar, cmd.Style);
+			CommandMenuItem.SyncSystemPainter(cmdBar, cmd.Style);
 			cmd.FillMenuSubItems(cmdBar, menu.MenuItems, handler, (flags & CommandMenuFlags.ExternalHandler) != 0, handlerSetup, context);
 			Form f = ((Control)objSource).FindForm();
 			// The handlers are added on every call and never removed here, so repeated menus on

@@ -6,7 +6,6 @@ using System.ComponentModel;
 using System.IO;
 using System.Reflection;
 using System.Drawing.Drawing2D;
-using SysaVo.WinForms.Collections;
 
 namespace SysaVo.WinForms.Internal
 {

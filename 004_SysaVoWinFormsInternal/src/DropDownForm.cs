@@ -268,11 +268,17 @@ namespace SysaVo.WinForms.Internal
 			try
 			{
 				// 0x00080000 requests a blend (fade), and 0x00010000 would hide rather than show.
-				// If the call is denied by a SecurityException, the window simply appears without
-				// the fade.
+				// If the call is denied by a SecurityException, or user32 has no AnimateWindow (as
+				// under Mono), the window simply appears without the fade.
 				AnimateWindow (new System.Runtime.InteropServices.HandleRef(this, this.Handle), animationTime, (uint)(0x00080000 | (show ? 0x00000000 : 0x00010000)));
 			}
 			catch (System.Security.SecurityException)
+			{
+			}
+			catch (EntryPointNotFoundException)
+			{
+			}
+			catch (DllNotFoundException)
 			{
 			}
 		}

@@ -163,6 +163,29 @@ namespace SysaVo.WinForms.Internal {
 			return true;
 		}
 
+		// Reads what PersistBinaryWrite.Write(string, CultureInfo) writes: the name (null for no
+		// culture), then the four number format settings.
+		public bool Read(string propertyName, ref System.Globalization.CultureInfo value) {
+			string name = null;
+			Read(propertyName, ref name);
+			if (name == null) {
+				value = null;
+				return true;
+			}
+			string groupSeparator = null, currencySymbol = null;
+			int negativePattern = 0, currencyNegativePattern = 0;
+			Read(propertyName, ref groupSeparator);
+			Read(propertyName, ref negativePattern);
+			Read(propertyName, ref currencySymbol);
+			Read(propertyName, ref currencyNegativePattern);
+			value = new System.Globalization.CultureInfo(name);
+			value.NumberFormat.NumberGroupSeparator = groupSeparator;
+			value.NumberFormat.NumberNegativePattern = negativePattern;
+			value.NumberFormat.CurrencySymbol = currencySymbol;
+			value.NumberFormat.CurrencyNegativePattern = currencyNegativePattern;
+			return true;
+		}
+
 		public ulong ReadEnum(string propertyName, Type enumType, out bool wasRead) {
 			wasRead = true;
 			return reader.ReadUInt64();

@@ -25,7 +25,7 @@ namespace SysaVo.WinForms.Internal
 		/// Properties listed in untracedProperties count as always set, dirty and persisted; their
 		/// bits stay in every flag word from construction on.
 		/// </summary>
-		public PropertyManager(string[] propertyNames, int[] untracedProperties)
+		public PropertyManager(string[] propertyNames, params int[] untracedProperties)
 		{
 			this.propertyNames = propertyNames;
 			persistableFlags = 0;

@@ -14,9 +14,9 @@ namespace SysaVo.WinForms.Internal.Vector
         {
             IXamlObject m_owner;
             string m_name;
-            ValueConverter m_properties;
+            IValueConverter m_properties;
             object m_arg;
-            public BindingEntry(IXamlObject owner, string name, ValueConverter properties, object arg)
+            public BindingEntry(IXamlObject owner, string name, IValueConverter properties, object arg)
             {
                 m_owner = owner;
                 m_name = name;
@@ -30,7 +30,7 @@ namespace SysaVo.WinForms.Internal.Vector
             public void Apply(object value)
             {
                 if (m_properties != null)
-                    value = m_properties.SetValueOnTarget(value, m_arg);
+                    value = m_properties.Convert(value, m_arg);
 
                 if (m_owner.SetValue(m_name, value))
                     return;
@@ -68,7 +68,7 @@ namespace SysaVo.WinForms.Internal.Vector
             }
         }
 
-        internal void AddEntry(IXamlObject owner, string name, ValueConverter properties, object arg)
+        internal void AddEntry(IXamlObject owner, string name, IValueConverter properties, object arg)
         {
             m_info.Add(new BindingEntry(owner, name, properties, arg));
         }

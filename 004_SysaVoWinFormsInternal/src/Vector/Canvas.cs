@@ -32,21 +32,21 @@ namespace SysaVo.WinForms.Internal.Vector
                 case "Left":
                     if(value is string)
                     {
-                        ((Shape)child).m_location.ek = Unit.Parse((string)value);
+                        ((Shape)child).m_location.x = Unit.Parse((string)value);
                     }
                     else
                     {
-                        ((Shape)child).m_location.ek.Value = System.Convert.ToSingle(value);
+                        ((Shape)child).m_location.x.Value = System.Convert.ToSingle(value);
                     }
                     break;
                 case "Top":
                     if(value is string)
                     {
-                        ((Shape)child).m_location.b = Unit.Parse((string)value);
+                        ((Shape)child).m_location.y = Unit.Parse((string)value);
                     }
                     else
                     {
-                        ((Shape)child).m_location.b.Value = System.Convert.ToSingle(value);
+                        ((Shape)child).m_location.y.Value = System.Convert.ToSingle(value);
                     }
                     break;
             }
@@ -71,7 +71,7 @@ namespace SysaVo.WinForms.Internal.Vector
                 childBounds = arrrange;
                 // The child's position is resolved against the canvas size, then shifted by its
                 // margin.
-                offset = shape.m_location.a(bounds.Size); 
+                offset = shape.m_location.Locate(bounds.Size); 
                 arrrange.Offset(offset);
                 margin = shape.Margin;
                 arrrange.Offset(margin.Location);

@@ -118,7 +118,7 @@ public class DataTemplate : XamlObject, IDrawableContainer, IDisposable
                 // A zero width or height from the shape's size keeps the full rectangle's extent
                 // in that direction.
                 RectangleF shapeRect = rect;
-                SizeF templSize = shape.m_size.Calc(rect);
+                SizeF templSize = shape.m_size.ResolveSize(rect);
                 if (templSize.Width != 0)
                     shapeRect.Width = templSize.Width;
                 if (templSize.Height != 0)

@@ -39,7 +39,7 @@ namespace SysaVo.WinForms.Internal.Vector
                 // Every child must have a Dock value set; the cast fails on a child without one.
                 dock = (DockPanel.Dock)shape.m_parentData;
                 childBounds = bounds;
-                size = shape.m_size.a(bounds);
+                size = shape.m_size.ResolveSize(bounds);
                 // Left and Right carry the Vertical bit and take a column; Top and Bottom carry
                 // Horizontal and take a row. Fill has neither and gets all remaining space.
                 if ((dock & DockPanel.Dock.Vertical) != 0)

@@ -282,7 +282,7 @@ namespace SysaVo.WinForms.Internal.Vector
                             PointF loc;
 
                             // The location is resolved against the cell size, not the whole grid.
-                            loc = shape.m_location.Calc(bounds.Size);
+                            loc = shape.m_location.Locate(bounds.Size);
                             realBounds.Offset(loc);
                         }
                         // The margins apply after the location offset, so they shrink the
@@ -357,7 +357,7 @@ namespace SysaVo.WinForms.Internal.Vector
                         {
                             PointF loc;
 
-                            loc = shape.m_location.Calc(bounds.Size);
+                            loc = shape.m_location.Locate(bounds.Size);
                             realBounds.Offset(loc);
                         }
                         realBounds = VectorUtils.ApplyMargin(realBounds, shape.m_margins);

@@ -197,14 +197,14 @@ namespace SysaVo.WinForms.Internal.Vector
 		{
 			// Binds the path and, if present, a converter that must be a static resource and its
 			// parameter.
-			string path = VectorUtils.a(attribValue, 0);
+			string path = VectorUtils.GetMarkupValue(attribValue, 0);
 			Binding binding = container.Bindings.Add(path);
-			a converter = null;
+			IValueConverter converter = null;
 			object converterParameter = null;
 			int converterIndex = attribValue.IndexOf("Converter=");
 			if (converterIndex != -1)
 			{
-				string converterText = VectorUtils.a(attribValue, converterIndex);
+				string converterText = VectorUtils.GetMarkupValue(attribValue, converterIndex);
 				if (!converterText.StartsWith("{StaticResource "))
 				{
 					throw new FormatException(string.Format("Error handling converter {0}", attribValue));
@@ -217,7 +217,7 @@ namespace SysaVo.WinForms.Internal.Vector
 				{
 					throw new FormatException("Failed to find resource " + resourceKey);
 				}
-				converter = resourceFound as a;
+				converter = resourceFound as IValueConverter;
 				if (converter == null)
 				{
 					throw new FormatException(string.Format("Class {0} is not a converter", resourceFound.GetType().Name));
@@ -225,7 +225,7 @@ namespace SysaVo.WinForms.Internal.Vector
 				int parameterIndex = attribValue.IndexOf("ConverterParameter=");
 				if (parameterIndex != -1)
 				{
-					converterParameter = VectorUtils.a(attribValue, parameterIndex);
+					converterParameter = VectorUtils.GetMarkupValue(attribValue, parameterIndex);
 				}
 			}
 			binding.AddEntry(xamlObject, attribName, converter, converterParameter);

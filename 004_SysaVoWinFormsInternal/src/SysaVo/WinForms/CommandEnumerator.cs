@@ -2,7 +2,7 @@ namespace SysaVo.WinForms {
 using System.Collections.Generic;
 /// <summary>
 /// Walks the collection by position; Current before MoveNext or after the end passes an
-/// out-of-range position to j.
+/// out-of-range position to GetCommandFromIndex, which gives null.
 /// </summary>
 internal sealed class CommandEnumerator: IEnumerator<Command> {
   private int position;
@@ -13,7 +13,7 @@ internal sealed class CommandEnumerator: IEnumerator<Command> {
   }
   Command IEnumerator<Command>.Current {
     get{
-      return this.commands.j(this.position);
+      return this.commands.GetCommandFromIndex(this.position);
     }
   }
   object System.Collections.IEnumerator.Current {

@@ -7,6 +7,7 @@ using System.Windows.Forms;
 using System.Windows.Forms.Design;
 
 using SysaVo.WinForms.Internal;
+using PropertyManager = SysaVo.WinForms.Internal.PropertyManager;
 
 #endregion
 
@@ -477,6 +478,40 @@ namespace SysaVo.WinForms
             // Called here so that a host attached after the addresses were assigned still has its
             // HasUrls flag raised.
             UpdateLinkHasUrls();
+        }
+
+        /// <summary>
+        /// Attaches the link to an owner that is not necessarily a hot spot (for instance a
+        /// category bar entry). Only an owner that implements IHotSpot takes part in placeholder
+        /// expansion.
+        /// </summary>
+        [HiddenAPI]
+        [EditorBrowsable(EditorBrowsableState.Never)]
+        public void Init(object owner, ILinkHost host, bool postBack)
+        {
+            Init(owner as IHotSpot, host);
+            mPostBack = postBack;
+        }
+
+        private bool mPostBack;
+        /// <summary>
+        /// True when a click on the link is posted back to its owner through the host instead of
+        /// opening the address. Set at run time by the owner and not saved.
+        /// </summary>
+        [HiddenAPI]
+        [EditorBrowsable(EditorBrowsableState.Never)]
+        [Browsable(false)]
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
+        public bool PostBack
+        {
+            get
+            {
+                return mPostBack;
+            }
+            set
+            {
+                mPostBack = value;
+            }
         }
 
         private LinkFlags Flags

@@ -351,7 +351,7 @@ namespace SysaVo.WinForms.Internal.UI
             ColorMatrix colorMatrix = new ColorMatrix(array);
             ImageAttributes imageAttributes = new ImageAttributes();
             imageAttributes.SetColorMatrix(colorMatrix, ColorMatrixFlag.Default, ColorAdjustType.Bitmap);
-            g.DrawImage(image, r, 0, 0, image.Width, image.Height, GraphicsUnit.Pixel, imageAttributes);
+            g.DrawImage(image, r, 0, 0, image.Width, image.Height, GraphicsUnit.Pixel, imageAttributes.Attributes);
             imageAttributes.Dispose();
         }
 

@@ -1,0 +1,140 @@
+using System.Globalization;
+using System.IO;
+using SysaVo.WinForms;
+using SysaVo.WinForms.Internal;
+using Xunit;
+
+namespace SysaVo.WinForms.Internal.Tests
+{
+    public class PersistenceTests
+    {
+        private const string Signature = "LNK";
+
+        private static Link CreateLink()
+        {
+            Link link = new Link();
+            link.Url = "http://example.org/page";
+            link.Target = "_blank";
+            link.Reload = true;
+            return link;
+        }
+
+        private static MemoryStream SaveXml(Link link)
+        {
+            MemoryStream stream = new MemoryStream();
+            using (PersistXmlWrite writer = new PersistXmlWrite(stream, CultureInfo.InvariantCulture))
+            {
+                writer.Start(link, Signature);
+                writer.WriteObject("Link", link, typeof(Link));
+            }
+            stream.Position = 0;
+            return stream;
+        }
+
+        private static Link LoadXml(Stream stream, Link into)
+        {
+            using (PersistXmlRead reader = new PersistXmlRead(stream, CultureInfo.InvariantCulture))
+            {
+                Assert.True(reader.Start(into, Signature));
+                bool wasRead;
+                Link result = (Link)reader.ReadObject("Link", into, typeof(Link), out wasRead);
+                Assert.True(wasRead);
+                return result;
+            }
+        }
+
+        [Fact]
+        public void XmlRoundTripKeepsLinkValues()
+        {
+            Link copy = LoadXml(SaveXml(CreateLink()), new Link());
+
+            Assert.Equal("http://example.org/page", copy.Url);
+            Assert.Equal("_blank", copy.Target);
+            Assert.True(copy.Reload);
+        }
+
+        [Fact]
+        public void BinaryRoundTripKeepsLinkValues()
+        {
+            Link source = CreateLink();
+            MemoryStream stream = new MemoryStream();
+            using (PersistBinaryWrite writer = new PersistBinaryWrite(stream))
+            {
+                writer.Start(source, Signature);
+                writer.WriteObject("Link", source, typeof(Link));
+            }
+            stream.Position = 0;
+
+            Link copy;
+            using (PersistBinaryRead reader = new PersistBinaryRead(stream))
+            {
+                Assert.True(reader.Start(null, Signature));
+                bool wasRead;
+                copy = (Link)reader.ReadObject("Link", null, typeof(Link), out wasRead);
+            }
+
+            Assert.Equal(source.Url, copy.Url);
+            Assert.Equal(source.Target, copy.Target);
+            Assert.True(copy.Reload);
+        }
+
+        [Fact]
+        public void BinaryReaderRejectsOtherSignature()
+        {
+            MemoryStream stream = new MemoryStream();
+            using (PersistBinaryWrite writer = new PersistBinaryWrite(stream))
+            {
+                writer.Start(this, Signature);
+            }
+            stream.Position = 0;
+
+            using (PersistBinaryRead reader = new PersistBinaryRead(stream))
+            {
+                Assert.False(reader.Start(null, "XYZ"));
+            }
+        }
+
+        [Fact]
+        public void XmlReadKeepsValuesMissingFromTheStream()
+        {
+            // The text reader keeps old values, so a property that was never written (PostBackUrl)
+            // stays as the target object had it.
+            Link target = new Link();
+            target.PostBackUrl = "http://example.org/post";
+
+            Link copy = LoadXml(SaveXml(CreateLink()), target);
+
+            Assert.Same(target, copy);
+            Assert.Equal("http://example.org/post", copy.PostBackUrl);
+            Assert.Equal("_blank", copy.Target);
+        }
+
+        [Fact]
+        public void BinaryRoundTripKeepsCultureNumberFormat()
+        {
+            CultureInfo culture = new CultureInfo("de-DE");
+            culture.NumberFormat.CurrencySymbol = "EUR";
+            MemoryStream stream = new MemoryStream();
+            using (PersistBinaryWrite writer = new PersistBinaryWrite(stream))
+            {
+                writer.Start(this, Signature);
+                writer.Write("Culture", culture);
+                writer.Write("None", (CultureInfo)null);
+            }
+            stream.Position = 0;
+
+            CultureInfo read = null;
+            CultureInfo none = CultureInfo.InvariantCulture;
+            using (PersistBinaryRead reader = new PersistBinaryRead(stream))
+            {
+                Assert.True(reader.Start(null, Signature));
+                Assert.True(reader.Read("Culture", ref read));
+                Assert.True(reader.Read("None", ref none));
+            }
+
+            Assert.Equal("de-DE", read.Name);
+            Assert.Equal("EUR", read.NumberFormat.CurrencySymbol);
+            Assert.Null(none);
+        }
+    }
+}
