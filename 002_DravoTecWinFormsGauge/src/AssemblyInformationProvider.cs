@@ -174,7 +174,7 @@ namespace DravoTec.WinForms.Gauge
     /// </summary>
     static AssemblyInformationProvider()
     {
-      s_current = new AssemblyInformationProvider(Internal.ShareUtils.GetACorePublicType().Assembly);
+      s_current = new AssemblyInformationProvider(ShareUtils.GetACorePublicType().Assembly);
     }
 
     public static AssemblyInformationProvider Current

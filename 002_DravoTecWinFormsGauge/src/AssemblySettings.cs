@@ -450,7 +450,7 @@ namespace DravoTec.WinForms.Gauge
 
 
 		/// <exclude/>
-		PropertyManager.ContainerCollection IPropertyManagerContainer.GetPropertyManagerContainers()
+		PropertyManager.ContainerCollection GetPropertyManagerContainers()
 		{
 			// This container holds no nested property managers, so there is nothing to enumerate.
 			return null;
@@ -587,7 +587,7 @@ namespace DravoTec.WinForms.Gauge
 			// The manager's own bookkeeping is written before the individual values. Load reads it
 			// back in the same order.
 			Properties.Save(writer);
-			PersistStyle style = writer.Style;
+			PersistableStyle style = writer.Style;
 			// Only settings the manager reports for this writer are written, so untouched settings
 			// stay out of the saved output.
 			if (Properties.ShouldSerialize(writer, PropertyIndex.PerformanceSettings))
@@ -682,11 +682,11 @@ namespace DravoTec.WinForms.Gauge
 				return;
 				
 			Properties.Load(reader);
-			PersistStyle style = reader.Style;
+			PersistableStyle style = reader.Style;
 			// A plain load starts from a clean state, so every setting absent from the reader is
-			// put back by its Reset method. With PersistStyle.Reload, settings not found in the
+			// put back by its Reset method. With PersistableStyle.Reload, settings not found in the
 			// reader keep their current values.
-			bool reset = (style & PersistStyle.Reload) == 0;
+			bool reset = (style & PersistableStyle.Reload) == 0;
 			// This flag is cleared again before each setting. Otherwise a hit on an earlier
 			// setting would stop a later missing setting from being reset.
 			bool found = false;

@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 using System.Runtime.CompilerServices;
 
-using SysaVo.WinForms.Forms;
 
 namespace DravoTec.WinForms.Gauge
 {
@@ -128,9 +127,9 @@ namespace DravoTec.WinForms.Gauge
     /// </summary>
     static public void ValidateSymmetricProjectionUsage(Customization.SymmetricProjectionUsage value)
     {
-      // For example, if Absolute is 0 and Proportional is 2, then -1 and 3 throw and 0 through 2
+      // For example, None is 0 and UseRightToRenderLeft is 2, so -1 and 3 throw and 0 through 2
       // pass.
-      if (value < Customization.SymmetricProjectionUsage.Absolute || value > Customization.SymmetricProjectionUsage.Proportional)
+      if (value < Customization.SymmetricProjectionUsage.None || value > Customization.SymmetricProjectionUsage.UseRightToRenderLeft)
       {
         // The numeric value goes into the message because an invalid value has no name to show.
         throw new InvalidEnumArgumentException("The value (" + (int)value + ") for SymmetricProjectionUsage is not valid.");
@@ -139,7 +138,7 @@ namespace DravoTec.WinForms.Gauge
 
     static public void ValidateOrientation(Customization.Orientation value)
     {
-      if (value < Customization.Orientation.VerticalUpper || value > Customization.Orientation.HorizontalLeft)
+      if (value < Customization.Orientation.Vertical || value > Customization.Orientation.Horizontal)
       {
         throw new InvalidEnumArgumentException("The value (" + (int)value + ") for Orientation is not valid.");
       }
@@ -147,7 +146,7 @@ namespace DravoTec.WinForms.Gauge
 
     static public void ValidateGaugeFontSize(GaugeFontSize value)
     {
-      if (value < GaugeFontSize.None || value > GaugeFontSize.Large)
+      if (value < GaugeFontSize.Fixed || value > GaugeFontSize.Largest)
       {
         throw new InvalidEnumArgumentException("The value (" + (int)value + ") for GaugeFontSize is not valid.");
       }
@@ -155,7 +154,7 @@ namespace DravoTec.WinForms.Gauge
 
     static public void ValidateImageSizeMode(ImageSizeMode value)
     {
-      if (value < ImageSizeMode.Normal || value > ImageSizeMode.StretchImage)
+      if (value < ImageSizeMode.Normal || value > ImageSizeMode.Custom)
       {
         throw new InvalidEnumArgumentException("The value (" + (int)value + ") for ImageSizeMode is not valid.");
       }
@@ -163,7 +162,7 @@ namespace DravoTec.WinForms.Gauge
 
     static public void ValidateStripFillType(StripFillType value)
     {
-      if (value < StripFillType.Color || value > StripFillType.AutomaticSolidColor)
+      if (value < StripFillType.Solid || value > StripFillType.Pattern)
       {
         throw new InvalidEnumArgumentException("The value (" + (int)value + ") for StripFillType is not valid.");
       }
@@ -171,7 +170,7 @@ namespace DravoTec.WinForms.Gauge
 
     static public void ValidateValueFormatType(ValueFormatType value)
     {
-      if (value < ValueFormatType.Normal || value > ValueFormatType.Binary)
+      if (value < ValueFormatType.Numeric || value > ValueFormatType.Custom)
       {
         throw new InvalidEnumArgumentException("The value (" + (int)value + ") for ValueFormatType is not valid.");
       }
@@ -179,7 +178,7 @@ namespace DravoTec.WinForms.Gauge
 
     static public void ValidateFileFormat(FileFormat value)
     {
-      if (value < FileFormat.Bmp || value > FileFormat.Wmf)
+      if (value < FileFormat.Xml || value > FileFormat.XmlTemplate)
       {
         throw new InvalidEnumArgumentException("The value (" + (int)value + ") for FileFormat is not valid.");
       }
@@ -187,7 +186,7 @@ namespace DravoTec.WinForms.Gauge
 
     static public void ValidatePosition(Position value)
     {
-      if (value < Position.NotDefined || value > Position.Right)
+      if (value < Position.Top || value > Position.Custom)
       {
         throw new InvalidEnumArgumentException("The value (" + (int)value + ") for Position is not valid.");
       }
@@ -195,7 +194,7 @@ namespace DravoTec.WinForms.Gauge
 
     static public void ValidateShadowEffect(ShadowEffect value)
     {
-      if (value < ShadowEffect.DefaultLinear || value > ShadowEffect.EdgeGradientBlend)
+      if (value < ShadowEffect.None || value > ShadowEffect.Realistic)
       {
         throw new InvalidEnumArgumentException("The value (" + (int)value + ") for ShadowEffect is not valid.");
       }
@@ -203,7 +202,7 @@ namespace DravoTec.WinForms.Gauge
 
     static public void ValidateRangeType(RangeType value)
     {
-      if (value < RangeType.Standard || value > RangeType.CounterWithPen)
+      if (value < RangeType.None || value > RangeType.Strip)
       {
         throw new InvalidEnumArgumentException("The value (" + (int)value + ") for RangeType is not valid.");
       }
@@ -211,7 +210,7 @@ namespace DravoTec.WinForms.Gauge
 
     static public void ValidateLabelOrientation(LabelOrientation value)
     {
-      if (value < LabelOrientation.Normal || value > LabelOrientation.Inverse)
+      if (value < LabelOrientation.Horizontal || value > LabelOrientation.Perpendicular)
       {
         throw new InvalidEnumArgumentException("The value (" + (int)value + ") for LabelOrientation is not valid.");
       }
@@ -219,7 +218,7 @@ namespace DravoTec.WinForms.Gauge
 
     static public void ValidateFillerOrigin(FillerOrigin value)
     {
-      if (value < FillerOrigin.Target || value > FillerOrigin.ReferenceOrTarget)
+      if (value < FillerOrigin.OriginAtMin || value > FillerOrigin.CustomOrigin)
       {
         throw new InvalidEnumArgumentException("The value (" + (int)value + ") for FillerOrigin is not valid.");
       }
@@ -227,7 +226,7 @@ namespace DravoTec.WinForms.Gauge
 
     static public void ValidateLayoutTarget(LayoutTarget value)
     {
-      if (value < LayoutTarget.Scale || value > LayoutTarget.ScaleAndIndicators)
+      if (value < LayoutTarget.AnchorPoint || value > LayoutTarget.Border)
       {
         throw new InvalidEnumArgumentException("The value (" + (int)value + ") for LayoutTarget is not valid.");
       }

@@ -2,7 +2,6 @@ using System;
 using DravoTec.WinForms.Gauge.Designer.Services;
 using SysaVo.WinForms.Internal;
 using DravoTec.WinForms.Gauge.Tree;
-using DravoTec.WinForms.Gauge.Core;
 using System.Drawing.Design;
 using DravoTec.WinForms.Gauge.Designer;
 using DravoTec.WinForms.Gauge.Primitives;
@@ -144,7 +143,7 @@ namespace DravoTec.WinForms.Gauge
 		{
 			base.Save(writer);
 			this.Properties.Save(writer);
-			PersistStyle persistStyle = writer.Style;
+			PersistableStyle persistStyle = writer.Style;
 			if (Properties.ShouldSerialize(writer, 0))
 			{
 				writer.Write("Thickness", this.m_thickness);
@@ -156,10 +155,10 @@ namespace DravoTec.WinForms.Gauge
 		{
 			base.Load(reader);
 			this.Properties.Load(reader);
-            PersistStyle persistStyle = reader.Style;
+            PersistableStyle persistStyle = reader.Style;
             // Under a non-legacy style, a missing Thickness falls back to 0.005 through
             // ResetThickness, which also repaints.
-            bool resetMembersDefaultsIfObseleteOrNotArchived = (reader.Style & PersistStyle.LegacyDesigner) == PersistStyle.Default;
+            bool resetMembersDefaultsIfObseleteOrNotArchived = (reader.Style & PersistableStyle.LegacyDesigner) == PersistableStyle.Default;
             bool flag = false;
 			if (Properties.ShouldSerialize(reader, 0))
 			{

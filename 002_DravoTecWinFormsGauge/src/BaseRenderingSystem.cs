@@ -2,7 +2,6 @@ using System;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 using DravoTec.WinForms.Gauge.Customization;
-using DravoTec.WinForms.Gauge.Exceptions;
 using SysaVo.WinForms;
 
 namespace DravoTec.WinForms.Gauge

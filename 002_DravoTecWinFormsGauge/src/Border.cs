@@ -582,7 +582,7 @@ namespace DravoTec.WinForms.Gauge
             return (m_alternateInsideColor == Color.Empty);
         }
 
-        SysaVo.WinForms.Internal.PropertyManager.ContainerCollection IPropertyManagerContainer.GetPropertyManagerContainers()
+        SysaVo.WinForms.Internal.PropertyManager.ContainerCollection GetPropertyManagerContainers()
         {
             // null returned if no nested containers (avoids an allocation)
             return null;
@@ -645,7 +645,7 @@ namespace DravoTec.WinForms.Gauge
             // The property manager state is saved before the values, and Load reads it back in the
             // same order before deciding which values are present.
             Properties.Save(writer);
-            SysaVo.WinForms.Internal.SerializationStyle writerStyle = writer.Style;
+            SysaVo.WinForms.Internal.PersistableStyle writerStyle = writer.Style;
             // Only properties the manager says should be serialized are written. The names written
             // here must match the names Load reads.
             if (Properties.ShouldSerialize(writer, PropertyIndex.Glare))
@@ -675,10 +675,10 @@ namespace DravoTec.WinForms.Gauge
             base.Load(reader);
 
             Properties.Load(reader);
-            SysaVo.WinForms.Internal.SerializationStyle readerStyle = reader.Style;
+            SysaVo.WinForms.Internal.PersistableStyle readerStyle = reader.Style;
             // When the Compact style bit is clear, any property whose value was not read is reset
             // to its default. This means a missing entry does not keep its earlier value.
-            bool readCompactly = ((readerStyle & SysaVo.WinForms.Internal.SerializationStyle.Compact) == 0);
+            bool readCompactly = ((readerStyle & SysaVo.WinForms.Internal.PersistableStyle.Compact) == 0);
             // The read flag is cleared before each property. A successful read of one property
             // must not stop the reset of the next.
             bool read = false;

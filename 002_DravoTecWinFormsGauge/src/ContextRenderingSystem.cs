@@ -257,7 +257,7 @@ namespace DravoTec.WinForms.Gauge
 			}
 		}
 
-		public Orientation Orientation
+		public Customization.Orientation Orientation
 		{
 			get
 			{

@@ -265,7 +265,7 @@ namespace DravoTec.WinForms.Gauge {
     [CLSCompliant(false)]
     protected virtual void Save(IPersistWriter writer) {
       Properties.Save(writer);
-      PersistStyle style = writer.Style;
+      PersistableStyle style = writer.Style;
       if (Properties.ShouldSerialize(writer, PropertyIndex.SerializedValuePrivate)) {
         writer.Write("SerializedValuePrivate", this.SerializedValue);
       }
@@ -278,10 +278,10 @@ namespace DravoTec.WinForms.Gauge {
     [CLSCompliant(false)]
     protected virtual void Load(IPersistReader reader) {
       Properties.Load(reader);
-      PersistStyle style = reader.Style;
+      PersistableStyle style = reader.Style;
       // The flag is true when the ProjectForCurrentVersion bit is absent. In that case a missing
       // value resets the labels.
-      bool isProjectForCurrentVersion = (style &PersistStyle.ProjectForCurrentVersion) == 0;
+      bool isProjectForCurrentVersion = (style &PersistableStyle.ProjectForCurrentVersion) == 0;
       bool isAnyValueRead = false;
       if (Properties.ShouldSerialize(reader, PropertyIndex.SerializedValuePrivate)) {
         string requestedSerializedValuePrivateValue = null;

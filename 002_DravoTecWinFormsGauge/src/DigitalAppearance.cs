@@ -8,12 +8,12 @@ using DravoTec.WinForms.Gauge.Customization;
 using DravoTec.WinForms.Gauge.Designer;
 using DravoTec.WinForms.Gauge.Designer.Services;
 using DravoTec.WinForms.Gauge.HitDetection;
-using DravoTec.WinForms.Gauge.Persistence;
 using DravoTec.WinForms.Gauge.Primitives;
 using DravoTec.WinForms.Gauge.Tree;
 using DravoTec.WinForms.Gauge.VectorialEngine;
 using SysaVo;
 using SysaVo.WinForms.Internal;
+using PropertyManager = SysaVo.WinForms.Internal.PropertyManager;
 
 namespace DravoTec.WinForms.Gauge
 {
@@ -127,7 +127,7 @@ namespace DravoTec.WinForms.Gauge
       Properties.Load(reader);
       // True only when the reader style has neither flag of DefaultAndFullValues. Then any value
       // missing from the stream is reset to its default rather than kept.
-      var isFullVersion = (reader.Style & PersistenceStyle.DefaultAndFullValues) == PersistenceStyle.None;
+      var isFullVersion = (reader.Style & PersistableStyle.DefaultAndFullValues) == PersistableStyle.None;
       var isloaded = false;
 
       if (Properties.ShouldSerialize(reader, (int)PropertyIndex.OffDigitTransparency))

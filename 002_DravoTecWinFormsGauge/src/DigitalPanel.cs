@@ -15,6 +15,7 @@ using DravoTec.WinForms.Gauge.Primitives;
 using DravoTec.WinForms.Gauge.Tree;
 
 using SysaVo.WinForms.Internal;
+using PropertyManager = SysaVo.WinForms.Internal.PropertyManager;
 
 namespace DravoTec.WinForms.Gauge
 {
@@ -252,7 +253,7 @@ namespace DravoTec.WinForms.Gauge
 		[Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public DigitalMappingType DigitalMapping { get { return Appearance.GetLibraryItem().Mapping; } }
 		[Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
-        public int DigitalMappingDefinitionLength { get { return Gauge.Customization.ResourceLibrary.Current.GetDigitalMapping(DigitalMapping).DefinitionLength; } }
+        public int DigitalMappingDefinitionLength { get { return Customization.ResourceLibrary.Current.GetDigitalMapping(DigitalMapping).DefinitionLength; } }
         
 		/// <summary>
 		/// Gets/sets the internal format used to format the <see cref="Value"/>. If it cannot be formatted as indicated, it does so in Standard (G) format.
@@ -354,7 +355,7 @@ namespace DravoTec.WinForms.Gauge
 			Type type = Type.GetType(typeName);
 			object value = null;
 			bool b = false;
-			value = reader.ReadGeneric<object>("Value", type, value, out b);
+			value = reader.ReadGeneric("Value", type, value, out b);
             // The value is stored only when it was actually read, leaving the current value in
             // place otherwise.
             if (b) { m_value = Properties.Set<object>(value, PropertyIndex.Value); }
@@ -369,7 +370,7 @@ namespace DravoTec.WinForms.Gauge
             // DEVELOPEMENT: Save the properties managed by PropertyManager class
             Properties.Save(writer);
 
-        IPersistStyle style = writer.Style;
+        PersistableStyle style = writer.Style;
             if (Properties.ShouldSerialize(writer, PropertyIndex.NullValue)) writer.Write("NullValue", m_nullValue);
 			writer.WriteObject("Appearance", m_appearance, typeof(DigitalAppearance));
 			if (Properties.ShouldSerialize(writer, PropertyIndex.ValueFormat)) writer.Write("ValueFormat", m_valueFormat); 
@@ -387,10 +388,10 @@ namespace DravoTec.WinForms.Gauge
             // DEVELOPEMENT: Load the properties managed by PropertyManager class
             Properties.Load(reader);
 
-        IPersistStyle style = reader.Style;
+        PersistableStyle style = reader.Style;
             // Without StyleMerge, each setting missing from the stream is reset to its default; a
             // merge load keeps current values for missing settings.
-            bool reset = (style & IPersistStyle.StyleMerge) == 0; bool read = false;
+            bool reset = (style & PersistableStyle.StyleMerge) == 0; bool read = false;
             if (Properties.ShouldSerialize(reader, PropertyIndex.NullValue)) { string t = null; read = reader.Read("NullValue", ref t); if (read) m_nullValue = Properties.Set(t, PropertyIndex.NullValue); } if (reset && !read) ResetNullValue();
             read = false; if (Properties.ShouldSerialize(reader, PropertyIndex.Appearance)) { DigitalAppearance t = (DigitalAppearance)reader.ReadObject("Appearance", m_appearance, typeof(DigitalAppearance), out read); if (read) m_appearance = t; }
             read = false; if (Properties.ShouldSerialize(reader, PropertyIndex.ValueFormat)) { string t = null; read = reader.Read("ValueFormat", ref t); if (read) m_valueFormat = Properties.Set(t, PropertyIndex.ValueFormat); } if (reset && !read) ResetValueFormat();

@@ -158,10 +158,10 @@ namespace DravoTec.WinForms.Gauge
 
       void IDrawingTrace.Draw(Color color, float thickness, RectangleF rect, DrawingTraceTransformType transformType)
       {
-        // The saved state is restored after drawing, so a Reset transform only applies to this one
+        // The saved state is restored after drawing, so a UseIdentity transform only applies to this one
         // rectangle and the caller's transform is kept.
         var old = m_g.Save();
-        if (transformType == DrawingTraceTransformType.Reset)
+        if (transformType == DrawingTraceTransformType.UseIdentity)
         {
           // An identity matrix draws the rectangle in device coordinates, ignoring any scaling or
           // rotation the caller had set.
@@ -233,7 +233,7 @@ namespace DravoTec.WinForms.Gauge
       void IDrawingTrace.Fill(Color color, RectangleF rect, DrawingTraceTransformType transformType)
       {
         var old = m_g.Save();
-        if (transformType == DrawingTraceTransformType.Reset)
+        if (transformType == DrawingTraceTransformType.UseIdentity)
         {
           var m = new Matrix();
           m.Reset();

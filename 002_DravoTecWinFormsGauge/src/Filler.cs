@@ -259,7 +259,7 @@ namespace DravoTec.WinForms.Gauge
 		/// </summary>
 		PropertyManager Properties = new PropertyManager(PropertyNames, new int[1] {3});
 
-		PropertyManager.ContainerCollection IPropertyManagerContainer.GetPropertyManagerContainers()
+		PropertyManager.ContainerCollection GetPropertyManagerContainers()
 		{
 			return null;
 		}
@@ -327,7 +327,7 @@ namespace DravoTec.WinForms.Gauge
 			
 			Properties.Save(writer);
 
-			PersistStyle style = writer.Style;
+			PersistableStyle style = writer.Style;
 			
 			if (Properties.ShouldSerialize(writer, PropertyIndex.UseFillerAsBar))
 				writer.Write("UseFillerAsBar", m_useFillerAsBar);
@@ -345,10 +345,10 @@ namespace DravoTec.WinForms.Gauge
 
 			Properties.Load(reader);
 
-			PersistStyle style = reader.Style;
+			PersistableStyle style = reader.Style;
 			// Unless only dirty collections are being loaded, a property missing from the stream
 			// is reset. This way a load replaces the previous state instead of merging into it.
-			bool resetCollections = ((style & PersistStyle.PropertyCollectionsDirtyOnly) == 0);
+			bool resetCollections = ((style & PersistableStyle.PropertyCollectionsDirtyOnly) == 0);
 			bool isPropertySerialized;
 		
 			if (Properties.ShouldSerialize(reader, PropertyIndex.UseFillerAsBar))

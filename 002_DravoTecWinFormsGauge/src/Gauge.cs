@@ -1036,7 +1036,7 @@ namespace DravoTec.WinForms.Gauge
 			this.Properties.Load(reader);
 			// True only when the Secondary style bit is clear; in that case a property missing
 			// from the stream is reset to its default rather than kept.
-			bool property = (reader.Style & PersistStyle.Secondary) == PersistStyle.Default;
+			bool property = (reader.Style & PersistableStyle.Secondary) == PersistableStyle.Default;
 			bool propertyWasLoaded = false;
 
 			if (this.Properties.ShouldSerialize(reader, PropertyIndex.Scales))

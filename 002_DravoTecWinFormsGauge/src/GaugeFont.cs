@@ -599,7 +599,7 @@ namespace DravoTec.WinForms.Gauge
 			Properties.Save(writer);
 
 			// save properties these are not self-savable.
-			PersistStyle chartPersistStyle = writer.Style;
+			PersistableStyle chartPersistStyle = writer.Style;
 
 			if (Properties.ShouldSerialize(writer, PropertyIndex.Name))
 			{	
@@ -642,10 +642,10 @@ namespace DravoTec.WinForms.Gauge
 			Properties.Load(reader);
 
 			// load properties these are not self-savable.
-			PersistStyle chartPersistStyle = reader.Style;
+			PersistableStyle chartPersistStyle = reader.Style;
 
 			// persist saving optimization: save key properties only if they are different from defaults...
-			bool notStored = (reader.Style & PersistStyle.CompleteHierarchy) == 0;
+			bool notStored = (reader.Style & PersistableStyle.CompleteHierarchy) == 0;
 
 			// Unless the reader holds the complete hierarchy, the writer skipped values left at
 			// their default. Any value not read is therefore reset to its default, rather than

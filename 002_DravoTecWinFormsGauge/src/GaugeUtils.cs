@@ -8,7 +8,6 @@ using DravoTec.WinForms.Gauge.Primitives;
 using SysaVo.WinForms.Internal;
 using System.IO;
 using System.Text;
-using DravoTec.WinForms.Gauge.Printing;
 
 namespace DravoTec.WinForms.Gauge
 {

@@ -254,6 +254,16 @@ namespace DravoTec.WinForms.Gauge
 
 		#region Component model
 
+		/// <summary>
+		/// Gets or sets the designer site of the wrapper; it is null outside design time.
+		/// </summary>
+		[Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
+		public System.ComponentModel.ISite Site
+		{
+			get { return m_site; }
+			set { m_site = value; }
+		}
+
 		internal override Aligner CreateAligner(DravoTec.WinForms.Gauge.Tree.UpdateEventArgs e)
 		{
 			IRenderingSystem innerRenderingSystem = GetInnerGauge().RenderingSystem;
@@ -371,7 +381,7 @@ namespace DravoTec.WinForms.Gauge
 			// Style compares equal to PartialDefStyle when the data comes from the partial library
 			// section; there an unwritten property returns to its default instead of keeping the
 			// current value.
-			bool wasSerializedInLibrariesSection = (reader.Style & PersistStyle.Full) == PersistStyle.PartialDefStyle;
+			bool wasSerializedInLibrariesSection = (reader.Style & PersistableStyle.Full) == PersistableStyle.PartialDefStyle;
 
 			// LinkToMainValue
 			bool isSerialized = false;
@@ -589,7 +599,7 @@ namespace DravoTec.WinForms.Gauge
 
 			Properties.Load(reader);
 
-			bool wasSerializedInLibrariesSection = (reader.Style & PersistStyle.Full) == PersistStyle.PartialDefStyle;
+			bool wasSerializedInLibrariesSection = (reader.Style & PersistableStyle.Full) == PersistableStyle.PartialDefStyle;
 			
 			bool isSerialized = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Size))
@@ -847,7 +857,7 @@ namespace DravoTec.WinForms.Gauge
 
 			Properties.Load(reader);
 
-			bool wasSerializedInLibrariesSection = (reader.Style & PersistStyle.Full) == PersistStyle.PartialDefStyle;
+			bool wasSerializedInLibrariesSection = (reader.Style & PersistableStyle.Full) == PersistableStyle.PartialDefStyle;
 			bool isSerialized = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Size))
 			{

@@ -4,17 +4,6 @@ using System.Drawing.Drawing2D;
 
 namespace DravoTec.WinForms.Gauge
 {
-    /// <summary>
-    /// Inputs for computing the angles actually applied to a radial scale. StartAngle and
-    /// SweepAngle are read together with the scale they belong to.
-    /// </summary>
-    internal interface IAppliedAnglesInput
-    {
-        float StartAngle { get; }
-        float SweepAngle { get; }
-        RadialScale RelatedScale { get; }
-    }
-
     internal interface IBindablePropertyProvider
     {
         BindablePropertyDescriptor[] GetBindableProperties();
@@ -41,27 +30,6 @@ namespace DravoTec.WinForms.Gauge
         Tree.GraphicalNode CreateCharacter(char c);
         Tree.GraphicalNode CreateCharacterSeparator(char c);
         float HeightByWidthRatio { get; }
-    }
-
-    /// <summary>
-    /// Draws debugging overlays. The overload taking a DrawingTraceTransformType draws the same
-    /// shapes as the plain overload, under a chosen transform.
-    /// </summary>
-    internal interface IDrawingTrace
-    {
-        void DrawCoordinateSystem(PointF center);
-        void DrawCross(PointF center, float crossSize, Color color);
-        void Draw(Color color, float thickness, RectangleF rect);
-        void Draw(Color color, float thickness, Tree.SubHitTest[] zones);
-        void Draw(Color color, float thickness, GraphicsPath[] paths);
-        void Draw(Color color, float thickness, RectangleF rect, DrawingTraceTransformType transformType);
-        void Fill(Color color, GraphicsPath path);
-        void Fill(Color color, GraphicsPath[] paths);
-        void Fill(Color color, RectangleF rect);
-        void Fill(Color color, RectangleF rect, DrawingTraceTransformType transformType);
-        void Draw(Tree.IInvalidatedPairedRegionCollection invalidatedRegions);
-        void Draw(AppliedAnglesCalculator.GeometricalPie pie, Color color);
-        void Add(Tree.GraphicalNode node, Tree.GraphicalLeaf leaf, RadialPoint point);
     }
 
     /// <summary>

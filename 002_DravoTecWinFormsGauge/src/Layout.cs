@@ -4,7 +4,6 @@ using System.Drawing.Text;
 using System.Linq;
 using DravoTec.WinForms.Gauge.Customization;
 using DravoTec.WinForms.Gauge.Primitives;
-using SDD.Infrastructure.Contract;
 using SysaVo.WinForms.Internal;
 using ELDEVEX = DravoTec.WinForms.Gauge.Designer;
 
@@ -235,7 +234,7 @@ namespace DravoTec.WinForms.Gauge
 			var style = reader.Style;
 			// Unless the style is Difference, any property missing from the stream is reset to its
 			// default. In Difference mode, missing properties keep their current values.
-			var deleteProperties = ((style & PersistStyle.Difference) == PersistStyle.None);
+			var deleteProperties = ((style & PersistableStyle.Difference) == PersistableStyle.None);
 			bool isSet = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Alignment))
 			{

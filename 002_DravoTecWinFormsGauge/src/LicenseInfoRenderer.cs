@@ -3,7 +3,6 @@ using System.Drawing;
 using SysaVo.WinForms;
 using SysaVo.WinForms.Internal;
 using DravoTec.WinForms.Gauge.Tree;
-using DravoTec.WinForms.Gauge.Utils;
 
 namespace DravoTec.WinForms.Gauge
 {

@@ -261,7 +261,7 @@ namespace DravoTec.WinForms.Gauge {
             Properties.Load(reader);
             // A full-style stream that lacks an entry means the value was at its default, so
             // missing entries fall back to defaults.
-            bool readDefaults = (persist.Style & Persist.StyleDiff) == Persist.StyleFull;
+            bool readDefaults = (persist.Style & PersistableStyle.StyleDiff) == PersistableStyle.StyleFull;
             bool found = false;
 
             if (Properties.ShouldSerialize(reader, PropertyIndex.Inverted)) {

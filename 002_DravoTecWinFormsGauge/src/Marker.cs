@@ -5,14 +5,12 @@ using System.Drawing;
 using System.IO;
 using System.Drawing.Drawing2D;
 using System.Drawing.Design;
-using DravoTec.WinForms.Gauge.Css;
 using DravoTec.WinForms.Gauge.Customization;
 using DravoTec.WinForms.Gauge.Designer;
 using DravoTec.WinForms.Gauge.Designer.Services;
 using DravoTec.WinForms.Gauge.Primitives;
 using DravoTec.WinForms.Gauge.HitDetection;
 using DravoTec.WinForms.Gauge.Labeling;
-using DravoTec.WinForms.Gauge.StyleSheet;
 using DravoTec.WinForms.Gauge.Tree;
 using System.Drawing.Imaging;
 using System.Reflection;
@@ -344,7 +342,7 @@ namespace DravoTec.WinForms.Gauge
 				CreateLeaf( this, this );
 			// The shadow is applied before the builder receives the leaf, so the placed marker
 			// carries it.
-			markerLeaf.SetShadow( RelatedGauge.ShadowProvider );
+			markerLeaf.SetShadow( ((Gauge)RelatedGauge).ShadowProvider );
 
 			MarkerBuilder markerBuilder = new MarkerBuilder( 
 				new MarkerBuilderParameters( RootNode, DisplayedText, markerLeaf, ValueDisplayed ) );
@@ -514,10 +512,10 @@ namespace DravoTec.WinForms.Gauge
 			base.Load( reader );
 
 			Properties.Load( reader );
-			PersistStyles style = reader.Style;
+			PersistableStyle style = reader.Style;
 			// A plain load resets every property absent from the stream to its default, while a
 			// style sheet load leaves missing properties as they were.
-			bool resetMissing = ( ( style & PersistStyles.StyleSheet ) == 0 );
+			bool resetMissing = ( ( style & PersistableStyle.StyleSheet ) == 0 );
 			bool defaultValue = false;
 			if( Properties.ShouldSerialize( reader, PropertyIndex.Size ) )
 			{

@@ -336,7 +336,7 @@ namespace DravoTec.WinForms.Gauge
 
 			// A load that is not additive restores defaults for properties absent from the reader,
 			// so the result matches the saved state exactly.
-			bool resetPropertyToInverseInStyle = (style & SysaVo.WinForms.Internal.Style.Additive) == 0;
+			bool resetPropertyToInverseInStyle = (style & SysaVo.WinForms.Internal.PersistableStyle.Additive) == 0;
 			bool functionResult = false;
 
 

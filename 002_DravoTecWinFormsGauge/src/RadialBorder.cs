@@ -8,9 +8,7 @@ namespace DravoTec.WinForms.Gauge {
     using SysaVo.WinForms.Internal;
     using DravoTec.WinForms.Gauge.Primitives;
     using DravoTec.WinForms.Gauge.Tree;
-    using DravoTec.WinForms.Gauge.Animation;
     using DravoTec.WinForms.Gauge.Designer;
-    using DravoTec.WinForms.Gauge.Designer.UI.Generation;
     using DravoTec.WinForms.Gauge.Customization;
     using DravoTec.WinForms.Gauge.VectorialEngine;
     using DravoTec.WinForms.Gauge.HitDetection;
@@ -138,7 +136,7 @@ namespace DravoTec.WinForms.Gauge {
 
         internal override IMaskable CreateBorderTreeItem(IHitTestTarget target, IColorable colorable) {
             MetaDataRadialBorder metaDataBorder = (MetaDataRadialBorder)GetLibraryItem();
-            return RelatedGauge.Cache[metaDataBorder.Image].CreateLeaf(target, colorable);
+            return (ImageLeaf)RelatedGauge.Cache[metaDataBorder.Image].CreateLeaf(target, colorable);
         }
 
         /// <summary>
@@ -230,7 +228,7 @@ namespace DravoTec.WinForms.Gauge {
             Properties.Load(reader);
             // A full-style stream that lacks an entry means the value was at its default, so
             // missing entries fall back to defaults.
-            bool readDefaults = (persist.Style & Persist.StyleDiff) == Persist.StyleFull;
+            bool readDefaults = (persist.Style & PersistableStyle.StyleDiff) == PersistableStyle.StyleFull;
             bool found = false;
 
             if (Properties.ShouldSerialize(reader, PropertyIndex.BorderStyle)) {

@@ -5,7 +5,7 @@ namespace DravoTec.WinForms.Gauge{
 	/// Gives RadialBorderStyle its designer name list and conversions when no designer context is
 	/// present.
 	/// </summary>
-	internal class RadialBorderStyleTypeConverter: Gauge.Designer.StyleTypeConverter {
+	internal class RadialBorderStyleTypeConverter: Designer.StyleTypeConverter {
 		public RadialBorderStyleTypeConverter() :
 			base(typeof(RadialBorderStyle)) {
 		}

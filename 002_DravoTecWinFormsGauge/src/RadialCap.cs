@@ -329,7 +329,7 @@ namespace DravoTec.WinForms.Gauge
             IPersistBase pers = reader;
             // reset is true when ClearOnRead is not set. In that case any property missing from
             // the stream goes back to its default instead of keeping its previous value.
-            bool reset = (pers.Style & DravoTec.WinForms.Gauge.Primitives.PersistStyle.ClearOnRead) == 0;
+            bool reset = (pers.Style & PersistableStyle.ClearOnRead) == 0;
             bool objReaded = false;
             if(Properties.ShouldSerialize(reader, PropertyIndex.RadialCapStyle))
             {

@@ -5,7 +5,7 @@ namespace DravoTec.WinForms.Gauge {
 	/// Gives RadialCapStyle its designer name list and conversions when no designer context is
 	/// present.
 	/// </summary>
-	internal class RadialCapStyleTypeConverter: Gauge.Designer.StyleTypeConverter {
+	internal class RadialCapStyleTypeConverter: Designer.StyleTypeConverter {
 		public RadialCapStyleTypeConverter() :
 			base(typeof(RadialCapStyle)) {
 		}

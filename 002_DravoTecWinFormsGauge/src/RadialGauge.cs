@@ -2,6 +2,7 @@ namespace DravoTec.WinForms.Gauge
 {
     using DravoTec.WinForms.Gauge.Designer;
     using SysaVo.WinForms.Internal;
+    using PropertyManager = SysaVo.WinForms.Internal.PropertyManager;
     using System;
     using System.ComponentModel;
     using System.ComponentModel.Design;

@@ -4,7 +4,6 @@ using System.Drawing.Drawing2D;
 using DravoTec.WinForms.Gauge.Customization;
 using System.Diagnostics;
 using DravoTec.WinForms.Gauge.Tree;
-using DravoTec.WinForms.Gauge.Exceptions;
 
 namespace DravoTec.WinForms.Gauge
 {

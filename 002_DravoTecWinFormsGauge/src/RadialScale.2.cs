@@ -615,7 +615,7 @@ namespace DravoTec.WinForms.Gauge
 			IPersistBase info = (IPersistBase)reader;
 			// When the load style flag is missing, every property that was not read goes back to
 			// its default, so the object ends up matching the stored data exactly.
-			bool wasReadForDifferentialLoad = (info.Style & PersistStyle.Load) == 0;
+			bool wasReadForDifferentialLoad = (info.Style & PersistableStyle.Load) == 0;
 			bool hasBeenLoaded = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Pivot))
 			{

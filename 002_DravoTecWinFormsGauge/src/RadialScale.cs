@@ -1,12 +1,7 @@
 using System.Diagnostics.Contracts;
 using DravoTec.WinForms.Gauge.Customization;
-using DravoTec.WinForms.Gauge.Customization.Expressions;
 using DravoTec.WinForms.Gauge.Primitives;
-using SDD.Infrastructure.Contract;
-using SDD.Infrastructure.Mathematics;
-using SDD.Infrastructure.Render;
 using SysaVo.WinForms.Internal;
-using Wma.Exceptions;
 
 
 namespace DravoTec.WinForms.Gauge

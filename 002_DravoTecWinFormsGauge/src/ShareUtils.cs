@@ -6,7 +6,7 @@ using System.ComponentModel.Design;
 using System.IO;
 using System.Collections.Specialized;
 using System.Drawing.Drawing2D;
-using DravoTec.WinForms.Gauge.Core.Utilities;
+using System.Reflection;
 using DravoTec.WinForms.Gauge.Customization;
 using DravoTec.WinForms.Gauge.VectorialEngine;
 using System.Drawing;
@@ -31,7 +31,7 @@ namespace DravoTec.WinForms.Gauge {
 		/// Maps a span of pixelCount device pixels back through the inverse of the matrix and
 		/// returns its length in world units. With a uniform scale of 2, a count of 10 gives 5.
 		/// </summary>
-		public static float ComputePixelSize(int pixelCount, Matrix matrix) {
+		public static float ComputePixelSize(float pixelCount, Matrix matrix) {
 			System.Drawing.PointF[] pts = new System.Drawing.PointF[2];
 			pts[0] = new System.Drawing.PointF(0, 0);
 			pts[1] = new System.Drawing.PointF(pixelCount, 0);
@@ -250,6 +250,17 @@ namespace DravoTec.WinForms.Gauge {
 		/// <param name="value2">The value 2.</param>
 		public static void Swap(ref double value1, ref double value2) {
 			double temp = value1;
+			value1 = value2;
+			value2 = temp;
+		}
+
+		/// <summary>
+		/// Swaps the two values of any type.
+		/// </summary>
+		/// <param name="value1">The value 1.</param>
+		/// <param name="value2">The value 2.</param>
+		public static void Swap<T>(ref T value1, ref T value2) {
+			T temp = value1;
 			value1 = value2;
 			value2 = temp;
 		}

@@ -740,7 +740,7 @@ namespace DravoTec.WinForms.Gauge
 
             Properties.Save(writer);
 
-            PersistStyle persistStyle = writer.Style;
+            PersistableStyle persistStyle = writer.Style;
 
             if (Properties.ShouldSerialize(writer, PropertyIndex.Size))
                 writer.Write(PropertyNames[PropertyIndex.Size], m_size);
@@ -769,7 +769,7 @@ namespace DravoTec.WinForms.Gauge
 
             Properties.Load(reader);
 
-            PersistStyle persistStyle = reader.Style;
+            PersistableStyle persistStyle = reader.Style;
             // Bit 1 of the persist style decides whether missing values fall back to defaults.
             // When the bit is clear, every property not found in the stream is reset. When it is
             // set, a missing value leaves the current field untouched.

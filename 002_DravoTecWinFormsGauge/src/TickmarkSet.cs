@@ -493,7 +493,7 @@ namespace DravoTec.WinForms.Gauge
 			// Names and order here must match Load and PropertyNames: Major, Medium, Minor, then
 			// Format.
 			Properties.Save(writer);
-			PersistStyle style = writer.Style;
+			PersistableStyle style = writer.Style;
 			writer.WriteObject("Major", m_tickmarks[0], typeof(Tickmark));
 			writer.WriteObject("Medium", m_tickmarks[1], typeof(Tickmark));
 			writer.WriteObject("Minor", m_tickmarks[2], typeof(Tickmark));
@@ -509,7 +509,7 @@ namespace DravoTec.WinForms.Gauge
 				return;
 
 			Properties.Load(reader);
-			PersistStyle style;
+			PersistableStyle style;
 			style = reader.Style;
 			style = reader.Style;
 			bool read = false;

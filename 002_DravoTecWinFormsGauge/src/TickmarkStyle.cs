@@ -2,7 +2,6 @@ namespace DravoTec.WinForms.Gauge
 {
 	using System;
 	using DravoTec.WinForms.Gauge.Primitives;
-	using DravoTec.WinForms.Gauge.Proxy;
 	using System.ComponentModel;
 	using System.Collections;
 

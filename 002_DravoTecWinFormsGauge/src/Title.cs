@@ -462,7 +462,7 @@ namespace DravoTec.WinForms.Gauge
       // same state.
       Properties.Save ( writer );
 
-      PersistenceStyle style = writer.Style;
+      PersistableStyle style = writer.Style;
    
       if (Properties.ShouldSerialize ( writer, PropertyIndex.Text ))
         writer.Write ( "Text", m_text );
@@ -481,7 +481,7 @@ namespace DravoTec.WinForms.Gauge
 
       Properties.Load ( reader );
 
-      PersistenceStyle style = reader.Style;
+      PersistableStyle style = reader.Style;
 
       // When bit 0 of the style is clear, any property not found in the stream is reset to its
       // default instead of keeping its current value.
@@ -511,7 +511,7 @@ namespace DravoTec.WinForms.Gauge
           m_font = Properties.Set ( font, PropertyIndex.Font );
       }
       if (isDefaultSerialize && !loaded)
-        m_font = Properties.Reset ( PropertyIndex.Font, null );
+        m_font = Properties.Reset<GaugeFont> ( PropertyIndex.Font, null );
 
       loaded = false;
       if (Properties.ShouldSerialize ( reader, PropertyIndex.Color ))

@@ -214,7 +214,7 @@ namespace DravoTec.WinForms.Gauge
 		{
 			Properties.Save(writer);
 
-			PersistStyle style = writer.Style;
+			PersistableStyle style = writer.Style;
 
 			if (Properties.ShouldSerialize(writer, PropertyIndex.CurrentValue)) {
 				writer.Write(PropertyNames[PropertyIndex.CurrentValue], m_currentValue);
@@ -235,11 +235,11 @@ namespace DravoTec.WinForms.Gauge
 		{
 			Properties.Load(reader);
 
-			PersistStyle style = reader.Style;
+			PersistableStyle style = reader.Style;
 
 			// Without the Dirty flag the stream is treated as complete, so a property missing from
 			// it is reset to its default of 0 rather than keeping the value it had before loading.
-			bool isStyleClean = ((style & PersistStyle.Dirty) == 0);
+			bool isStyleClean = ((style & PersistableStyle.Dirty) == 0);
 
 			bool isSet = false;
 

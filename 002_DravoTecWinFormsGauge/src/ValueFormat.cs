@@ -399,7 +399,7 @@ namespace DravoTec.WinForms.Gauge
 
 			// With full-style loading, each property that is absent from the stream is reset to
 			// its default. Otherwise the current value is kept.
-			bool irStyleIsAll = (reader.Style & PersistStyles.Sizeable) == 0;
+			bool irStyleIsAll = (reader.Style & PersistableStyle.Sizeable) == 0;
 
 			bool wasRead = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.FormatCustom))

@@ -1079,8 +1079,8 @@ namespace DravoTec.WinForms.Gauge.Customization
                     new MetaDataSegmentCharacter(
                             style.Name, 
                             style.Name.StartsWith("SevenSegments") ? 
-                                            DigitalMappingType.SevenSegment :
-                                            DigitalMappingType.FourteenSegment
+                                            DigitalMappingType.SevenSegments :
+                                            DigitalMappingType.FourteenSegments
                             );
                 dcharacter = digitalCharacter;
 

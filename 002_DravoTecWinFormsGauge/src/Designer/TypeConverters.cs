@@ -6,7 +6,7 @@ using System.ComponentModel.Design.Serialization;
 using System.Globalization;
 using System.Reflection;
 using DravoTec.WinForms.Gauge.Designer.Services;
-using DravoTec.WinForms.Gauge.Designer.Services.GaugeServiceProvider;
+using static DravoTec.WinForms.Gauge.Designer.Services.GaugeServiceProvider;
 using System.Drawing;
 using DravoTec.WinForms.Gauge.Designer.Proxies;
 using DravoTec.WinForms.Gauge.Primitives;
@@ -410,7 +410,7 @@ namespace DravoTec.WinForms.Gauge.Designer
                                     break;
                                 }
 
-                            case AutoTypeConverterOption.IsAutoCalculatedValue:
+                            case AutoTypeConverterOption.HasNoAutoCalculatedValue:
                             default:
                                 {
                                     str.Length = 0;

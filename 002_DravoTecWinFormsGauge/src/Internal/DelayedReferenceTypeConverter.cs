@@ -182,11 +182,11 @@ namespace DravoTec.WinForms.Gauge.Internal
         {
             Properties.Load(reader);
 
-            SysaVo.WinForms.Internal.PersistenceStyle style = reader.Style;
+            SysaVo.WinForms.Internal.PersistableStyle style = reader.Style;
 
             // Missing values are reset to defaults only when loading is neither Table nor Style
             // persistence; those styles leave unlisted values untouched.
-            bool resetMissing = ( style & ( SysaVo.WinForms.Internal.PersistenceStyle.Table | SysaVo.WinForms.Internal.PersistenceStyle.Style ) ) == 0;
+            bool resetMissing = ( style & ( SysaVo.WinForms.Internal.PersistableStyle.Table | SysaVo.WinForms.Internal.PersistableStyle.Style ) ) == 0;
             bool loaded = false;
 
             if( Properties.ShouldSerialize( reader, PropertyIndex.GaugeIndex ) )
@@ -458,9 +458,9 @@ namespace DravoTec.WinForms.Gauge.Internal
 			
             Properties.Load(reader);
 
-            SysaVo.WinForms.Internal.PersistenceStyle style = reader.Style;
+            SysaVo.WinForms.Internal.PersistableStyle style = reader.Style;
 
-            bool resetMissing = ( style & ( SysaVo.WinForms.Internal.PersistenceStyle.Table | SysaVo.WinForms.Internal.PersistenceStyle.Style ) ) == 0;
+            bool resetMissing = ( style & ( SysaVo.WinForms.Internal.PersistableStyle.Table | SysaVo.WinForms.Internal.PersistableStyle.Style ) ) == 0;
             bool loaded = false;
 
             if( Properties.ShouldSerialize( reader, PropertyIndex.ReferenceType ) )

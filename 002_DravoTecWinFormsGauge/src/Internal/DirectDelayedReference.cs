@@ -246,7 +246,7 @@ namespace DravoTec.WinForms.Gauge.Internal
 
 			Properties.Save(writer);
 			IPersistBase p = writer;
-			PersistStyle style = p.Style;
+			PersistableStyle style = p.Style;
 			if (Properties.ShouldSerialize(writer, PropertyIndex.ScaleIndex))
 				writer.Write("ScaleIndex", m_scaleIndex);
 			if (Properties.ShouldSerialize(writer, PropertyIndex.Index))
@@ -263,9 +263,9 @@ namespace DravoTec.WinForms.Gauge.Internal
 
 			Properties.Load(reader);
 			IPersistBase p = reader;
-			PersistStyle style = p.Style;
+			PersistableStyle style = p.Style;
 			// Without the Reset flag, any index that is not read from the reader falls back to -1.
-			bool resetToDefault = (style & PersistStyle.Reset) == 0;
+			bool resetToDefault = (style & PersistableStyle.Reset) == 0;
  
             bool loaded = false;
             if (Properties.ShouldSerialize(reader, PropertyIndex.ScaleIndex))

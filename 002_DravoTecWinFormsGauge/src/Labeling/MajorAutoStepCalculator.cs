@@ -217,10 +217,10 @@ namespace DravoTec.WinForms.Gauge.Labeling {
         #region Result Methods
 
         /// <summary>
-        /// Every mode other than BestFittingAutoStep returns the bigger step.
+        /// Every mode other than BestStep returns the bigger step.
         /// </summary>
         private PossibleRoundedStep GetRoundedStep(MajorAutoStepComputationMode mode) {
-          if (mode == MajorAutoStepComputationMode.BestFittingAutoStep) {
+          if (mode == MajorAutoStepComputationMode.BestStep) {
             return this.m_bestStep;
           }
 

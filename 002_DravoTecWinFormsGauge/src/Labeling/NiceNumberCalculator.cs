@@ -30,7 +30,7 @@ namespace DravoTec.WinForms.Gauge.Labeling
       double minAbsoluteValue = Math.Abs(minValue);
       double absoluteValue = Math.Abs(value);
 
-      if (option == NiceNumberCalculatorOption.GreaterAndEqualThan && absoluteValue == minAbsoluteValue)
+      if (option == NiceNumberCalculatorOption.AbsoluteGreaterOrEqualThanMinValue && absoluteValue == minAbsoluteValue)
         return 0;
 
       if (absoluteValue > minAbsoluteValue)
@@ -51,7 +51,7 @@ namespace DravoTec.WinForms.Gauge.Labeling
       {
         // With a zero input, GreaterAndEqualThan keeps 0, and any other option returns 100 as the
         // default.
-        if (option == NiceNumberCalculatorOption.GreaterAndEqualThan)
+        if (option == NiceNumberCalculatorOption.AbsoluteGreaterOrEqualThanMinValue)
           return 0.0d;
         return 100.0d;
       }

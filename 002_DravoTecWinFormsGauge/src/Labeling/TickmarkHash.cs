@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using DravoTec.WinForms.Gauge.Primitives;
 
 namespace DravoTec.WinForms.Gauge.Labeling {
     /// <summary>

@@ -1,6 +1,5 @@
 using System;
 using DravoTec.WinForms.Gauge.Designer;
-using DravoTec.WinForms.Gauge.Serialization;
 using SysaVo.WinForms.Internal;
 
 namespace DravoTec.WinForms.Gauge.Primitives
@@ -82,7 +81,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 
 			Properties.Save(writer);
 			IPersistBase rootWriter = writer;
-			PersistStyle rootWriterStyle=rootWriter.Style;
+			PersistableStyle rootWriterStyle=rootWriter.Style;
 
 			// Layout is always written, as a nested object, whatever its set state.
 			writer.WriteObject("Layout", m_layout, typeof(LayoutAttributes));
@@ -102,7 +101,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			// The manager state must be loaded before ShouldSerialize is queried.
 			Properties.Load(reader);
 
-			bool isMasterReader = ((rootReader.Style & PersistStyle.Designer) == PersistStyle.None);
+			bool isMasterReader = ((rootReader.Style & PersistableStyle.Designer) == PersistableStyle.None);
 
 			success = false;
 			if(Properties.ShouldSerialize(reader, PropertyIndex.Layout)) {

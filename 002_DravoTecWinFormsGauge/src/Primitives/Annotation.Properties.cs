@@ -4,9 +4,7 @@ using System.Drawing.Design;
 using System.Reflection;
 using DravoTec.WinForms.Gauge.Customization;
 using DravoTec.WinForms.Gauge.Designer;
-using DravoTec.WinForms.Gauge.Serialization;
 using DravoTec.WinForms.Gauge.Tree;
-using SysaVo.WinForms.Bindings;
 using SysaVo.WinForms.Internal;
 
 namespace DravoTec.WinForms.Gauge.Primitives
@@ -96,7 +94,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 						linearBorder = ((LinearGauge) relatedBaseGauge).Border;
 						// Gauges that are neither radial nor digital panels are cast to
 						// LinearGauge, which throws for any other type.
-						target = relatedBaseGauge.GaugeType==GaugeType.HorizontalGauge ? StyleTargetTypes.LinearHorizontalGauge : StyleTargetTypes.LinearVerticalGauge;
+						target = relatedBaseGauge.GaugeType==GaugeType.HorizontalGauge ? StyleTargetTypes.HorizontalGauge : StyleTargetTypes.VerticalGauge;
 					}
 
 					return ResourceLibrary.Current.GetLinearBorder(linearBorder.BorderStyle, target).GetPreferredLocationAnchor(innerElementType, relatedBaseGauge.GaugeType);

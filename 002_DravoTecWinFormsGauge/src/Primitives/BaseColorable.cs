@@ -281,7 +281,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 
       this.Properties.Save(writer);
 
-      PersistStyle persistStyle = writer.Style;
+      PersistableStyle persistStyle = writer.Style;
 
       // Only properties that ShouldSerialize picks are written; the rest keep their defaults when
       // loaded again.
@@ -306,11 +306,11 @@ namespace DravoTec.WinForms.Gauge.Primitives
       if (skipOwnProperties)
         return;
       this.Properties.Load(reader);
-      PersistStyle persistStyle = reader.Style;
+      PersistableStyle persistStyle = reader.Style;
 
       // True when this is not a partial load; in that case any property missing from the stream is
       // reset to its default.
-      bool b = (((int)reader.Style) & ((int)PersistStyle.Partial)) == 0;
+      bool b = (((int)reader.Style) & ((int)PersistableStyle.Partial)) == 0;
 
       bool flag = false;
       if (Properties.ShouldSerialize(reader, PropertyIndex.ToolTip))

@@ -8,8 +8,6 @@ namespace DravoTec.WinForms.Gauge.Primitives {
     using DravoTec.WinForms.Gauge.Customization;
     using DravoTec.WinForms.Gauge.Designer;
     using DravoTec.WinForms.Gauge.Designer.Services;
-    using DravoTec.WinForms.Gauge.Designer.UI.Generation;
-    using DravoTec.WinForms.Gauge.Exceptions;
 
     /// <summary>Defines the shape of a basic component of indicators and scales.</summary>
     /// <preliminary/>
@@ -150,7 +148,7 @@ namespace DravoTec.WinForms.Gauge.Primitives {
             Properties.Load(reader);
             // A full-style stream that lacks an entry means the value was at its default, so
             // missing entries fall back to defaults.
-            bool readDefaults = (persist.Style & Persist.StyleDiff) == Persist.StyleFull;
+            bool readDefaults = (persist.Style & PersistableStyle.StyleDiff) == PersistableStyle.StyleFull;
             bool found = false;
 
             if (Properties.ShouldSerialize(reader, PropertyIndex.Index)) {

@@ -1,7 +1,6 @@
 namespace DravoTec.WinForms.Gauge.Primitives
 {
 	using System;
-	using Utils;
 
 	/// <summary>
 	/// Implements a collection of BaseGaugeElement.

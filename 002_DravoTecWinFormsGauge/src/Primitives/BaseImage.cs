@@ -5,16 +5,13 @@ namespace DravoTec.WinForms.Gauge.Primitives {
     using DravoTec.WinForms.Gauge.Customization;
     using DravoTec.WinForms.Gauge.Designer;
     using DravoTec.WinForms.Gauge.Designer.Services;
-    using DravoTec.WinForms.Gauge.Filters;
     using DravoTec.WinForms.Gauge.HitDetection;
     using DravoTec.WinForms.Gauge.Tree;
     using DravoTec.WinForms.Gauge.VectorialEngine;
 
     using SysaVo.WinForms;
-    using SysaVo.WinForms.Data;
     using SysaVo.WinForms.Internal;
-    using SysaVo.WinForms.Licensing;
-    using SysaVo.WinForms.Resources;
+    using PropertyManager = SysaVo.WinForms.Internal.PropertyManager;
 
     using System;
     using System.ComponentModel;

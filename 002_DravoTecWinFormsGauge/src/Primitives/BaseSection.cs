@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using SysaVo.WinForms.Internal;
 using DravoTec.WinForms.Gauge.Designer;
 using DravoTec.WinForms.Gauge.Tree;
-using DravoTec.WinForms.Gauge.Properties;
 using System.Drawing;
 using DravoTec.WinForms.Gauge.Labeling;
 using DravoTec.WinForms.Gauge.Customization;
@@ -305,7 +304,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
             }
 			if (this.Support.Visible)
 			{
-				RangeLeaf rangeLeaf = new RangeLeaf(this.Support, ((BaseSectionBar)this.Support).Adapter, this.RelatedScale);
+				RangeLeaf rangeLeaf = new RangeLeaf((BaseSectionBar)this.Support, ((BaseSectionBar)this.Support).Adapter, this.RelatedScale);
 				this.m_barNode.Items.Add(rangeLeaf);
 			}
 		}
@@ -350,7 +349,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 		{
 			base.Save(writer);
 			this.Properties.Save(writer);
-			PersistStyle persistStyle = writer.Style;
+			PersistableStyle persistStyle = writer.Style;
 			writer.WriteObject("Tickmarks", this.m_tickmarks, typeof(TickmarkSet));
 			if (Properties.ShouldSerialize(writer, 1))
 			{
@@ -367,10 +366,10 @@ namespace DravoTec.WinForms.Gauge.Primitives
 		{
 			base.Load(reader);
 			this.Properties.Load(reader);
-			PersistStyle persistStyle = reader.Style;
+			PersistableStyle persistStyle = reader.Style;
 			// Under a non-legacy style, a value absent from the stream is reset to its default
 			// instead of keeping the current one.
-			bool resetMembersDefaultsIfObseleteOrNotArchived = (reader.Style & PersistStyle.LegacyDesigner) == PersistStyle.Default;
+			bool resetMembersDefaultsIfObseleteOrNotArchived = (reader.Style & PersistableStyle.LegacyDesigner) == PersistableStyle.Default;
 			bool flag = false;
 			if (Properties.ShouldSerialize(reader, 0))
 			{

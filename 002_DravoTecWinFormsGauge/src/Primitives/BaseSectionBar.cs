@@ -1,16 +1,11 @@
 using DravoTec.WinForms.Gauge.Designer.Services;
 using SysaVo.WinForms.Internal;
 using DravoTec.WinForms.Gauge.HitDetection;
-using SysaVo.Graphics;
 using DravoTec.WinForms.Gauge.Tree;
 using DravoTec.WinForms.Gauge.Designer;
 using DravoTec.WinForms.Gauge.Primitives;
-using DravoTec.WinForms.Gauge.Rendering;
-using DravoTec.WinForms.Gauge.Configuration;
-using DravoTec.WinForms.Gauge.DataSources;
 using DravoTec.WinForms.Gauge.Labeling;
 using System.Drawing;
-using DravoTec.Math3D;
 using System.Drawing.Design;
 
 namespace DravoTec.WinForms.Gauge.Primitives

@@ -1,6 +1,5 @@
 using System;
 using DravoTec.WinForms.Gauge.Designer;
-using DravoTec.WinForms.Gauge.Helpers;
 using DravoTec.WinForms.Gauge.Tree;
 using SysaVo.WinForms.Internal;
 
@@ -26,7 +25,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			// reads it first.
 			Properties.Save(writer);
 			IPersistBase rootWriter = writer;
-			PersistStyle rootWriterStyle=rootWriter.Style;
+			PersistableStyle rootWriterStyle=rootWriter.Style;
 
 			// Only values the manager marks for serialization are written, so unset defaults stay
 			// out of the stream.
@@ -51,11 +50,11 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			Properties.Load(reader);
 
 			IPersistBase rootReader = reader;
-			PersistStyle rootReaderStyle=rootReader.Style;
+			PersistableStyle rootReaderStyle=rootReader.Style;
 
 			// Only a non-designer reader resets values missing from the stream; designer loads
 			// keep current values.
-			bool isMasterReader = (rootReaderStyle & PersistStyle.Designer) == PersistStyle.None;
+			bool isMasterReader = (rootReaderStyle & PersistableStyle.Designer) == PersistableStyle.None;
 
 			success = false;
 			if(Properties.ShouldSerialize(reader, PropertyIndex.Visible)) {

@@ -7,7 +7,7 @@ using SysaVo.WinForms.Internal;
 
 namespace DravoTec.WinForms.Gauge.Primitives
 {
-	partial class BaseViewable
+	partial class BaseViewable : IElement
 	{
 		/// <summary>
 		/// A non-null link lets Visible follow another element until Visible is set here.

@@ -140,7 +140,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 		protected virtual void Save(IPersistWriter writer)
 		{
 			this.Properties.Save(writer);
-			PersistStyle persistStyle = writer.Style;
+			PersistableStyle persistStyle = writer.Style;
 			if (Properties.ShouldSerialize(writer, 0))
 			{
 				writer.Write("Visible", this.m_visible);
@@ -159,10 +159,10 @@ namespace DravoTec.WinForms.Gauge.Primitives
 		protected virtual void Load(IPersistReader reader)
 		{
 			this.Properties.Load(reader);
-			PersistStyle persistStyle = reader.Style;
+			PersistableStyle persistStyle = reader.Style;
 			// Under a non-legacy style, values missing from the stream reset: Visible to false,
 			// Color to Color.Empty, not to the constructor's colour.
-			bool flag = (reader.Style & PersistStyle.LegacyDesigner) == PersistStyle.Default;
+			bool flag = (reader.Style & PersistableStyle.LegacyDesigner) == PersistableStyle.Default;
 			bool flag2 = false;
 			if (Properties.ShouldSerialize(reader, 0))
 			{

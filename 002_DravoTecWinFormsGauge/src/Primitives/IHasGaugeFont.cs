@@ -1,5 +1,4 @@
 using SysaVo.WinForms;
-using DravoTec.WinForms.Gauge.Translation;
 using DravoTec.WinForms.Gauge.Designer;
 
 namespace DravoTec.WinForms.Gauge.Primitives {

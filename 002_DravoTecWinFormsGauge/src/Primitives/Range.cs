@@ -341,7 +341,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
             IPersistBase pers = reader;
             // reset is true when ClearOnRead is not set. Then a bound missing from the stream is
             // reset rather than keeping its previous value.
-            bool reset = (pers.Style & PersistStyle.ClearOnRead) == 0;
+            bool reset = (pers.Style & PersistableStyle.ClearOnRead) == 0;
             bool objReaded = false;
             if(Properties.ShouldSerialize(reader, PropertyIndex.Min))
             {

@@ -1,7 +1,6 @@
 using System;
 using System.Drawing;
 using DravoTec.WinForms.Gauge.HitDetection;
-using SysaVo.WinForms.Gdi;
 using SysaVo.WinForms.Internal;
 using DravoTec.WinForms.Gauge.Customization;
 using DravoTec.WinForms.Gauge.Primitives;
@@ -108,7 +107,7 @@ namespace DravoTec.WinForms.Gauge.Tree
 			{
 				foreach (VectorialShape sh in Image.Shapes)
 				{
-					if (sh.Masks != MaskFlags.None)
+					if (sh.Masks != MaskTypes.None)
 					{
 						return true;
 					}

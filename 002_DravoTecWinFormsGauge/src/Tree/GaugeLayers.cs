@@ -224,7 +224,7 @@ namespace DravoTec.WinForms.Gauge.Tree {
             Scale scale = (Scale)value;
             Add(scale.GraphicalScaleLayer, (ILayerableElement) scale);
             GraphicalLayerRootNode tickmarkTitleNode = new GraphicalLayerRootNode(GaugeLayerType.Tickmarks);
-            tickmarkTitleNode.Add((ILayerableGraphicalNode)(scale.Tickmarks.Root), scale.Tickmarks);
+            tickmarkTitleNode.Add((ILayerableGraphicalNode)(((ITreeElement)scale.Tickmarks).Root), scale.Tickmarks);
             Add(tickmarkTitleNode, (ILayerableElement)scale.Tickmarks);
 
             foreach (Indicator indicator in scale.Indicators) {
@@ -268,7 +268,7 @@ namespace DravoTec.WinForms.Gauge.Tree {
 
             // Teardown mirrors AddScaleItem: the tickmarks go first, then the indicators and the
             // cap, and the scale layer goes last.
-            Remove(FindParentLayer((ILayerableGraphicalNode)(scale.Tickmarks.Root)));
+            Remove(FindParentLayer((ILayerableGraphicalNode)(((ITreeElement)scale.Tickmarks).Root)));
 
             foreach (Indicator indicator in scale.Indicators) {
                 RemoveCollectionItem(indicator, typeof(IndicatorCollection));

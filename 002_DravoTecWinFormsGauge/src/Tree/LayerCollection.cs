@@ -9,7 +9,7 @@ namespace DravoTec.WinForms.Gauge.Tree {
 
 		internal BaseGauge RelatedGauge { get; set; }
 
-        protected override void InsertItem(int index, DravoTec.WinForms.Gauge.Primitives.ILayerableElement item) {            
+        protected override void InsertItem(int index, DravoTec.WinForms.Gauge.Tree.ILayerableElement item) {            
             ILayerableIndexedElement indexedItem = item as ILayerableIndexedElement;
 
             // An element whose LayerIndex is -1 is assigned the slot it is inserted into.
@@ -34,7 +34,7 @@ namespace DravoTec.WinForms.Gauge.Tree {
             }
         }
 
-        protected override void SetItem(int index, DravoTec.WinForms.Gauge.Primitives.ILayerableElement item) {
+        protected override void SetItem(int index, DravoTec.WinForms.Gauge.Tree.ILayerableElement item) {
             // The element being replaced is marked -1 so it no longer claims a slot.
             if (base[index] is ILayerableIndexedElement) {
                 (base[index] as ILayerableIndexedElement).LayerIndex = -1;

@@ -309,13 +309,13 @@ namespace DravoTec.WinForms.Gauge.Tree
                 float startAngle;
                 // The sweep is positive for counterclockwise scales. For clockwise scales it is
                 // the same angle minus 360, for example 90 becomes -270.
-                if (((RadialScale)scale).GetOrientation(scale.MinValue, scale.MaxValue) == Orientation.Counterclockwise)
+                if (((RadialScale)scale).GetOrientation(scale.MinValue, scale.MaxValue) == RadialOrientation.CounterClockwise)
                 {
-                    startAngle = Tree.ShareUtils.ReduceAngle(angle2 - angle1);
+                    startAngle = ShareUtils.ReduceAngle(angle2 - angle1);
                 }
                 else
                 {
-                    startAngle = -360f + Tree.ShareUtils.ReduceAngle(angle2 - angle1);
+                    startAngle = -360f + ShareUtils.ReduceAngle(angle2 - angle1);
                 }
 
                 if (thickness == radius)

@@ -1,4 +1,3 @@
-using SysaVo.WinForms.Drawing;
 using SysaVo.WinForms.Internal;
 using System.Drawing;
 using System.Drawing.Drawing2D;

@@ -1,5 +1,4 @@
 using SysaVo.WinForms;
-using SysaVo.WinForms.Drawing;
 using SysaVo.WinForms.Internal;
 using System.Drawing;
 using System.Drawing.Drawing2D;

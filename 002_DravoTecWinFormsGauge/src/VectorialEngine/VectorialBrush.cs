@@ -364,7 +364,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 		protected virtual void Save(IPersistWriter writer)
 		{
 			Properties.Save(writer);
-			PersistStyle ps = writer.Style;
+			PersistableStyle ps = writer.Style;
 
 			if (Properties.ShouldSerialize(writer, PropertyIndex.Id))
 			{
@@ -387,9 +387,9 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 		protected virtual void Load(IPersistReader reader)
 		{
 			Properties.Load(reader);
-			PersistStyle ps = reader.Style;
+			PersistableStyle ps = reader.Style;
 
-			bool useDefaultProperties = (ps & PersistStyle.NoDefaults) == 0;
+			bool useDefaultProperties = (ps & PersistableStyle.NoDefaults) == 0;
 			bool read = false;
 
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Id))

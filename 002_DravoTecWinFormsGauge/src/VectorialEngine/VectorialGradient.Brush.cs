@@ -8,6 +8,7 @@ using System.Xml;
 using System.Drawing;
 using System.Security.Cryptography;
 using SysaVo.WinForms.Internal;
+using PropertyManager = SysaVo.WinForms.Internal.PropertyManager;
 using System.Windows.Forms;
 
 namespace DravoTec.WinForms.Gauge.VectorialEngine

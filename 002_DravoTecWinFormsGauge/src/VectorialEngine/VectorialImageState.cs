@@ -632,7 +632,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 
 			Properties.Save(writer);
 
-			global::SysaVo.WinForms.Internal.SerializationStyle style = writer.Style;
+			global::SysaVo.WinForms.Internal.PersistableStyle style = writer.Style;
 
 			//Save Preferred Location
 			writer.WriteObject("PreferredLocation", m_preferredLocation, typeof(DravoTec.WinForms.Gauge.VectorialEngine.Serialization.PreferredLocationState));
@@ -674,10 +674,10 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 			Properties.Load(reader);
 			#endregion
 
-			global::SysaVo.WinForms.Internal.SerializationStyle style = reader.Style;
+			global::SysaVo.WinForms.Internal.PersistableStyle style = reader.Style;
 			// True when the style lacks IncludesProperties; members not found in the stream are
 			// then reset to their defaults.
-			bool hasProperties = (style & SerializationStyle.IncludesProperties) == 0;
+			bool hasProperties = (style & PersistableStyle.IncludesProperties) == 0;
 
 			bool saved = false;
 
@@ -928,7 +928,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 
             Properties.Save(writer);
 
-            global::SysaVo.WinForms.Internal.SerializationStyle style = writer.Style;
+            global::SysaVo.WinForms.Internal.PersistableStyle style = writer.Style;
 
             // All three values are always written, whatever the set state in the property manager.
             writer.WriteEnum("ElementId", (ulong)ElementId, typeof(global::DravoTec.WinForms.Gauge.Primitives.GaugeInnerElement));
@@ -953,10 +953,10 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
             Properties.Load(reader);
             #endregion //PropertiesLoad
 
-            global::SysaVo.WinForms.Internal.SerializationStyle style = reader.Style;
+            global::SysaVo.WinForms.Internal.PersistableStyle style = reader.Style;
             // Same rule as in VectorialImageState: a member missing from the stream falls back to
             // its default.
-            bool hasProperties = (style & SerializationStyle.IncludesProperties) == 0;
+            bool hasProperties = (style & PersistableStyle.IncludesProperties) == 0;
 
 
             bool saved = false;

@@ -179,7 +179,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 		}
 		#endregion public methods
 		#region internal methods
-		PropertyManager.ContainerCollection IPropertyManagerContainer.GetPropertyManagerContainers() { return null; }
+		PropertyManager.ContainerCollection GetPropertyManagerContainers() { return null; }
 		/// <summary>
 		/// This state is saved at this level and the base state at level+1, index 0.
 		/// RestorePropertyManagers must read them back in the same order.
@@ -214,7 +214,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 			base.Save(writer);
 
 			Properties.Save(writer);
-			PersistStyle psFlags = writer.Style;
+			PersistableStyle psFlags = writer.Style;
 			if (Properties.ShouldSerialize(writer, PropertyIndex.Center))
 				writer.Write("Center", m_center);
 			if (Properties.ShouldSerialize(writer, PropertyIndex.Focus))
@@ -227,10 +227,10 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 			base.Load(reader);
 
 			Properties.Load(reader);
-			PersistStyle psFlags = reader.Style;
+			PersistableStyle psFlags = reader.Style;
 			// When the Default style flag is clear, any property the reader does not supply is
 			// reset to its default.
-			bool resetAll = (psFlags & PersistStyle.Default) == 0;
+			bool resetAll = (psFlags & PersistableStyle.Default) == 0;
 			{
 				bool wasSet = false;
 				if (Properties.ShouldSerialize(reader, PropertyIndex.Center))

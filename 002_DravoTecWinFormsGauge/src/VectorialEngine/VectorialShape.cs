@@ -162,7 +162,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 
 					if (BrushName != null)
 					{
-						VectorialBrushFactory brushInfo = image.FindBrush(BrushName);
+						VectorialBrush brushInfo = image.FindBrush(BrushName);
 						brush = brushInfo.CreateBrush(this, 255, mask, g);  // do not need to apply alpha due to fact that
 																			// gradient brushes are not used as mask brushes
 					}
@@ -183,7 +183,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 				{
 					if (BrushName != null)
 					{
-						VectorialBrushFactory brushInfo = image.FindBrush(BrushName);
+						VectorialBrush brushInfo = image.FindBrush(BrushName);
 						brush = brushInfo.CreateBrush(this, g);
 					}
 					else
@@ -537,7 +537,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
             }
 
             this.Properties.Save(writer);
-            PersistStyle style = writer.Style;
+            PersistableStyle style = writer.Style;
 
             if (Properties.ShouldSerialize(writer, PropertyIndex.Offset))
             {
@@ -570,11 +570,11 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
             }
 
             this.Properties.Load(reader);
-            PersistStyle style = reader.Style;
+            PersistableStyle style = reader.Style;
             
             
             // The flag is inverted: defaults are applied when UseDefault is absent from the style.
-            bool useDefault = (style & PersistStyle.UseDefault) == 0;
+            bool useDefault = (style & PersistableStyle.UseDefault) == 0;
 			bool readSuccessful;
 
 			readSuccessful = false;

@@ -9,7 +9,6 @@ using System.Drawing.Drawing2D;
 using System.Reflection;
 using System.Windows.Forms;
 
-using DravoTec.WinForms.Gauge.Fluent;
 using DravoTec.WinForms.Gauge.HitDetection;
 using DravoTec.WinForms.Gauge.Primitives;
 

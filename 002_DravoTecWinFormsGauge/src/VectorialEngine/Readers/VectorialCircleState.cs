@@ -109,7 +109,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
             base.Save(writer);
             this.Properties.Save(writer);
             IPersistBase adapter = (IPersistBase) writer;
-            PersistStyle style = adapter.Style;
+            PersistableStyle style = adapter.Style;
 
 			if (this.Properties.ShouldSerialize(writer, PropertyIndex.Center))
                 SysaVo.WinForms.Internal.SerializationExtenders.Write(writer, "Center", this.m_center);
@@ -125,7 +125,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
             IPersistBase adapter = (IPersistBase) reader;
             // As in the base class, a partial persist style resets any missing centre or size to
             // zero.
-            bool requireDefaultInit = (adapter.Style & PersistStyle.All) != PersistStyle.All;
+            bool requireDefaultInit = (adapter.Style & PersistableStyle.All) != PersistableStyle.All;
 
 			bool flagDefined = false;
             if (this.Properties.ShouldSerialize(reader, PropertyIndex.Center))

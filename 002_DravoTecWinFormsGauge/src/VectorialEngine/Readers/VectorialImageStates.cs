@@ -4,6 +4,7 @@ using System.Drawing.Drawing2D;
 using System.Xml;
 using System.Reflection;
 using SysaVo.WinForms.Internal;
+using PropertyManager = SysaVo.WinForms.Internal.PropertyManager;
 using System.Drawing.Imaging;
 using System.IO;
 using System.Windows.Forms;

@@ -54,7 +54,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 		}
 		#endregion State Overrides
 		#endregion public methods
-		PropertyManager.ContainerCollection IPropertyManagerContainer.GetPropertyManagerContainers() { return null; }
+		PropertyManager.ContainerCollection GetPropertyManagerContainers() { return null; }
 		protected override void ResolveNestedProperties(BinaryWriter savedPropertyManagers, int level, int index,
 			bool reverseOperations, out bool isAnyPropertySet, out bool isAnyPropertyDirty)
 		{
@@ -85,7 +85,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 			base.Save(writer);
 
 			Properties.Save(writer);
-			PersistStyle psFlags = writer.Style;
+			PersistableStyle psFlags = writer.Style;
 			// Points are always written, without the ShouldSerialize check that the other states
 			// use.
 			writer.Write("Points", m_points);
@@ -95,8 +95,8 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 			base.Load(reader);
 
 			Properties.Load(reader);
-			PersistStyle psFlags = reader.Style;
-			bool resetAll = (psFlags & PersistStyle.Default) == 0;
+			PersistableStyle psFlags = reader.Style;
+			bool resetAll = (psFlags & PersistableStyle.Default) == 0;
 			{
 				bool wasSet = false;
 				if (Properties.ShouldSerialize(reader, PropertyIndex.Points))

@@ -98,7 +98,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 		#endregion State Overrides
 
 		#endregion public methods
-		PropertyManager.ContainerCollection IPropertyManagerContainer.GetPropertyManagerContainers() { return null; }
+		PropertyManager.ContainerCollection GetPropertyManagerContainers() { return null; }
 		protected override void ResolveNestedProperties(BinaryWriter savedPropertyManagers, int level, int index,
 			bool reverseOperations, out bool isAnyPropertySet, out bool isAnyPropertyDirty)
 		{
@@ -129,7 +129,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 			base.Save(writer);
 
 			Properties.Save(writer);
-			PersistStyle psFlags = writer.Style;
+			PersistableStyle psFlags = writer.Style;
 			if (Properties.ShouldSerialize(writer, PropertyIndex.Rect))
 				writer.Write("Rect", m_rect);
 			if (Properties.ShouldSerialize(writer, PropertyIndex.RoundSize))
@@ -140,8 +140,8 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 			base.Load(reader);
 
 			Properties.Load(reader);
-			PersistStyle psFlags = reader.Style;
-			bool resetAll = (psFlags & PersistStyle.Default) == 0;
+			PersistableStyle psFlags = reader.Style;
+			bool resetAll = (psFlags & PersistableStyle.Default) == 0;
 			{
 				bool wasSet = false;
 				if (Properties.ShouldSerialize(reader, PropertyIndex.Rect))

@@ -253,7 +253,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
             // what it recorded.
             this.Properties.Save(writer);
             IPersistBase adapter = (IPersistBase) writer;
-            PersistStyle style = adapter.Style;
+            PersistableStyle style = adapter.Style;
 
 			if (this.Properties.ShouldSerialize(writer, PropertyIndex.Flags))
 				writer.WriteEnum("Flags", (ulong) this.m_flags, typeof(VectorialShapeFlags));
@@ -291,7 +291,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 			IPersistBase persist = (IPersistBase) reader;
             // Anything short of a full persist style means a missing value must be reset to its
             // default, so no stale state from before the load survives.
-            bool requireDefaultInit = (persist.Style & PersistStyle.All) != PersistStyle.All;
+            bool requireDefaultInit = (persist.Style & PersistableStyle.All) != PersistableStyle.All;
 
             bool flagDefined = false;
 			if (this.Properties.ShouldSerialize(reader, PropertyIndex.Flags))

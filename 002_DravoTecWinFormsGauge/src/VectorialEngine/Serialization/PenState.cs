@@ -133,7 +133,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Serialization
             // Manager state is saved before the individual values, and Load reads it back in the
             // same order.
             this.Properties.Save(writer);
-            PersistStyle style = writer.Style;
+            PersistableStyle style = writer.Style;
 
             if (Properties.ShouldSerialize(writer, PropertyIndex.Color))
             {
@@ -161,10 +161,10 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Serialization
             }
 
             this.Properties.Load(reader);
-            PersistStyle style = reader.Style;
+            PersistableStyle style = reader.Style;
 
             // The flag is inverted: defaults are applied when UseDefault is absent from the style.
-            bool useDefault = (style & PersistStyle.UseDefault) == 0;
+            bool useDefault = (style & PersistableStyle.UseDefault) == 0;
             bool readSuccessful;
 
             readSuccessful = false;

@@ -142,7 +142,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Serialization
             }
 
             Properties.Save(writer);
-            PersistStyle style = writer.Style;
+            PersistableStyle style = writer.Style;
 
             // Writes whatever the field holds, including null when the list was never touched.
             writer.WriteCollection("MetaData", m_metaData, typeof(List<PreferredLocationMetaDatum>), typeof(PreferredLocationMetaDatum));
@@ -165,11 +165,11 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Serialization
             }
 
             Properties.Load(reader);
-            PersistStyle style = reader.Style;
+            PersistableStyle style = reader.Style;
 
 
             // The flag is inverted: defaults are applied when UseDefault is absent from the style.
-            bool useDefault = (style & PersistStyle.UseDefault) == 0;
+            bool useDefault = (style & PersistableStyle.UseDefault) == 0;
 
             bool readSuccessful;
 

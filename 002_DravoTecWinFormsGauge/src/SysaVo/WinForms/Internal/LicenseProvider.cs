@@ -8,6 +8,7 @@ namespace SysaVo.WinForms.Internal {
 	/// </summary>
 	[Flags]
 	internal enum LicFlag {
+		None = 0,
 		Date = 0x00000001,
 		Serial = 0x00000002,
 		Expires = 0x00000004,
@@ -44,6 +45,7 @@ namespace SysaVo.WinForms.Internal {
 	/// </summary>
 	[Flags]
 	internal enum LicError {
+		None = 0,
 		NotChecked = 0x00000001,
 		NotFound = 0x00000002,
 		InvalidNoKey = 0x00000004,
