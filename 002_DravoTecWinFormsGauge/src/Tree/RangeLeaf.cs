@@ -307,9 +307,10 @@ namespace DravoTec.WinForms.Gauge.Tree
 
                 // Compute starting angle
                 float startAngle;
-                // The sweep is positive for counterclockwise scales. For clockwise scales it is
-                // the same angle minus 360, for example 90 becomes -270.
-                if (((RadialScale)scale).GetOrientation(scale.MinValue, scale.MaxValue) == RadialOrientation.CounterClockwise)
+                // The sweep is positive where the angle grows from min to max (GetOrientation's
+                // Clockwise, as seen on screen). Otherwise it is the same angle minus 360, for
+                // example 90 becomes -270.
+                if (((RadialScale)scale).GetOrientation(scale.MinValue, scale.MaxValue) == RadialOrientation.Clockwise)
                 {
                     startAngle = ShareUtils.ReduceAngle(angle2 - angle1);
                 }
