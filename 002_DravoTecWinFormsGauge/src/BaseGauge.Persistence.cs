@@ -266,9 +266,7 @@ namespace DravoTec.WinForms.Gauge
 			IPersistWriter writer;
 			if (format == FileFormat.Xml || format == FileFormat.XmlTemplate)
 			{
-				PersistXmlWrite xmlWriter = new PersistXmlWrite(stream, CultureInfo.InvariantCulture);
-				xmlWriter.SerializationType = SerializationType.Gauge;
-				writer = xmlWriter;
+				writer = new PersistXmlWrite(stream, CultureInfo.InvariantCulture);
 			}
 			else
 			{
@@ -298,15 +296,15 @@ namespace DravoTec.WinForms.Gauge
 			IPersistReader reader;
 			if (format == FileFormat.Xml || format == FileFormat.XmlTemplate)
 			{
-				PersistXmlRead xmlReader = new PersistXmlRead(stream, CultureInfo.InvariantCulture);
-				xmlReader.SerializationType = SerializationType.Gauge;
-				reader = xmlReader;
+				reader = new PersistXmlRead(stream, CultureInfo.InvariantCulture);
 			}
 			else
 			{
 				reader = new PersistBinaryRead(stream);
 			}
 
+			// The tree is built on first use; the scales it creates are the collections Load fills.
+			GC.KeepAlive(RootNode);
 			try
 			{
 				GaugeUtils.Start(reader, format, this);

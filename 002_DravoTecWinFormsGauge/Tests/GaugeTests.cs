@@ -1,0 +1,92 @@
+using System.Collections.Generic;
+using System.IO;
+using DravoTec.WinForms.Gauge;
+using Xunit;
+
+namespace DravoTec.WinForms.Gauge.Tests
+{
+	public class GaugeTests
+	{
+		[Fact]
+		public void SettingAValue_RaisesRangeEnteredAndRangeLeftForTheSectionsCrossed()
+		{
+			using (RadialGauge gauge = new RadialGauge())
+			{
+				Scale scale = gauge.GetMainScale();
+				scale.Sections.Add(new Section(20, 40));
+				scale.Sections.Add(new Section(50, 70));
+				List<string> events = new List<string>();
+				gauge.RangeEntered += (sender, e) => events.Add("entered " + e.Range.MinValue);
+				gauge.RangeLeft += (sender, e) => events.Add("left " + e.Range.MinValue);
+
+				gauge.MainIndicator.Value = 30.0;
+				gauge.MainIndicator.Value = 60.0;
+				gauge.MainIndicator.Value = 60.0;
+				gauge.MainIndicator.Value = 90.0;
+
+				Assert.Equal(new[] { "entered 20", "left 20", "entered 50", "left 50" }, events);
+			}
+		}
+
+		// The gauge the values are read into has its scale already, as a gauge on a form has once
+		// it was drawn.
+		[Theory]
+		[InlineData(FileFormat.Xml)]
+		[InlineData(FileFormat.Binary)]
+		public void RadialGauge_ExportedAndImported_KeepsItsScaleSectionsAndValue(FileFormat format)
+		{
+			MemoryStream stream = new MemoryStream();
+			using (RadialGauge gauge = new RadialGauge())
+			{
+				Scale scale = gauge.GetMainScale();
+				scale.Min = -10;
+				scale.Max = 50;
+				scale.Sections.Add(new Section(20, 40));
+				gauge.MainIndicator.Value = 30.0;
+				gauge.Export(format, stream);
+			}
+			stream.Position = 0;
+
+			using (RadialGauge copy = new RadialGauge())
+			{
+				copy.Import(format, stream);
+
+				Scale scale = copy.GetMainScale();
+				Assert.Equal(-10, scale.Min);
+				Assert.Equal(50, scale.Max);
+				Assert.Equal(20, ((Section)Assert.Single(scale.Sections)).Min);
+				Assert.Equal(30.0, copy.MainIndicator.Value);
+				Assert.True(scale.Visible);
+				Assert.True(copy.MainIndicator.Visible);
+			}
+		}
+
+		[Theory]
+		[InlineData(FileFormat.Xml)]
+		[InlineData(FileFormat.Binary)]
+		public void DigitalPanel_ExportedAndImported_KeepsItsValueAndFormat(FileFormat format)
+		{
+			MemoryStream stream = new MemoryStream();
+			using (DigitalPanel panel = new DigitalPanel())
+			{
+				panel.Value = 42.5;
+				panel.ValueFormat = "F2";
+				panel.ValuePadding = 7;
+				panel.Appearance.DigitalCharacterStyle = DigitalCharacterStyle.SevenSegments03;
+				panel.Export(format, stream);
+			}
+			stream.Position = 0;
+
+			using (DigitalPanel copy = new DigitalPanel())
+			{
+				copy.Import(format, stream);
+
+				Assert.Equal(42.5, copy.Value);
+				Assert.Equal("F2", copy.ValueFormat);
+				Assert.Equal(7, copy.ValuePadding);
+				Assert.Equal(DigitalCharacterStyle.SevenSegments03, copy.Appearance.DigitalCharacterStyle);
+				Assert.True(copy.Appearance.Visible);
+			}
+		}
+	}
+}

@@ -1,0 +1,143 @@
+using System;
+using System.Reflection;
+using DravoTec.WinForms.Gauge;
+using Xunit;
+
+namespace DravoTec.WinForms.Gauge.Tests
+{
+	/// <summary>
+	/// The value/coordinate mapping of the scales and the steps of their tickmarks and labels.
+	/// The mapping and the nice-number rounding are internal, so they are called by reflection.
+	/// </summary>
+	public class ScaleTests
+	{
+		private const BindingFlags Internal = BindingFlags.Instance | BindingFlags.Static | BindingFlags.NonPublic;
+
+		private static object Invoke(MethodInfo method, object target, params object[] args)
+		{
+			try
+			{
+				return method.Invoke(target, args);
+			}
+			catch (TargetInvocationException e)
+			{
+				throw e.InnerException;
+			}
+		}
+
+		private static float GetCoordinate(Scale scale, double value)
+		{
+			return (float)Invoke(typeof(Scale).GetMethod("GetCoordinate", Internal), scale, value);
+		}
+
+		private static double GetValue(Scale scale, float coordinate)
+		{
+			return (double)Invoke(typeof(Scale).GetMethod("GetValue", Internal, null, new[] { typeof(float) }, null), scale, coordinate);
+		}
+
+		// A radial scale runs from 225 degrees over a sweep of -270 (clockwise) by default; values
+		// beyond the scale are placed at its ends.
+		[Theory]
+		[InlineData(0, 225)]
+		[InlineData(50, 90)]
+		[InlineData(100, 315)]
+		[InlineData(150, 315)]
+		[InlineData(-20, 225)]
+		public void RadialScale_MapsValuesToAnglesAlongTheSweep(double value, float angle)
+		{
+			using (RadialGauge gauge = new RadialGauge())
+			{
+				Assert.Equal(angle, GetCoordinate(gauge.GetMainScale(), value), 3);
+			}
+		}
+
+		// An angle in the gap of the dial (between 315 and 225 through 270) snaps to the nearer end.
+		[Theory]
+		[InlineData(90, 50)]
+		[InlineData(198, 10)]
+		[InlineData(250, 0)]
+		[InlineData(290, 100)]
+		public void RadialScale_MapsAnglesBackToValues(float angle, double value)
+		{
+			using (RadialGauge gauge = new RadialGauge())
+			{
+				Assert.Equal(value, GetValue(gauge.GetMainScale(), angle), 3);
+			}
+		}
+
+		[Fact]
+		public void LinearScale_MapsValuesInProportion_AndInvertedFromTheOtherEnd()
+		{
+			using (HorizontalGauge gauge = new HorizontalGauge())
+			{
+				LinearScale scale = gauge.MainScale;
+				float length = GetCoordinate(scale, 100);
+
+				Assert.Equal(0f, GetCoordinate(scale, 0));
+				Assert.Equal(length / 4, GetCoordinate(scale, 25), 4);
+				Assert.Equal(length, GetCoordinate(scale, 130));
+				Assert.Equal(25, GetValue(scale, length / 4), 3);
+
+				scale.Inverted = true;
+
+				Assert.Equal(length * 3 / 4, GetCoordinate(scale, 25), 4);
+				Assert.Equal(25, GetValue(scale, length * 3 / 4), 3);
+			}
+		}
+
+		// The default radial scale has room for 11 major tickmarks. Steps that divide the range
+		// evenly win over closer ones (0..7: 1, not 0.7); with a fixed number of decimals, steps
+		// needing more are dropped, and when none is left the step is 1.
+		[Theory]
+		[InlineData(0, 100, -1, 10)]
+		[InlineData(-50, 50, -1, 10)]
+		[InlineData(0, 1000, -1, 100)]
+		[InlineData(0, 7, -1, 1)]
+		[InlineData(10, 10, -1, 0)]
+		[InlineData(0, 1, 0, 1)]
+		[InlineData(0, 0.03, 0, 1)]
+		public void MajorAutoStep_IsANiceStepFittingTheRange(double min, double max, int decimals, double step)
+		{
+			using (RadialGauge gauge = new RadialGauge())
+			{
+				Scale scale = gauge.GetMainScale();
+				scale.Min = min;
+				scale.Max = max;
+				scale.Tickmarks.Format.Decimals = decimals;
+
+				Assert.Equal(step, scale.Tickmarks.ComputeOptimumMajorTickmarkStep(), 10);
+			}
+		}
+
+		private static double MakeNice(double value, double minValue, string option)
+		{
+			Assembly gauge = typeof(BaseGauge).Assembly;
+			Type calculator = gauge.GetType("DravoTec.WinForms.Gauge.Labeling.NiceNumberCalculator", true);
+			Type optionType = gauge.GetType("DravoTec.WinForms.Gauge.Labeling.NiceNumberCalculatorOption", true);
+			MethodInfo makeNice = calculator.GetMethod("MakeNice", new[] { typeof(double), typeof(double), optionType });
+			return (double)Invoke(makeNice, null, value, minValue, Enum.Parse(optionType, option));
+		}
+
+		// The first digit is kept and half steps are added until the minimum is passed (or reached,
+		// when equality is accepted); the sign is kept.
+		[Theory]
+		[InlineData(720, 720, "AbsoluteGreaterThanMinValue", 750)]
+		[InlineData(750, 750, "AbsoluteGreaterThanMinValue", 800)]
+		[InlineData(750, 750, "AbsoluteGreaterOrEqualThanMinValue", 750)]
+		[InlineData(120, 100, "AbsoluteGreaterThanMinValue", 150)]
+		[InlineData(-720, -720, "AbsoluteGreaterThanMinValue", -750)]
+		[InlineData(0.0042, 0.0042, "AbsoluteGreaterThanMinValue", 0.0045)]
+		[InlineData(0, 0, "AbsoluteGreaterOrEqualThanMinValue", 0)]
+		[InlineData(0, 0, "AbsoluteGreaterThanMinValue", 100)]
+		public void NiceNumber_RoundsUpPastTheMinimum(double value, double minValue, string option, double nice)
+		{
+			Assert.Equal(nice, MakeNice(value, minValue, option), 10);
+		}
+
+		[Fact]
+		public void NiceNumber_RejectsAValueCloserToZeroThanTheMinimum()
+		{
+			Assert.Throws<ArgumentException>(() => MakeNice(50, 100, "AbsoluteGreaterThanMinValue"));
+		}
+	}
+}
