@@ -40,6 +40,7 @@ namespace DravoTec.WinForms.Gauge
 		{
 			get 
 			{
+				Initialize();
 				return s_current;
 			}
 		}
