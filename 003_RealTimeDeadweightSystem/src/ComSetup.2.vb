@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Controls and layout for ComSetup are defined in its designer partial.
 ''' </summary>
-Public Class ComSetup
+Partial Public Class ComSetup
 
 End Class

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.Text.RegularExpressions
 
-Public Class ComSetup
+Partial Public Class ComSetup
     Private bPaused As Boolean = False
     Private ComPortName As String = Nothing
     Private ComPortNum As String = Nothing
@@ -68,9 +68,9 @@ Public Class ComSetup
         End If
         'NumUnits is used to process the Master Coordinator settings based on the Highest and Lowest Ranges of Remote Devices
         If MyDevices(1).Address <> "" Then
-            ' NumUnits is only raised here. When Channel B is blank it keeps whatever value it
-            ' already had.
             NumUnits = 2
+        Else
+            NumUnits = 1
         End If
         lblMessage.Text = "Loading Master Coordinator Profile, please wait..."
         lblMessage.Refresh()

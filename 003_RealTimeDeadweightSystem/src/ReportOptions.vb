@@ -178,9 +178,10 @@ Public Class ReportOptions
             radBothSingle.Checked = ChartWellInfo.chkSingleChart.Checked
 
             ' The chart opens modally, so the Exit click runs only after the chart is closed, and
-            ' then closes this dialog too.
+            ' then closes this dialog too, once it is shown (disposing it inside Load would make
+            ' ShowDialog fail).
             btnViewChart.PerformClick()
-            btnCancel.PerformClick()
+            BeginInvoke(New MethodInvoker(AddressOf btnCancel.PerformClick))
             QuickView = False
 
         End If

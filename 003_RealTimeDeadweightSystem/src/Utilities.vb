@@ -92,12 +92,12 @@ Module Utilities
                 ' Only lines starting with "{" are used. Each one must carry a comma and a value
                 ' after it, or LoadString(1) does not exist.
                 If LoadedLine.Substring(0, 1) = "{" Then
-                    ' The name is field 0, with both braces removed and lowered. The value is
+                    ' The name is field 0, with both braces removed and upper-cased. The value is
                     ' field 1. Anything after a second comma is ignored.
                     LoadString = LoadedLine.Split(",")
                     LoadString(0) = LoadString(0).Replace("{", "")
                     LoadString(0) = LoadString(0).Replace("}", "")
-                    LoadString(0) = LoadString(0).ToLower()
+                    LoadString(0) = LoadString(0).ToUpper()
                     SetConstantValues(LoadString(0), LoadString(1))
                 End If
             End If
@@ -2098,7 +2098,7 @@ LeaveNow:
                         If (tempString = "534D") Then
                             tempString2 = "00"
                         ElseIf (tempString = "5350") Then
-                            If (Val(tempString2) > Val(MasterSPValue)) Then
+                            If (Val("&H" & tempString2) > Val("&H" & MasterSPValue)) Then
                                 MasterSPValue = tempString2
                             End If
                         End If

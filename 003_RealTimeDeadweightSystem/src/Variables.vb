@@ -38,15 +38,13 @@ Module Variables
     'Added to Print Real Time Data May 2023
     Public iSampleRate As Integer
 
-#If Debug Then
     ''' <summary>
     ''' Timer gives seconds since midnight, so an interval that crosses midnight comes out negative.
     ''' </summary>
-    Public DebugStartTime As Object = Timer
-    Public DebugEndTime As Object = Timer
+    Public DebugStartTime As Object = DateAndTime.Timer
+    Public DebugEndTime As Object = DateAndTime.Timer
     Public DebugTotalTime As Double = 0
 
-#End If
 
     Public Const API_DELIMITER As Byte = 126    'Constant that is used to START Each Commmand String
     Public Const API_FRAME_ID As Byte = 1
