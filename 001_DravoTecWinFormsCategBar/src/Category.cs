@@ -1,7 +1,8 @@
 using System;
 using System.Drawing;
 using DravoTec.WinForms.CategBar.Internal;
-using DravoTec.WinForms.Internal;
+using SysaVo.WinForms;
+using SysaVo.WinForms.Internal;
 
 namespace DravoTec.WinForms.CategBar
 {
@@ -269,7 +270,7 @@ namespace DravoTec.WinForms.CategBar
         #endregion
 
         #region IScrollBarContainer Members
-        void IScrollBarContainer.UpdateScrollPosition(DravoTec.WinForms.Internal.EmbeddedScrollBar sb)
+        void IScrollBarContainer.UpdateScrollPosition(SysaVo.WinForms.Internal.EmbeddedScrollBar sb)
         {
         }
         #endregion

@@ -4,7 +4,7 @@ using System.Windows.Forms;
 using System.ComponentModel;
 
 using DravoTec.WinForms.CategBar.Internal;
-using DravoTec.WinForms.Internal;
+using SysaVo.WinForms.Internal;
 
 namespace DravoTec.WinForms.CategBar {
     public class CategoryBar : DockableBar, ICategoryBar, IPersistable, IDisposable, IDockableBarMouse {
@@ -50,6 +50,7 @@ namespace DravoTec.WinForms.CategBar {
             Enabled = 0x1,
             ChildCaptured = 0x2,
             MouseCaptured = 0x4,
+            Scroll = 0x8,
             HotTracking = 0x10,
             OwnsBigImage = 0x40,
             OwnsSmallImage = 0x80,
@@ -77,7 +78,7 @@ namespace DravoTec.WinForms.CategBar {
         private int downIndex = -1;
 
         public CategoryBar()
-            : base(DravoTec.WinForms.Internal.ElementColor.HotTrack) {
+            : base(SysaVo.WinForms.Internal.ElementColor.HotTrack) {
             categories = new Categories(this);
 
             selectedIndex = DefaultSelectedIndex;

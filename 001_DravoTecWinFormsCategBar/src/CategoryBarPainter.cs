@@ -6,7 +6,7 @@ using System.Windows.Forms;
 namespace DravoTec.WinForms.CategBar
 {
 	using DravoTec.WinForms.CategBar.Internal;
-	using DravoTec.WinForms.Internal;
+	using SysaVo.WinForms.Internal;
 
 	internal sealed class CategoryBarPainter : ICategoryBarPainter, IAmbientNotification
 	{
@@ -45,7 +45,7 @@ namespace DravoTec.WinForms.CategBar
 		
 		#region ICategoryBarPainter Members
 
-		Rectangle ICategoryBarPainter.PaintExternal(DravoTec.WinForms.Internal.IGraphicsEx gfx, Rectangle bounds, Size offset, ColorButton colors)
+		Rectangle ICategoryBarPainter.PaintExternal(SysaVo.WinForms.Internal.IGraphicsEx gfx, Rectangle bounds, Size offset, ColorButton colors)
 		{
 			return bounds;
 		}
@@ -164,7 +164,7 @@ namespace DravoTec.WinForms.CategBar
 			}
 		}
 
-		int ICategoryBarPainter.PaintSeparator(DravoTec.WinForms.Internal.IGraphicsEx gfx, ColorButton colors, Rectangle rcParent, int y, bool dotted)
+		int ICategoryBarPainter.PaintSeparator(SysaVo.WinForms.Internal.IGraphicsEx gfx, ColorButton colors, Rectangle rcParent, int y, bool dotted)
 		{
 			Pen pen;
 

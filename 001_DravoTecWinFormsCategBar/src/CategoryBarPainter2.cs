@@ -4,7 +4,7 @@ using System.Windows.Forms;
 using DravoTec.WinForms;
 using DravoTec.WinForms.CategBar;
 using DravoTec.WinForms.CategBar.Internal;
-using DravoTec.WinForms.Internal;
+using SysaVo.WinForms.Internal;
 
 namespace DravoTec.WinForms.CategBar
 {

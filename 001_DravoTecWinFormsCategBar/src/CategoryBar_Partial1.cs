@@ -2,7 +2,7 @@ namespace DravoTec.WinForms.CategBar
 {
 	using System.Drawing;
 	using DravoTec.WinForms.CategBar.Internal;
-	using DravoTec.WinForms.Internal;
+	using SysaVo.WinForms.Internal;
 	using System;
 	using System.Windows.Forms;
 
@@ -68,7 +68,8 @@ namespace DravoTec.WinForms.CategBar
 		Near = 0,
 		Center = 1,
 		Far = 2,
-		Justify = 3
+		Justify = 3,
+		Center2 = Center
 	}
 
 	[Flags]
@@ -85,7 +86,11 @@ namespace DravoTec.WinForms.CategBar
 		SelectableExpandable = 3,
 		BorderedHidden = 12,
 		SelectableBordered = 5,
-		ExpandableHidden = 10
+		ExpandableHidden = 10,
+		Raised = 1,
+		Sunken = 2,
+		Flat = 4,
+		Etched = 8
 	}
 
 	[Flags]
@@ -102,7 +107,13 @@ namespace DravoTec.WinForms.CategBar
 		StateMask = 15,
 		Pressed = 16,
 		Dragged = 32,
-		Locked = 64
+		Locked = 64,
+		OuterBorder = 1,
+		TopBorder = 2,
+		LeftBorder = 4,
+		RightBorder = 8,
+		Content = 15,
+		Shadow = 32
 	}
 
 	[Flags]

@@ -4,7 +4,7 @@ namespace DravoTec.WinForms.CategBar
 	using System.Drawing;
     using System.Windows.Forms;
     using DravoTec.WinForms.CategBar.Internal;
-    using DravoTec.WinForms.Internal;
+    using SysaVo.WinForms.Internal;
     
     /// <summary>
     /// Base for a category whose content is an embedded control, created lazily on first activation

@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
-using DravoTec.WinForms.Internal;
+using SysaVo.WinForms;
+using SysaVo.WinForms.Internal;
 using DravoTec.WinForms.CategBar.Internal;
 
 namespace DravoTec.WinForms.CategBar

@@ -2,7 +2,7 @@ namespace DravoTec.WinForms.CategBar
 {
     using DravoTec.WinForms;
     using DravoTec.WinForms.CategBar.Internal;
-    using DravoTec.WinForms.Internal;
+    using SysaVo.WinForms.Internal;
     using System;
     using System.Collections;
     using System.ComponentModel;
@@ -92,7 +92,7 @@ namespace DravoTec.WinForms.CategBar
                 {
                     if(null != imageBig)
                     {
-                        bigPaint = new DravoTec.WinForms.Internal.PaintXP();
+                        bigPaint = new SysaVo.WinForms.Internal.PaintXP();
                         bigPaint.SetImage(imageBig, 32, 32);
                     }
                 }
@@ -117,7 +117,7 @@ namespace DravoTec.WinForms.CategBar
                 {
                     if (null != imageSmall)
                     {
-                        smallPaint = new DravoTec.WinForms.Internal.PaintXP();
+                        smallPaint = new SysaVo.WinForms.Internal.PaintXP();
                         smallPaint.SetImage(imageSmall, 16, 16);
                     }
                 }

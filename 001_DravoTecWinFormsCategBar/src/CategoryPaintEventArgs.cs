@@ -10,7 +10,7 @@ namespace DravoTec.WinForms.CategBar
     /// </summary>
     public sealed class CategoryPaintEventArgs : EventArgs
     {
-        private DravoTec.WinForms.Internal.IGraphicsEx m_gx;
+        private SysaVo.WinForms.Internal.IGraphicsEx m_gx;
         private global::System.Drawing.Rectangle m_rc;
         private Internal.ICategoryObject m_obj;
         private Internal.CategoryPaint m_type;
@@ -18,7 +18,7 @@ namespace DravoTec.WinForms.CategBar
         /// <summary>
         /// rc is taken by reference but only read, so the caller's rectangle is never changed here.
         /// </summary>
-        internal CategoryPaintEventArgs( DravoTec.WinForms.Internal.IGraphicsEx gx,
+        internal CategoryPaintEventArgs( SysaVo.WinForms.Internal.IGraphicsEx gx,
                                          ref global::System.Drawing.Rectangle rc,
                                          Internal.ICategoryObject obj, Internal.CategoryPaint type)
         {
@@ -27,7 +27,7 @@ namespace DravoTec.WinForms.CategBar
             m_obj = obj;
             m_type = type;
         }
-        public DravoTec.WinForms.Internal.IGraphicsEx GraphicsExt
+        public SysaVo.WinForms.Internal.IGraphicsEx GraphicsExt
         {
             get
             {

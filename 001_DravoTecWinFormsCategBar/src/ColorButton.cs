@@ -1,6 +1,6 @@
 using DravoTec.WinForms;
 using DravoTec.WinForms.CategBar;
-using DravoTec.WinForms.Internal;
+using SysaVo.WinForms.Internal;
 using System;
 using System.Drawing;
 using System.Windows.Forms;

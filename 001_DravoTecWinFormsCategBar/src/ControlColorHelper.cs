@@ -5,7 +5,7 @@ using System.Windows.Forms;
 namespace DravoTec.WinForms.CategBar
 {
 	using DravoTec.WinForms.CategBar.Internal;
-	using DravoTec.WinForms.Internal;
+	using SysaVo.WinForms.Internal;
 
 	internal class ControlColorHelper
 	{

@@ -7,7 +7,8 @@ namespace DravoTec.WinForms.CategBar
    using System.Drawing.Imaging;
    using System.Globalization;
    using System.Windows.Forms;
-   using DravoTec.WinForms.Internal;
+   using SysaVo.WinForms.Internal;
+   using ImageAttributes = System.Drawing.Imaging.ImageAttributes;
 
    sealed internal class DefaultCategoryBarPainter : ICategoryBarPainter, IAmbientNotification
    {

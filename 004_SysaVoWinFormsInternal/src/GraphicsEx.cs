@@ -835,6 +835,11 @@ namespace SysaVo.WinForms.Internal
                 m_region = new Region(path);
             }
 
+            public GraphicsNativeRegion(Region region)
+            {
+                m_region = region;
+            }
+
             public override void Dispose()
             {
                 m_region.Dispose();

@@ -10,6 +10,24 @@ namespace SysaVo.WinForms.Internal
 		/// </summary>
 		protected GraphicsRegion() {}
 
+		/// <summary>
+		/// The GDI+ region of a native region; null for any other region.
+		/// </summary>
+		public static implicit operator System.Drawing.Region(GraphicsRegion region)
+		{
+			GraphicsEx.GraphicsNativeRegion native = region as GraphicsEx.GraphicsNativeRegion;
+			return native != null ? native.Region : null;
+		}
+
+		/// <summary>
+		/// Wraps a GDI+ region as a native region (null stays null); disposing the wrapper
+		/// disposes the region.
+		/// </summary>
+		public static implicit operator GraphicsRegion(System.Drawing.Region region)
+		{
+			return region != null ? new GraphicsEx.GraphicsNativeRegion(region) : null;
+		}
+
 		#region Dispose
 
 		/// <summary>

@@ -1,7 +1,7 @@
 namespace DravoTec.WinForms.CategBar.Internal
 {
 	using System;
-	using DravoTec.WinForms.Internal;
+	using SysaVo.WinForms.Internal;
 	using System.Drawing;
 	using System.Windows.Forms;
 
@@ -15,6 +15,7 @@ namespace DravoTec.WinForms.CategBar.Internal
 	[Flags]
 	public enum CategoryStates
 	{
+		None = 0,
 		/// <summary>
 		/// The category is active now.
 		/// </summary>
@@ -35,6 +36,7 @@ namespace DravoTec.WinForms.CategBar.Internal
 	[Flags]
 	public enum CategoryFlags
 	{
+		Empty = 0,
 		/// <summary>
 		/// Draw only icons
 		/// </summary>

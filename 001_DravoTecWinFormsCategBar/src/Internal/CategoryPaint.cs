@@ -4,7 +4,7 @@ namespace DravoTec.WinForms.CategBar.Internal
 	using System.Drawing;
 	using System.Runtime.InteropServices;
 	using System.Windows.Forms;
-	using DravoTec.WinForms.Internal;
+	using SysaVo.WinForms.Internal;
 
 	/// <summary>
 	/// Paint class for <see cref="T:Category"></see>
@@ -334,7 +334,7 @@ namespace DravoTec.WinForms.CategBar.Internal
 		/// <summary>
 		/// Called when [paint ends].
 		/// </summary>
-		/// <param name="gx">The <see cref="DravoTec.WinForms.Internal.IGraphicsEx">Graphics</see> instance.</param>
+		/// <param name="gx">The <see cref="SysaVo.WinForms.Internal.IGraphicsEx">Graphics</see> instance.</param>
 		public void EndPaint(IGraphicsEx gx)
 		{
 			// These are created unconditionally in BeginPaint, so calling EndPaint without

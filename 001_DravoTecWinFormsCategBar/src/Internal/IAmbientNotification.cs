@@ -1,6 +1,6 @@
 namespace DravoTec.WinForms.CategBar.Internal
 {
-	using DravoTec.WinForms.Internal;
+	using SysaVo.WinForms.Internal;
 
 	/// <summary>
 	/// Receives ambient color notifications.

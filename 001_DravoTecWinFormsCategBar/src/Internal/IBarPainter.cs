@@ -2,7 +2,7 @@ namespace DravoTec.WinForms.CategBar.Internal
 {
 	using System;
 	using System.Drawing;
-	using DravoTec.WinForms.Internal;
+	using SysaVo.WinForms.Internal;
 	using DravoTec.WinForms.CategBar;
 
 	#region Enums

@@ -3,6 +3,7 @@ namespace DravoTec.WinForms.CategBar.Internal
 	using System.Windows.Forms;
 	using System.Drawing;
 	using DravoTec.WinForms;
+	using SysaVo.WinForms.Internal;
 
 	/// <summary>
 	/// Provides a methods for category item drawing.

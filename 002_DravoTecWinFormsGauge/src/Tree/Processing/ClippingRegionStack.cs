@@ -92,20 +92,20 @@ namespace DravoTec.WinForms.Gauge.Tree.Processing
     } // Push
 
     /// <summary>
-    /// Creates an updated clipping region from all the clippings in the stack.
+    /// Creates an updated clipping region from all the clippings in the stack, in device space:
+    /// combined in the item's own small coordinates, libgdiplus rounds the region to whole units.
     /// </summary>
-    /// <param name="context">Context of processing which contains the transform to apply onto the clipping</param>
+    /// <param name="context">Context of processing</param>
     public Region CreateClippingRegion( IProcessingContext context )
     {
       // Returns null when no clipping is enabled, meaning no clip at all, as opposed to an empty
       // region.
       Region res = null;
-      Matrix transform = context.Transform;      
 
       foreach ( ClippingRegion clipping in m_clippings )
         if (clipping.Enable)
         { 
-          using (GraphicsPath clippingPath = clipping.CreateClippingPath( transform ))
+          using (GraphicsPath clippingPath = clipping.CreateClippingPath())
           {
             using (Region newClipping = new Region ())
             {
@@ -166,17 +166,11 @@ namespace DravoTec.WinForms.Gauge.Tree.Processing
       } // Dispose
 
       /// <summary>
-      /// Stored paths are in the device space of the push; the inverse of the current transform
-      /// maps them into the space now being drawn. The caller must dispose the returned path.
+      /// Stored paths are in the device space of the push. The caller must dispose the returned path.
       /// </summary>
-      public GraphicsPath CreateClippingPath( Matrix currentTransform )
+      public GraphicsPath CreateClippingPath()
       { 
-        Matrix transform = currentTransform.Clone();
-        // A non-invertible current transform, for example one scaled to zero, throws here.
-        transform.Invert();
-         
         GraphicsPath clippingPath = (GraphicsPath) m_path.Clone();
-        clippingPath.Transform ( transform );
         return clippingPath;
       } // CreateClippingPath
 

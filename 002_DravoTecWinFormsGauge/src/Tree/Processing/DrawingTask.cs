@@ -37,15 +37,16 @@ namespace DravoTec.WinForms.Gauge.Tree.Processing
 				return;
 			}
 
-			m_g.Transform = context.Transform;
-			
 			if (context.ClippingRegion != null)
 			{
 				// The clipping is reduced to the bounding rectangle of the region, so drawing is
-				// clipped to that box and not to the exact shape.
+				// clipped to that box and not to the exact shape. The region is in device space,
+				// so the clip is set before the leaf's transform.
+				m_g.ResetTransform();
 				m_g.Clip = m_g.CreateRegion(context.ClippingRegion.GetBounds(m_g.Graphics));
 			}
 
+			m_g.Transform = context.Transform;
 			leaf.Draw(m_g);
 			// The clip is reset after each leaf so that it does not carry over to the next leaf,
 			// which may have no clipping.

@@ -134,10 +134,8 @@ namespace DravoTec.WinForms.Gauge.Tree.Processing
 
 		private bool IsPointVisible(Region region, IProcessingContext context)
 		{
-			// The clone is transformed so that the context's region is left unchanged for later
-			// leaves.
+			// The region is in device space, as the point is.
 			Region tmpRegion = (Region)region.Clone();
-			tmpRegion.Transform(context.Transform);
 
 			bool result = tmpRegion.IsVisible(m_point);
 			tmpRegion.Dispose();

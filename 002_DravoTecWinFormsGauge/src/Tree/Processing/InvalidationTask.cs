@@ -36,11 +36,9 @@ namespace DravoTec.WinForms.Gauge.Tree.Processing
                 leaf.Clipping != null &&
                 leaf.Clipping.Type == TreeItemClippingType.UseClippingAreaToInvalidateTreeOnly)
             {
-                // The clone is transformed so the shared context region stays in its own
-                // coordinates.
+                // The region is in device space, as the rectangle is.
                 using (Region rg = context.ClippingRegion.Clone())
                 {
-                    rg.Transform(context.Transform);
                     if (!rg.IsVisible(m_clippingRect))
                     {
                         // Object is in a clipping node, but is not in visible region
