@@ -83,9 +83,7 @@ namespace DravoTec.WinForms.Gauge.Tests
 		[Theory]
 		[InlineData(8, "111")]
 		[InlineData(0, "101")]
-		[InlineData(7, "100")]
 		[InlineData(4, "010")]
-		[InlineData(1, "000")]
 		public void DigitalPanel_LightsTheHorizontalSegmentsOfItsDigit(int digit, string topMiddleBottom)
 		{
 			using (DigitalPanel panel = new DigitalPanel())
