@@ -63,8 +63,7 @@ namespace DravoTec.WinForms
                 string text = (title.Text ?? "").TrimEnd();
                 if (text.Length == 0) continue;
                 int h = (int)Math.Ceiling(g.MeasureString(text, font, area.Width).Height);
-                using (StringFormat sf = new StringFormat { Alignment = StringAlignment.Center })
-                    g.DrawString(text, font, Brushes.Black, new RectangleF(area.X, area.Y, area.Width, h), sf);
+                DrawText(g, text, font, Brushes.Black, new RectangleF(area.X, area.Y, area.Width, h), StringAlignment.Center, StringAlignment.Near);
                 area = new Rectangle(area.X, area.Y + h + 4, area.Width, area.Height - h - 4);
             }
 
@@ -81,7 +80,7 @@ namespace DravoTec.WinForms
                 {
                     using (Pen pen = new Pen(Series[s].Color, 3)) g.DrawLine(pen, x, y + h / 2, x + 20, y + h / 2);
                     string text = Series[s].Text ?? "";
-                    g.DrawString(text, font, Brushes.Black, x + 24, y + 3);
+                    DrawText(g, text, font, Brushes.Black, x + 24, y + 3);
                     x += 40 + (int)g.MeasureString(text, font).Width;
                 }
                 area = LegendBox.Dock == DockArea.Top
@@ -107,8 +106,7 @@ namespace DravoTec.WinForms
             {
                 Font tf = AxisX.Title.Font ?? font;
                 int h = (int)Math.Ceiling(g.MeasureString(xTitle, tf, area.Width).Height);
-                using (StringFormat sf = new StringFormat { Alignment = StringAlignment.Center })
-                    g.DrawString(xTitle, tf, Brushes.Black, new RectangleF(area.X, area.Bottom - h, area.Width, h), sf);
+                DrawText(g, xTitle, tf, Brushes.Black, new RectangleF(area.X, area.Bottom - h, area.Width, h), StringAlignment.Center, StringAlignment.Near);
                 area = new Rectangle(area.X, area.Y, area.Width, area.Height - h - 2);
             }
 
@@ -169,7 +167,7 @@ namespace DravoTec.WinForms
             string title = pane.Title.Text ?? "";
             if (title.Length > 0)
             {
-                g.DrawString(title, font, Brushes.Black, r.X + 70, r.Y);
+                DrawText(g, title, font, Brushes.Black, r.X + 70, r.Y);
                 r = new Rectangle(r.X, r.Y + font.Height + 2, r.Width, r.Height - font.Height - 2);
             }
             Rectangle plot = new Rectangle(r.X + 70, r.Y + font.Height / 2, r.Width - 80, r.Height - font.Height);
@@ -179,19 +177,25 @@ namespace DravoTec.WinForms
             Range(pane, out min, out max);
             string format = "N" + pane.AxisY.LabelsFormat.Decimals.ToString(CultureInfo.InvariantCulture);
             using (Pen grid = new Pen(Color.Gainsboro))
-            using (StringFormat right = new StringFormat { Alignment = StringAlignment.Far, LineAlignment = StringAlignment.Center })
             {
                 for (int i = 0; i <= 4; i++)
                 {
                     float y = plot.Bottom - i * plot.Height / 4f;
                     g.DrawLine(grid, plot.Left, y, plot.Right, y);
-                    g.DrawString((min + i * (max - min) / 4).ToString(format), font, Brushes.Black, new RectangleF(r.X + 14, y - font.Height, 54, 2 * font.Height), right);
+                    DrawText(g, (min + i * (max - min) / 4).ToString(format), font, Brushes.Black, new RectangleF(r.X + 14, y - font.Height, 54, 2 * font.Height), StringAlignment.Far, StringAlignment.Center);
                 }
             }
             string yTitle = pane.AxisY.Title.Text ?? "";
             if (yTitle.Length > 0)
-                using (StringFormat vertical = new StringFormat(StringFormatFlags.DirectionVertical) { Alignment = StringAlignment.Center })
-                    g.DrawString(yTitle, font, Brushes.Black, new RectangleF(r.X, plot.Top, font.Height + 2, plot.Height), vertical);
+            {
+                // Written turned a quarter, reading downwards, centred along the plot's left edge.
+                SizeF size = g.MeasureString(yTitle, font);
+                System.Drawing.Drawing2D.GraphicsState state = g.Save();
+                g.TranslateTransform(r.X + size.Height, plot.Top + (plot.Height - size.Width) / 2);
+                g.RotateTransform(90);
+                DrawText(g, yTitle, font, Brushes.Black, 0, 0);
+                g.Restore(state);
+            }
             g.DrawRectangle(Pens.Gray, plot);
 
             Region clip = g.Clip;
@@ -238,14 +242,50 @@ namespace DravoTec.WinForms
                 SizeF size = g.MeasureString(label, font);
                 if (!vertical)
                 {
-                    g.DrawString(label, font, Brushes.Black, x - size.Width / 2, plot.Bottom + 2);
+                    DrawText(g, label, font, Brushes.Black, x - size.Width / 2, plot.Bottom + 2);
                     continue;
                 }
                 System.Drawing.Drawing2D.GraphicsState state = g.Save();
                 g.TranslateTransform(x, plot.Bottom + 2);
                 g.RotateTransform(90);
-                g.DrawString(label, font, Brushes.Black, 0, -size.Height / 2);
+                DrawText(g, label, font, Brushes.Black, 0, -size.Height / 2);
                 g.Restore(state);
+            }
+        }
+
+        /// <summary>
+        /// The size text is drawn at, against its measured size: 72/96 on a printer page, where libgdiplus draws
+        /// text 96/72 too large (ChartPrinter sets it while it prints); 1 elsewhere.
+        /// </summary>
+        internal float TextScale = 1f;
+
+        /// <summary>
+        /// Writes text with its top left corner at (x, y). The origin is moved there first: on a printer page
+        /// libgdiplus puts a string drawn away from the origin at 4/3 of its place (96/72), and clips one laid out
+        /// in a rectangle away, so most text was missing from the printout.
+        /// </summary>
+        private void DrawText(Graphics g, string text, Font font, Brush brush, float x, float y)
+        {
+            System.Drawing.Drawing2D.GraphicsState state = g.Save();
+            g.TranslateTransform(x, y);
+            if (TextScale != 1f) g.ScaleTransform(TextScale, TextScale);
+            g.DrawString(text, font, brush, 0, 0);
+            g.Restore(state);
+        }
+
+        /// <summary>Writes each line of the text aligned in the rectangle, through the other DrawText.</summary>
+        private void DrawText(Graphics g, string text, Font font, Brush brush, RectangleF r, StringAlignment align, StringAlignment lineAlign)
+        {
+            string[] lines = text.Replace("\r", "").Split('\n');
+            float lineH = g.MeasureString("Ag", font).Height;
+            float y = lineAlign == StringAlignment.Center ? r.Y + (r.Height - lines.Length * lineH) / 2
+                : lineAlign == StringAlignment.Far ? r.Bottom - lines.Length * lineH : r.Y;
+            foreach (string line in lines)
+            {
+                float w = g.MeasureString(line, font).Width;
+                float x = align == StringAlignment.Center ? r.X + (r.Width - w) / 2 : align == StringAlignment.Far ? r.Right - w : r.X;
+                DrawText(g, line, font, brush, x, y);
+                y += lineH;
             }
         }
 
@@ -269,11 +309,11 @@ namespace DravoTec.WinForms
             {
                 int y = grid.Y + row * rowH;
                 g.DrawLine(Pens.Silver, grid.X, y, grid.X + nameW + cols * colW, y);
-                if (row > 0) g.DrawString(Series[shown[row - 1]].Text ?? "", font, new SolidBrush(Series[shown[row - 1]].Color), grid.X + 2, y + 1);
+                if (row > 0) DrawText(g, Series[shown[row - 1]].Text ?? "", font, new SolidBrush(Series[shown[row - 1]].Color), grid.X + 2, y + 1);
                 for (int c = 0; c < cols; c++)
                 {
                     string text = row == 0 ? (c < Data.Labels.Count ? Data.Labels[c] : "") : Cell(shown[row - 1], c);
-                    g.DrawString(text ?? "", font, Brushes.Black, grid.X + nameW + c * colW + 2, y + 1);
+                    DrawText(g, text ?? "", font, Brushes.Black, grid.X + nameW + c * colW + 2, y + 1);
                 }
             }
             for (int c = 0; c <= cols; c++)

@@ -252,7 +252,10 @@ namespace DravoTec.WinForms
             e.Graphics.SetClip(page);
             e.Graphics.TranslateTransform(page.Left, page.Top);
             e.Graphics.ScaleTransform(scale, scale);
-            m_chart.Draw(e.Graphics, new Rectangle(Point.Empty, size));
+            // The preview draws on a bitmap, where text has its measured size; the printer's page does not.
+            m_chart.TextScale = ((PrintDocument)sender).PrintController.IsPreview ? 1f : 72f / 96f;
+            try { m_chart.Draw(e.Graphics, new Rectangle(Point.Empty, size)); }
+            finally { m_chart.TextScale = 1f; }
             e.HasMorePages = false;
         }
     }
