@@ -87,12 +87,12 @@ namespace DravoTec.WinForms.CategBar
                 }
                 client = value;
                 mouseHandler = value as IDockableBarMouse;
-                // Dereferences the new value, so assigning null throws after client and
-                // mouseHandler have already been changed.
-                client.Category = this;
+                // Only a non-null new client is told which category owns it.
+                if (client != null)
+                    client.Category = this;
                 // Reactivation is marked as Active and Added so the new client is created and
-                // shown in place of the one just replaced.
-                if (replaced)
+                // shown in place of the one just replaced; a null client leaves it collapsed.
+                if (replaced && client != null)
                     owner.SetCategoryStateAndRedraw(this, CategoryStates.Active | CategoryStates.Added, false);
             }
         }
