@@ -776,7 +776,7 @@ namespace DravoTec.WinForms.CategBar {
 
         private void PaintCategoryState(IGraphicsEx gx, Category cat, PainterItemStates state) {
             // The selected caption is never repainted for hover, so it keeps its current look.
-            if(cat == null || cat == categories[selectedIndex] || !cat.Visible)
+            if(cat == null || (selectedIndex != -1 && cat == categories[selectedIndex]) || !cat.Visible)
                 return;
             ColorButton cc = cat.colorButton;
             if(cc == null) cc = colors;
@@ -923,9 +923,15 @@ namespace DravoTec.WinForms.CategBar {
         // activates (or, outside groups, toggles) the category with the given index
         internal void ActivateCategory(int index, bool noRedraw, bool raise) {
             int count = categories.Count;
-            // Only an upper bound is checked. A negative index is not rejected here.
+            // An index past the end is ignored. A negative index clears the selection.
             if(index >= count)
                 return;
+            if(index < 0) {
+                selectedIndex = -1;
+                if(!noRedraw)
+                    RedrawBar();
+                return;
+            }
             Category cat = categories[index];
             bool activate = true;
             // An ungrouped category toggles: clicking an active one collapses it. A grouped
@@ -1099,9 +1105,9 @@ namespace DravoTec.WinForms.CategBar {
             int i = 0;
             foreach(Category c in categories) {
                 // Categories are stacked top to bottom by order, so once the point lies above a
-                // category's caption, no later category can match. A hidden category still takes
-                // part in this early exit through its stored order.
-                if(cury < c.order)
+                // category's caption, no later category can match. A hidden category does not
+                // take part in this early exit, because its stored order may be outdated.
+                if(c.Visible && cury < c.order)
                     return null;
                 if(c.Visible && CheckCategory(c, curx, cury, ref state)) {
                     activeHT = c;
