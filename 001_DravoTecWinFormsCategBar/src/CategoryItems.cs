@@ -81,10 +81,12 @@ namespace DravoTec.WinForms.CategBar
 
 		public void RemoveAt(int index)
 		{
-			// Only a selection equal to the removed index is cleared; a selection after it is not
-			// shifted down.
-			if(listOwner.SelectedIndex == index) listOwner.SelectedIndex = -1;
+			// A selection equal to the removed index is cleared; a selection after it is
+			// shifted down and stays on the same item.
+			int selected = listOwner.SelectedIndex;
+			if(selected >= index) listOwner.SelectedIndex = -1;
 			itemList.RemoveAt(index);
+			if(selected > index) listOwner.SelectedIndex = selected - 1;
 		}
 
 		public int FindText(string text)
