@@ -202,7 +202,7 @@ namespace DravoTec.WinForms.CategBar
             set
             {
                 PaintState.ItemGap = value;
-                Recalculate(true, true, true);
+                Recalculate(true, categoryBar != null, true);
             }
         }
 
