@@ -98,6 +98,14 @@ namespace DravoTec.WinForms.CategBar
 			{
 				backup.Face = styled.Face;
 			}
+			if ((flags & ObjectFlags.Hovered) == 0)
+			{
+				backup.Text = styled.Text;
+			}
+			if ((flags & ObjectFlags.Pressed) == 0)
+			{
+				backup.ActiveText = styled.ActiveText;
+			}
 			if ((flags & ObjectFlags.Tagged) == 0)
 			{
 				backup.ActiveFace = styled.ActiveFace;
