@@ -31,9 +31,14 @@ namespace DravoTec.WinForms.CategBar.Internal
 
 		public override bool Equals(object obj)
 		{
-			// Uses the runtime's field-by-field value comparison of the boxed struct, so all three
+			// Compares the boxed struct field by field, so all three
 			// fields must match.
-			return (object.Equals(this, obj));
+			if (!(obj is DetectInfo))
+			{
+				return false;
+			}
+			DetectInfo other = (DetectInfo)obj;
+			return (this.location == other.location && this.detected == other.detected && object.Equals(this.click, other.click));
 		}
 
 		public override int GetHashCode()
