@@ -956,7 +956,7 @@ namespace DravoTec.WinForms.Gauge
 		{
 			// Reset methods assign the field and clear the manager's record but do not raise
 			// Changed. Listeners are not told when Load falls back to a reset.
-			m_performanceSettings = Properties.Reset(PropertyIndex.PerformanceSettings, PerformanceSettings.None);
+			m_performanceSettings = Properties.Reset(PropertyIndex.PerformanceSettings, c_defaultPerformanceSettings);
 		}
 
 		[Obfuscation(Exclude=true)]
