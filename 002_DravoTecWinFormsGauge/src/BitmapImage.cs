@@ -67,10 +67,11 @@ namespace DravoTec.WinForms.Gauge {
         }
     
         protected override void LoadFromContent(byte[] content) {
-            // The old bitmap is disposed but the field still refers to it; a null or unreadable
-            // input then leaves that disposed bitmap in place.
+            // The old bitmap is disposed and the field cleared; a null or unreadable
+            // input then leaves no image.
             if (m_image != null) {
                 m_image.Dispose();
+                m_image = null;
             }
             
             if (content == null) {
@@ -133,9 +134,11 @@ namespace DravoTec.WinForms.Gauge {
         public Image Image {
             get { return m_image; }
             set {
-                // The previous bitmap is disposed even when the caller still holds it, including
+                // The previous bitmap is disposed even when the caller still holds it, except
                 // when the same instance is assigned again.
-                this.Dispose();
+                if (!object.ReferenceEquals(m_image, value)) {
+                    this.Dispose();
+                }
                 m_image = this.Properties.Set<Image>(value, PropertyIndex.Image);
 				this.InvalidateGauge();
             }
