@@ -60,9 +60,9 @@ namespace DravoTec.WinForms.Gauge.CalculatedValues
             {
                 ((Indicator)m_targetValue).NotifyThatDisplayedValueHasChanged();
             }
-            else
+            else if (m_targetValue != null)
             {
-                // Any target that is not an Indicator is assumed to be a DigitalPanel; another
+                // Any non-null target that is not an Indicator is assumed to be a DigitalPanel; another
                 // type throws InvalidCastException here.
                 var panel = (DigitalPanel)m_targetValue;
                 panel.Invalidate();
@@ -298,6 +298,7 @@ namespace DravoTec.WinForms.Gauge.CalculatedValues
             : base(value)
         {
             m_initialValue = initialValue;
+            UpdateCalculatedValue(initialValue);
         }
 
         [HiddenAPI]
@@ -306,6 +307,7 @@ namespace DravoTec.WinForms.Gauge.CalculatedValues
             : base(scaleIndex, indicatorIndex)
         {
             m_initialValue = initialValue;
+            UpdateCalculatedValue(initialValue);
         }
 
         [HiddenAPI]
@@ -314,6 +316,7 @@ namespace DravoTec.WinForms.Gauge.CalculatedValues
             : base(innerGaugeIndex)
         {
             m_initialValue = initialValue;
+            UpdateCalculatedValue(initialValue);
         }
 
         public double InitialValue
