@@ -77,7 +77,7 @@ namespace DravoTec.WinForms.Gauge.Customization {
       }
       // The lookup is trimmed and lower-cased, so "  Square " finds Square. An unknown key returns
       // null from the Hashtable, which leaves the style non-built-in.
-      m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLower()];
+      m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLowerInvariant()];
       // Names that are not built in must be resolvable by the resource library; any failure it
       // reports comes back as an ArgumentException with the original as inner exception.
       if (!BuiltIn) {
@@ -220,7 +220,8 @@ namespace DravoTec.WinForms.Gauge.Customization {
       reader.Read("Name", ref m_styleName);
     }
     void IPersistable.Save(IPersistWriter writer) {
-      writer.WriteEnum("NativeStyle", (ulong)(NativeStyle)m_nativeStyle, typeof(NativeStyle));
+      UpdateDefaultStyle();
+      writer.WriteEnum("NativeStyle", m_nativeStyle == null ? (ulong)NativeStyle.Circle : (ulong)(NativeStyle)m_nativeStyle, typeof(NativeStyle));
       writer.Write("Name", m_styleName);
     }
 
