@@ -184,8 +184,8 @@ namespace DravoTec.WinForms.Gauge.Customization.Loading
               if (comment >= 0)
                 line = line.Substring(0 , comment);
 
-              // Only an exactly empty line is skipped. A line of spaces still reaches ProcessLine.
-              if (line == System.String.Empty)
+              // An empty line or a line of only whitespace is skipped.
+              if (line.Trim() == System.String.Empty)
                 continue;
 
               ProcessLine(line, newResource);
