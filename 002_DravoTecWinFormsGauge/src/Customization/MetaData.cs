@@ -121,18 +121,20 @@ namespace DravoTec.WinForms.Gauge.Customization
     public abstract object Clone();
     public abstract void Dispose();
     Dictionary<GaugeInnerElement , PointF> m_preferredLocations;
+    GaugeType m_preferredLocationsTarget;
 
     /// <summary>
     /// Builds the cache on the first call, and only the entries for the target of that call are
-    /// kept. A later call with a different target reads the same cache, so it finds nothing and
-    /// gets a zero point. An element with no entry also returns PointF.Empty (0,0). A second entry
+    /// kept. A later call with a different target rebuilds the cache for that target. An element
+    /// with no entry returns PointF.Empty (0,0). A second entry
     /// for the same element under the same target makes Add throw.
     /// </summary>
     internal PointF GetPreferredLocationAnchor(GaugeInnerElement elementId , GaugeType target )
     {
-      if (m_preferredLocations == null)
+      if (m_preferredLocations == null || m_preferredLocationsTarget != target)
       {
         m_preferredLocations = new Dictionary<GaugeInnerElement , PointF>();
+        m_preferredLocationsTarget = target;
         string imageName = ImageNameContainingMetaData;
         List<PreferredLocationMetaDatum> preferredLocations  = ResourceLibrary.Current.GetImageState(imageName).PreferredLocation.MetaData;
         foreach (PreferredLocationMetaDatum entry in preferredLocations)
