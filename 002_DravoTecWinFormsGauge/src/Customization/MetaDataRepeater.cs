@@ -57,9 +57,9 @@ namespace DravoTec.WinForms.Gauge.Customization
             }
             set
             {
-                // The check reads the current gap rather than the new value, so a negative value
-                // can still be stored.
-                if (m_gap < 0)
+                // The check reads the new value, so a negative value
+                // is never stored.
+                if (value < 0)
                     throw new ArgumentException("The gap should be greater or equal to zero.");
                 m_gap = value;
             }
