@@ -193,7 +193,8 @@ namespace DravoTec.WinForms.Gauge.Customization
 		{
 			// Stores the enum's number; reordering NativeStyle changes what saved settings load
 			// as.
-			writer.WriteEnum("NativeStyle",(ulong)(ThousandMarkerStyle.NativeStyle)m_nativeStyle,typeof(ThousandMarkerStyle.NativeStyle));
+			UpdateDefaultStyle();
+			writer.WriteEnum("NativeStyle",m_nativeStyle==null ? (ulong)ThousandMarkerStyle.NativeStyle.Normal : (ulong)(ThousandMarkerStyle.NativeStyle)m_nativeStyle,typeof(ThousandMarkerStyle.NativeStyle));
 			writer.Write("Name",m_styleName);
 		}
 
