@@ -48,8 +48,8 @@ namespace DravoTec.WinForms.Gauge.Designer
 				{
 					try
 					{
-						// Parsing uses the current thread culture, not the culture argument.
-						double seconds = double.Parse(match.Groups[1].Value);
+						// Parsing uses the invariant culture, matching the period that ConvertTo writes.
+						double seconds = double.Parse(match.Groups[1].Value, CultureInfo.InvariantCulture);
 						
 						return CreateTimeSpan(seconds);
 					}
