@@ -114,9 +114,8 @@ namespace DravoTec.WinForms.Gauge.Designer {
 			this.GetValue(value, out value1, out value2);
 
 			if (destType == typeof(string)) {
-				// Uses the current culture, so output may use decimal commas that clash with the
-				// comma separator in ConvertFrom.
-				return Format(value1, value2);
+				// Uses the invariant culture, matching the parsing in ConvertFrom.
+				return string.Format(CultureInfo.InvariantCulture, "{0}, {1}", value1, value2);
 			}
 			if (destType == typeof(InstanceDescriptor)) {
 				var ci = this.GetConstructor(value.GetType());
