@@ -50,7 +50,8 @@ namespace DravoTec.WinForms.Gauge.Designer {
 				} catch { }
 				try {
 					var dateTimeTc = new DateTimeConverter();
-					return dateTimeTc.ConvertFrom(context, culture, value);
+					if (((string)value).Trim().Length > 0)
+						return dateTimeTc.ConvertFrom(context, culture, value);
 				}
 				catch { }
 				return value;
