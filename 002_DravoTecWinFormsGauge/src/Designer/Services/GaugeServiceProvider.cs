@@ -549,7 +549,7 @@ namespace DravoTec.WinForms.Gauge.Designer.Services
 
             float IRenderingSystemService.ToSystemHeight( float userHeight )
             {
-                return m_renderingSystem.ToUserHeight( userHeight );
+                return m_renderingSystem.ToSystemHeight( userHeight );
             }
 
             SizeF IRenderingSystemService.ToUserSize( SizeF systemSize )
