@@ -739,6 +739,12 @@ namespace DravoTec.WinForms.Gauge.Designer
                 {
                     str.Append(" (Applied: To Be Computed)");
                 }
+                catch (TargetInvocationException ex)
+                {
+                    if (!(ex.InnerException is InvalidOperationException))
+                        throw;
+                    str.Append(" (Applied: To Be Computed)");
+                }
 
                 // Nothing is added when the applied value equals the value shown.
                 if (appliedValue != null && !appliedValue.Equals(value))
