@@ -391,8 +391,9 @@ namespace DravoTec.WinForms.Gauge
 		void IPersistable.Save(SysaVo.WinForms.Internal.IPersistWriter writer)
 		{
 			// The enum is stored by its numeric value, so the NativeStyle member order is part of
-			// the saved format.
-			writer.WriteEnum("NativeStyle", (ulong)(NativeStyle)m_nativeStyle, typeof(NativeStyle));
+			// the saved format. A custom style has no native style and writes SevenSegments01.
+			UpdateDefaultStyle();
+			writer.WriteEnum("NativeStyle", m_nativeStyle == null ? (ulong)NativeStyle.SevenSegments01 : (ulong)(NativeStyle)m_nativeStyle, typeof(NativeStyle));
 			writer.Write("Name", m_styleName);
 		}
 
