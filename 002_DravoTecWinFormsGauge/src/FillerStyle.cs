@@ -395,8 +395,10 @@ namespace DravoTec.WinForms.Gauge
 		}
 		void IPersistable.Save( IPersistWriter writer )
 		{
-			// The cast unboxes m_nativeStyle, which is non-null only for built-in styles.
-			writer.WriteEnum( "NativeStyle", (ulong)(NativeStyle)m_nativeStyle, typeof( NativeStyle ) );
+			UpdateDefaultStyle();
+			// The cast unboxes m_nativeStyle, which is non-null only for built-in styles, so a
+			// custom style writes Filler01.
+			writer.WriteEnum( "NativeStyle", m_nativeStyle == null ? (ulong)NativeStyle.Filler01 : (ulong)(NativeStyle)m_nativeStyle, typeof( NativeStyle ) );
 			writer.Write( "Name", m_styleName );
 		}
 		#endregion
