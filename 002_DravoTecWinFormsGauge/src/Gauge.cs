@@ -1208,15 +1208,17 @@ namespace DravoTec.WinForms.Gauge
 		}
 
 		[CLSCompliant(false)]
-		protected virtual void ResolveNestedProperties(BinaryWriter savedPropertyManagers, int level, int index, bool reverseOperations, out bool isAnyPropertySet, out bool isAnyPropertyDirty)
+		protected override void ResolveNestedProperties(BinaryWriter savedPropertyManagers, int level, int index, bool reverseOperations, out bool isAnyPropertySet, out bool isAnyPropertyDirty)
 		{
-			// This type declares no properties of its own, so its manager stores an empty state
-			// and reports nothing set or dirty.
+			// This type declares no properties of its own, so its manager stores an empty state;
+			// the set and dirty flags come from the base levels.
 			this.Properties.SaveState(savedPropertyManagers, level, index);
 			
-			isAnyPropertySet = this.Properties.IsAnySet;
+			base.ResolveNestedProperties(savedPropertyManagers, level + 1, 0, reverseOperations, out isAnyPropertySet, out isAnyPropertyDirty);
 
-			isAnyPropertyDirty = this.Properties.IsAnyDirty;
+			isAnyPropertySet = isAnyPropertySet | this.Properties.IsAnySet;
+
+			isAnyPropertyDirty = isAnyPropertyDirty | this.Properties.IsAnyDirty;
 		}
 		
 		void IPropertyManagerContainer.ResolveNestedProperties(BinaryWriter savedPropertyManagers, int level, int index, bool reverseOperations, out bool isAnyPropertySet, out bool isAnyPropertyDirty)
@@ -1226,9 +1228,10 @@ namespace DravoTec.WinForms.Gauge
 
 
 		[CLSCompliant(false)]
-		protected virtual void RestorePropertyManagers(BinaryReader savedPropertyManagers, int level, int index, bool reverseOperations)
+		protected override void RestorePropertyManagers(BinaryReader savedPropertyManagers, int level, int index, bool reverseOperations)
 		{
 			this.Properties.RestoreFromState(savedPropertyManagers, level, index);
+			base.RestorePropertyManagers(savedPropertyManagers, level + 1, 0, reverseOperations);
 		}
 		
 		void IPropertyManagerContainer.RestorePropertyManagers(BinaryReader savedPropertyManagers, int level, int index, bool reverseOperations)
@@ -1237,8 +1240,9 @@ namespace DravoTec.WinForms.Gauge
 		}
 
 
-		protected virtual void ResetDirty()
+		protected override void ResetDirty()
 		{
+			base.ResetDirty();
 			this.Properties.ResetDirty();
 		}
 
@@ -1248,8 +1252,9 @@ namespace DravoTec.WinForms.Gauge
 		}
 
 
-		protected virtual void MakeSetDirty()
+		protected override void MakeSetDirty()
 		{
+			base.MakeSetDirty();
 			this.Properties.MakeSetDirty();
 		}
 
