@@ -326,7 +326,14 @@ namespace DravoTec.WinForms.Gauge
 			{
 				// Load uses this setter. It replaces the family without touching the cached
 				// drawing font or the set state of Name.
-				m_fontFamily = new FontFamily(value);
+				try
+				{
+					m_fontFamily = new FontFamily(value);
+				}
+				catch (ArgumentException)
+				{
+					m_fontFamily = s_defaultFamily;
+				}
 			}
 		}
 
