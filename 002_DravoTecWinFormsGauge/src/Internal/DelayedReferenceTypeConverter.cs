@@ -51,7 +51,7 @@ namespace DravoTec.WinForms.Gauge.Internal
         /// <param name="gaugeIndex">Index of a gauge which contains required property.</param>
         protected BaseDelayedReference(int gaugeIndex)
         {
-            m_gaugeIndex = gaugeIndex;
+            GaugeIndex = gaugeIndex;
         }
 
         /// <summary>
