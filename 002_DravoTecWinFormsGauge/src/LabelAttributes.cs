@@ -247,7 +247,7 @@ namespace DravoTec.WinForms.Gauge
 			set {
 				// The previous own font is disposed before replacing it, so a font assigned here
 				// must not be shared and reused elsewhere afterward.
-				if (m_font != null)
+				if (m_font != null && !object.ReferenceEquals(m_font, value))
 					m_font.Dispose();
 				m_font = Properties.Set(value, PropertyIndex.Font);
 				InvalidateGauge();
