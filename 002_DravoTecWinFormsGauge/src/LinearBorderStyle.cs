@@ -356,6 +356,7 @@ namespace DravoTec.WinForms.Gauge
 
 		void IPersistable.Save(IPersistWriter writer)
 		{
+			this.UpdateDefaultStyle();
 			// Throws for a custom style, since a null m_nativeStyle cannot be unboxed to
 			// NativeStyle.
 			writer.WriteEnum("NativeStyle", (ulong) ((NativeStyle)m_nativeStyle), typeof(NativeStyle));
