@@ -399,11 +399,10 @@ namespace DravoTec.WinForms.Gauge
 			{
 				foreach(LeafBoundingBox leafBoundingBox in labelBoundingBoxSet)
 				{
-					// The second loop stops at the first hidden label instead of skipping it, so
-					// labels after it are not examined.
+					// The second loop skips hidden labels and keeps examining the ones after them.
 					if(!leafBoundingBox.IsLeafVisible)
 					{
-						return;
+						continue;
 					}
 
 					LabelHitZoneTarget labelHitZoneTarget = (LabelHitZoneTarget) leafBoundingBox.Target;
@@ -908,9 +907,8 @@ namespace DravoTec.WinForms.Gauge
 
 			if(isLayoutEnabled && !loaded)
 			{
-				// When stripes are absent and resetting is on, the collection reference is
-				// cleared, not emptied.
-				m_stripes = null;
+				// When stripes are absent and resetting is on, the collection is emptied.
+				m_stripes.Clear();
 			}
 
 			loaded = false;
