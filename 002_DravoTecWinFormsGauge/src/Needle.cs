@@ -360,10 +360,10 @@ namespace DravoTec.WinForms.Gauge
 				if (functionResult)
 					m_needleStyle = temp_NeedleStyle;
 			}
-			// The reset uses the enum's default value, not s_defaultStyle, and assigns the field
+			// The reset uses s_defaultStyle and assigns the field
 			// without invalidating the gauge.
 			if (resetPropertyToInverseInStyle && !functionResult)
-				m_needleStyle = default(NeedleStyle);
+				m_needleStyle = s_defaultStyle;
 		}
 
 
