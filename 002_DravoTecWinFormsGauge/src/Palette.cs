@@ -403,7 +403,7 @@ namespace DravoTec.WinForms.Gauge
 			{
 				// Built only so the constructor fills s_hash before the loop below reads it; the
 				// instance itself is discarded.
-				new Palette("DummyStyle");
+				new Palette("Default");
 				m_nativeStyle = NativeStyle.Default;
 				// Only "default" maps to NativeStyle.Default, so the name becomes that lowercase
 				// key rather than "Default".
@@ -482,7 +482,8 @@ namespace DravoTec.WinForms.Gauge
 		{
 			// The enum is stored as its number, which ties saved settings to the NativeStyle
 			// member order.
-			writer.WriteEnum("NativeStyle",(ulong)(Palette.NativeStyle)m_nativeStyle,typeof(Palette.NativeStyle));
+			UpdateDefaultStyle();
+			writer.WriteEnum("NativeStyle",m_nativeStyle==null ? (ulong)Palette.NativeStyle.Default : (ulong)(Palette.NativeStyle)m_nativeStyle,typeof(Palette.NativeStyle));
 			writer.Write("Name",m_styleName);
 		}
 
