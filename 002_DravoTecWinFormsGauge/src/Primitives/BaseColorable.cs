@@ -140,7 +140,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
         if (!value.IsEmpty)
           this.ColorTransparency = value.A;
         else
-          Properties.Reset(PropertyIndex.ColorTransparency, c_defaultTransparency);
+          m_transparency = Properties.Reset(PropertyIndex.ColorTransparency, c_defaultTransparency);
         InvalidateGauge();
       }
     }
