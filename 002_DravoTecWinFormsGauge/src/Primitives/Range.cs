@@ -392,7 +392,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
         public void ResetMax()
         {
             // The field is set directly, so MaxChanged is not raised.
-            m_max = Properties.Reset(PropertyIndex.Max, default(Double)); Repaint();
+            m_max = Properties.Reset(PropertyIndex.Max, c_defaultMax); Repaint();
         }
         #endregion
     }
