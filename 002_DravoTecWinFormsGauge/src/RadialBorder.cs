@@ -236,10 +236,9 @@ namespace DravoTec.WinForms.Gauge {
                 if (found)
                     m_borderStyle = borderStyle;
             }
-            // Unlike LinearBorder, a missing style falls back to the enum's zero value, not to
-            // s_defaultStyle.
+            // A missing style falls back to s_defaultStyle, the value omitted when saving.
             if (readDefaults && !found)
-                m_borderStyle = default(RadialBorderStyle);
+                m_borderStyle = s_defaultStyle;
         }
     }
 }
