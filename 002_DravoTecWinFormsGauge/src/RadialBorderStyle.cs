@@ -254,8 +254,10 @@ namespace DravoTec.WinForms.Gauge {
         }
 
         void IPersistable.Save(IPersistWriter writer) {
-            // The unboxing cast requires m_nativeStyle to hold a NativeStyle here.
-            writer.WriteEnum("NativeStyle", (ulong)(NativeStyle)m_nativeStyle, typeof(NativeStyle));
+            // A default value is filled in first; a custom style holds no NativeStyle and writes
+            // CircularBorder01.
+            UpdateDefaultStyle();
+            writer.WriteEnum("NativeStyle", BuiltIn ? (ulong)(NativeStyle)m_nativeStyle : (ulong)NativeStyle.CircularBorder01, typeof(NativeStyle));
             writer.Write("Name", m_styleName);
         }
 
