@@ -652,7 +652,7 @@ namespace DravoTec.WinForms.Gauge
 				}
 			}
 			if (wasReadForDifferentialLoad && !hasBeenLoaded)
-				m_stripes = null;
+				m_stripes.Clear();
 			hasBeenLoaded = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.StartAngle))
 			{
@@ -660,9 +660,8 @@ namespace DravoTec.WinForms.Gauge
 				hasBeenLoaded = reader.Read("StartAngle", ref StartAnglex);
 				if (hasBeenLoaded)
 				{
-					// Loaded angles are stored as read, without the reduction the public setters
-					// apply and without resetting the angle calculator.
-					m_startAngle = Properties.Set(StartAnglex, PropertyIndex.StartAngle);
+					// Loaded angles are reduced the same way the public setters reduce them.
+					m_startAngle = Properties.Set(ShareUtils.ReduceAngle(StartAnglex), PropertyIndex.StartAngle);
 				}
 			}
 			if (wasReadForDifferentialLoad && !hasBeenLoaded)
@@ -674,11 +673,12 @@ namespace DravoTec.WinForms.Gauge
 				hasBeenLoaded = reader.Read("SweepAngle", ref SweepAnglex);
 				if (hasBeenLoaded)
 				{
-					m_sweepAngle = Properties.Set(SweepAnglex, PropertyIndex.SweepAngle);
+					m_sweepAngle = Properties.Set(ShareUtils.ReduceSweepAngle(SweepAnglex), PropertyIndex.SweepAngle);
 				}
 			}
 			if (wasReadForDifferentialLoad && !hasBeenLoaded)
 				ResetSweepAngle();
+			m_calculator.ResetComputation();
 			hasBeenLoaded = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Cap))
 			{
