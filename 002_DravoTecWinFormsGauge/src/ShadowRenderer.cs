@@ -240,7 +240,7 @@ namespace DravoTec.WinForms.Gauge
 			// filled shadow.
 			if ( !cacheItem.HasThickness )
 			{
-				using (Pen pen = new Pen(this.Color))
+				using (Pen pen = new Pen(this.Color, cacheItem.PixelSize))
 				{
 					g.PaintPath(null, pen, cacheItem.Path);
 				}
