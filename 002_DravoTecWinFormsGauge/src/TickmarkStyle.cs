@@ -779,7 +779,7 @@ namespace DravoTec.WinForms.Gauge
 			{
 				// Built only so that s_hash is filled before the loop below reads it; the instance
 				// is discarded.
-				TickmarkStyle thisStyle = new TickmarkStyle("DummyStyle");
+				TickmarkStyle thisStyle = new TickmarkStyle("Tickmark01_1");
 				m_nativeStyle = NativeStyle.Tickmark01_1;
 				foreach (DictionaryEntry de in s_hash)
 					if ((NativeStyle)de.Value == NativeStyle.Tickmark01_1)
@@ -854,9 +854,10 @@ namespace DravoTec.WinForms.Gauge
 
 		void SysaVo.WinForms.Internal.IPersistable.Save(SysaVo.WinForms.Internal.IPersistWriter writer)
 		{
-			// The native style is written as its underlying number, and the name as stored,
-			// untrimmed.
-			writer.WriteEnum("NativeStyle", (ulong)((NativeStyle)m_nativeStyle), typeof(NativeStyle));
+			// The native style is written as its underlying number, Tickmark01_1 for a custom
+			// style, and the name as stored, untrimmed.
+			UpdateDefaultStyle();
+			writer.WriteEnum("NativeStyle", m_nativeStyle == null ? (ulong)NativeStyle.Tickmark01_1 : (ulong)((NativeStyle)m_nativeStyle), typeof(NativeStyle));
 			writer.Write("Name", m_styleName);
 		}
 		#endregion
