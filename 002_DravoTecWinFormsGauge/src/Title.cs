@@ -323,8 +323,8 @@ namespace DravoTec.WinForms.Gauge
       set
       {
         // The previous own font is disposed before it is replaced. Assigning the same instance
-        // again would leave it disposed.
-        if (m_font != null)
+        // again keeps it undisposed.
+        if (m_font != null && !object.ReferenceEquals ( m_font, value ))
           m_font.Dispose ();
 
         // A null value clears the own font, and the getter then falls back to the inherited font.
