@@ -74,6 +74,8 @@ namespace DravoTec.WinForms.Gauge.Tree
 			this.ResetLeftAndRightMostBoundingBoxes();
 			foreach (LeafBoundingBox boundingBox in m_set)
 			{
+				if (!boundingBox.IsLeafVisible)
+					continue;
 				if (m_leftMostBoundingBox == null)
 				{
 					m_leftMostBoundingBox = boundingBox;
@@ -81,8 +83,8 @@ namespace DravoTec.WinForms.Gauge.Tree
 				else
 				{
 					RectangleF rect = boundingBox.Bounds;
-					// Hidden leaves report empty bounds at (0,0), so their Left of 0 can still win
-					// here. The getters recompute only when the cached entry itself is hidden.
+					// Hidden leaves report empty bounds at (0,0), so they are skipped above.
+					// The getters recompute only when the cached entry itself is hidden.
 					if (rect.Left < m_leftMostBoundingBox.Bounds.Left)
 					{
 						m_leftMostBoundingBox = boundingBox;
