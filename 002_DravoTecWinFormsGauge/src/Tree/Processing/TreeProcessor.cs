@@ -253,6 +253,10 @@ namespace DravoTec.WinForms.Gauge.Tree.Processing
             if (cachedBmp != null)
             {
                 this.DrawImage(cachedBmp);
+                if (cacheType == LayerCacheType.Compressed)
+                {
+                    cachedBmp.Dispose();
+                }
             }
         }
 
