@@ -375,6 +375,10 @@ namespace DravoTec.WinForms.Gauge.Tree
             {
                 this.Visible = false;
             }
+            else
+            {
+                this.Visible = true;
+            }
 
 			base.OnUpdate(e);
 		}
