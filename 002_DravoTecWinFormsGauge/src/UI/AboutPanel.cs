@@ -67,6 +67,7 @@ namespace DravoTec.WinForms.Gauge.UI
 		protected override void OnPaint(PaintEventArgs e)
 		{
 			base.OnPaint(e);
+      m_bitmapStream.Position = 0;
       using (Bitmap bitmap = new Bitmap(m_bitmapStream))
       {
         e.Graphics.DrawImage(bitmap, Gap, Gap, bitmap.Width, bitmap.Height);
