@@ -224,9 +224,8 @@ namespace DravoTec.WinForms.Gauge
 				bool foundDecSeparator = false;
 				string tail = string.Empty;
 				// This splits off any non-digit suffix after the decimals, such as a currency
-				// symbol or "E+005", so only the digits are trimmed. Percentages skip the split,
-				// so any trailing '%' blocks the trimming.
-				if (FormatType != ValueFormatType.Percentage)
+				// symbol, "E+005" or a trailing '%', so only the digits are trimmed.
+				if (FormatType != ValueFormatType.Custom)
 				{
 					for (int n = 0; n < ret.Length; n++)
 					{
