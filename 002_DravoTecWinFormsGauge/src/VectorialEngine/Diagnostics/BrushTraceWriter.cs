@@ -49,16 +49,16 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Diagnostics
 			// Saved state is restored below, so the unit-space transforms do not leak into the
 			// crosses drawn afterwards.
 			object state = g.Save();
-			g.TranslateTransform(offsetStart.X, offsetStart.Y, MatrixOrder.Append);
+			g.TranslateTransform(offsetStart.X, offsetStart.Y, MatrixOrder.Prepend);
 			// AngleInRadian throws when the two points coincide.
 			float angle = (float)(EngineUtils.AngleInRadian(offsetStart, offsetEnd) * 180/Math.PI);
-			g.RotateTransform(angle, MatrixOrder.Append);
+			g.RotateTransform(angle, MatrixOrder.Prepend);
 
 			float length = EngineUtils.Distance(offsetStart, offsetEnd);
 			// Scaling by the length means pen widths and font sizes are divided by length to stay
 			// constant on screen. For example, length 200 gives a 1/200 pen width, which is one
 			// pixel after scaling.
-			g.ScaleTransform(length, length, MatrixOrder.Append);
+			g.ScaleTransform(length, length, MatrixOrder.Prepend);
 
 			ColorBlend blend = m_brush.CreateAdjustedColorBlend(m_shape, 0, null);
 			g.PaintRectangle(Brushes.White, null, new RectangleF(new PointF(0, -0.03f), new SizeF(1, 0.06f)));
