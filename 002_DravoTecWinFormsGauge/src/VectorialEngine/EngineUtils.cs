@@ -85,7 +85,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 			for (; i < path.Length; i++)
 			{
 				char c = path[i];
-				if ((c >= '0' && c <= '9') || c == '.' || (c == '-' && i == j))
+				if ((c >= '0' && c <= '9') || c == '.' || c == '-')
 					break;
 			}
 
