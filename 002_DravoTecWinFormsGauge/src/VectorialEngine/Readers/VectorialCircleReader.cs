@@ -1,4 +1,5 @@
 using System.Drawing;
+using System.Globalization;
 using System.Xml;
 
 namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
@@ -29,14 +30,14 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 				switch(xmlReader.Name)
 				{
 					case "cx":
-						center.X = float.Parse(xmlReader.Value);
+						center.X = float.Parse(xmlReader.Value, CultureInfo.InvariantCulture);
 						break;
 					case "cy":
-						center.Y = float.Parse(xmlReader.Value);
+						center.Y = float.Parse(xmlReader.Value, CultureInfo.InvariantCulture);
 						break;
 					case "r":
 						// The radius is stored as a diameter, so r = 5 gives a size of 10 by 10.
-						size.Width = size.Height = float.Parse(xmlReader.Value) * 2;
+						size.Width = size.Height = float.Parse(xmlReader.Value, CultureInfo.InvariantCulture) * 2;
 						break;
 					default:
 						ProcessSvgAttribute(xmlReader.Name, xmlReader.Value, groupInfo);
