@@ -235,7 +235,8 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 			base.Dispose ();
 			// The path is disposed after the base class, and may be null after a Load that had no
 			// Path.
-			m_path.Dispose();
+			if (m_path != null)
+				m_path.Dispose();
 		}
 		#endregion
 
