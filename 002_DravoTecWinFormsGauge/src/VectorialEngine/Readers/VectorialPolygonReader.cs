@@ -37,10 +37,10 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 			do
 			{
 				string name = xmlReader.Name;
-				//there shouldn't be white spaces and newlines in the points attributes
+				//newlines and tabs in the points attributes are treated as spaces, "\r\n" as one
 				string val = xmlReader.Value.Replace("\r", string.Empty);
-				val = val.Replace("\n", string.Empty);
-				val = val.Replace("\t", string.Empty);
+				val = val.Replace("\n", " ");
+				val = val.Replace("\t", " ");
 				switch (name)
 				{
 
