@@ -1,5 +1,6 @@
 using System.Xml;
 using System.Drawing;
+using System.Globalization;
 
 using SysaVo.WinForms.Internal;
 
@@ -40,16 +41,16 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 				switch (xmlReader.Name)
 				{
 					case "x":
-						rect.X = float.Parse(val);
+						rect.X = float.Parse(val, CultureInfo.InvariantCulture);
 						break;
 					case "y":
-						rect.Y = float.Parse(val);
+						rect.Y = float.Parse(val, CultureInfo.InvariantCulture);
 						break;
 					case "width":
-						rect.Width = float.Parse(val);
+						rect.Width = float.Parse(val, CultureInfo.InvariantCulture);
 						break;
 					case "height":
-						rect.Height = float.Parse(val);
+						rect.Height = float.Parse(val, CultureInfo.InvariantCulture);
 						break;
 					default:
 						// Attributes other than x, y, width and height, including any corner
