@@ -92,6 +92,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 				gp.AddLine(inner.Right, m_rect.Bottom, inner.X, m_rect.Bottom);
 				ellipse.X = m_rect.X;
 				gp.AddArc(ellipse, 90, 90);
+				gp.CloseFigure();
 			}
 			return gp;
 		}
