@@ -111,7 +111,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 			string stroke = EngineUtils.GetStyleValue(style, "stroke:");
 			if (opacity != null)
 			{
-				float transparency = System.Single.Parse(opacity);
+				float transparency = System.Single.Parse(opacity, System.Globalization.CultureInfo.InvariantCulture);
 				State.SetOpacity(new VectorialOpacity(transparency));
 			}
             else
@@ -149,7 +149,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 			float strokeWidth = 1f;
 			string sw = EngineUtils.GetStyleValue(style, "stroke-width:");
 			if (sw != null)
-				strokeWidth = System.Single.Parse(sw);
+				strokeWidth = System.Single.Parse(sw, System.Globalization.CultureInfo.InvariantCulture);
 			if (penColor != Color.Empty)
 			{
 				State.SetPen(new PenState(Color.FromArgb(State.Opacity.AlphaTransparency, penColor), strokeWidth));
