@@ -21,8 +21,8 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 	{
         public VectorialShapeState()
         {
-            // The constructor starts at Normal, but ResetBlendingMode and a partial Load fall back
-            // to Screen, so a new shape and a reset one differ.
+            // The constructor starts at Normal, the same default that ResetBlendingMode and a
+            // partial Load fall back to.
             m_blendingMode = AdobeBlendingMode.Normal;
             // Goes through ResetMasks so the Masks slot is marked as reset to None, not only the
             // field.
@@ -472,9 +472,9 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
         [EditorBrowsable(EditorBrowsableState.Never)]
         public void ResetBlendingMode()
         {
-            // Resets to Screen, not to the Normal used by the constructor; a partial Load with no
-            // BlendingMode value therefore gives Screen.
-            this.m_blendingMode = this.Properties.Reset<AdobeBlendingMode>(PropertyIndex.BlendingMode, AdobeBlendingMode.Screen);
+            // Resets to the Normal used by the constructor; a partial Load with no
+            // BlendingMode value therefore gives Normal.
+            this.m_blendingMode = this.Properties.Reset<AdobeBlendingMode>(PropertyIndex.BlendingMode, AdobeBlendingMode.Normal);
         }
 
         private VectorialShapeFlags m_flags;
