@@ -262,7 +262,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Serialization
 					Trace.WriteLine(string.Format("{0} was loaded.", svgFile.FullName));
 				}
 				
-				using (FileStream fs = fi.OpenWrite())
+				using (FileStream fs = fi.Open(FileMode.Create, FileAccess.Write))
 				{
 					session.SvgSerializationWatch.Start();
 					session.Serializer.Serialize(imageState, fs);
