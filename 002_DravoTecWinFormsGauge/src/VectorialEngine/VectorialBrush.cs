@@ -443,11 +443,10 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 				}
 			}
 
-			// Unlike Id and Transform, a missing StopInfos entry leaves the collection null rather
-			// than empty, so later callers of StopInfos must handle null.
+			// A missing StopInfos entry leaves an empty collection.
 			if (useDefaultProperties && !read)
 			{
-				m_stopInfos = null;
+				m_stopInfos = new StopInfoCollection();
 			}
 		}
 
