@@ -5,6 +5,7 @@ using System.Reflection;
 using System.Drawing.Drawing2D;
 using System.Collections;
 using System.Xml;
+using System.Globalization;
 using System.Drawing;
 using System.Security.Cryptography;
 using SysaVo.WinForms.Internal;
@@ -175,18 +176,18 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 				switch(name)
 				{
 					case "x1":
-						m_start.X = float.Parse(value);
+						m_start.X = float.Parse(value, CultureInfo.InvariantCulture);
 						// continue skips the generic attribute handling, so the coordinate
 						// attributes are not processed twice.
 						continue;
 					case "y1":
-						m_start.Y = float.Parse(value);
+						m_start.Y = float.Parse(value, CultureInfo.InvariantCulture);
 						continue;
 					case "x2":
-						m_end.X = float.Parse(value);
+						m_end.X = float.Parse(value, CultureInfo.InvariantCulture);
 						continue;
 					case "y2":
-						m_end.Y = float.Parse(value);
+						m_end.Y = float.Parse(value, CultureInfo.InvariantCulture);
 						continue;
 				}
 
