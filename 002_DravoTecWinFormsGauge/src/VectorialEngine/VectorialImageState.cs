@@ -7,6 +7,7 @@ using global::System.Collections;
 using global::System.Collections.Generic;
 using global::System.Drawing.Drawing2D;
 using global::System.Diagnostics;
+using global::System.Globalization;
 using global::DravoTec.WinForms.Gauge.VectorialEngine.Readers;
 using global::DravoTec.WinForms.Gauge.VectorialEngine.Serialization;
 using global::SysaVo.WinForms.Internal;
@@ -352,8 +353,8 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 		private void ProcessAttributes(XmlReader xmlReader)
 		{
 			// SvgSize is set only when the root has attributes; missing width or height stays 0.
-			// Values are parsed with the current culture, so a comma-decimal culture can reject
-			// "12.5".
+			// Values are parsed with the invariant culture, so "12.5" reads the same under any
+			// culture.
 			if (xmlReader.MoveToFirstAttribute())
 			{
 				SizeF size = SizeF.Empty;
@@ -362,10 +363,10 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 					switch (xmlReader.Name)
 					{
 						case "width" :
-							size.Width = float.Parse(xmlReader.Value);
+							size.Width = float.Parse(xmlReader.Value, CultureInfo.InvariantCulture);
 							break;
 						case "height" :
-							size.Height = float.Parse(xmlReader.Value);
+							size.Height = float.Parse(xmlReader.Value, CultureInfo.InvariantCulture);
 							break;
 					}
 				}
@@ -385,7 +386,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
                 return;
             }
 
-            bool metadataProcessed = false;
+            bool metadataProcessed = xmlReader.IsEmptyElement;
             
             List<PreferredLocationMetaDatum> preferredLocations = this.PreferredLocation.MetaData;
             // Runs until the element named metadata is seen again, meaning its end tag; an
@@ -399,6 +400,10 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
                         metadataProcessed = true;
                         break;
                     case "anchor" :
+                        if (xmlReader.NodeType != XmlNodeType.Element)
+                        {
+                            break;
+                        }
                         
                         //retrieve the target of the preferred location definition.
                         string preferredLocationTarget = xmlReader.GetAttribute("target");
@@ -416,7 +421,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
                         string[] pointCoordinates = preferredLocationValue.Split(new char[] { ',' });
 
                         global::System.Drawing.PointF locationPoint = new PointF(
-                            float.Parse(pointCoordinates[0]), float.Parse(pointCoordinates[1])
+                            float.Parse(pointCoordinates[0], CultureInfo.InvariantCulture), float.Parse(pointCoordinates[1], CultureInfo.InvariantCulture)
                             );
 
                         //Appends the new lcoation.
