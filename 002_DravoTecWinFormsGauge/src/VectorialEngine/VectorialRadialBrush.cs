@@ -6,6 +6,7 @@ using System.Drawing.Drawing2D;
 using System.Security.Permissions;
 using System.Reflection;
 using System.IO;
+using System.Globalization;
 
 using SysaVo.WinForms.Internal;
 
@@ -143,19 +144,19 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 				switch (name)
 				{
 					case "cx":
-						m_center.X = float.Parse(val);
+						m_center.X = float.Parse(val, CultureInfo.InvariantCulture);
 						break;
 					case "cy":
-						m_center.Y = float.Parse(val);
+						m_center.Y = float.Parse(val, CultureInfo.InvariantCulture);
 						break;
 					case "r":
-						m_radius = float.Parse(val);
+						m_radius = float.Parse(val, CultureInfo.InvariantCulture);
 						break;
 					case "fx":
-						m_focus.X = float.Parse(val);
+						m_focus.X = float.Parse(val, CultureInfo.InvariantCulture);
 						break;
 					case "fy":
-						m_focus.Y = float.Parse(val);
+						m_focus.Y = float.Parse(val, CultureInfo.InvariantCulture);
 						break;
 					default:
 						// Attributes other than cx, cy, r, fx and fy are passed to the shared
