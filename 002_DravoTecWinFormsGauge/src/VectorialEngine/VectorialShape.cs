@@ -388,9 +388,9 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 				switch (attName)
 				{
 					case "offset":
-						// Uses the current culture, so a comma-decimal culture can misread offsets
-						// such as "0.5".
-						this.Offset = float.Parse(xmlReader.Value);
+						// Uses the invariant culture, so offsets such as "0.5" read the same in
+						// every culture.
+						this.Offset = float.Parse(xmlReader.Value, System.Globalization.CultureInfo.InvariantCulture);
 						break;
 					case "style" :
 						value = xmlReader.Value;
@@ -401,7 +401,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 						{
 							// The stop opacity is kept only when the style gives it; otherwise the
 							// default full opacity stays.
-							this.Opacity = new VectorialOpacity(float.Parse(opacity));
+							this.Opacity = new VectorialOpacity(float.Parse(opacity, System.Globalization.CultureInfo.InvariantCulture));
 						}
 						break;
 				}
