@@ -59,6 +59,7 @@ namespace SysaVo.WinForms.Internal {
 		/// </summary>
 		private void OnSelected(object sender, CommandsEventArgs e) {
 			_nID = e.nID;
+			_bDrop = false;
 			Refresh();
 
 			OnSelectionChangeCommitted(EventArgs.Empty);
