@@ -200,11 +200,11 @@ namespace SysaVo.WinForms.Internal {
                 else {
                     // Consecutive entries without a command collapse into the first one, so a
                     // grid's trailing empty slots yield at most one item.
-                    if (bLastEmpty) {
+                    if ((bLastEmpty && (nCmd == -1))) {
                         continue;
                     }
                 }
-                bLastEmpty = (cmd == null);
+                bLastEmpty = (nCmd == -1);
                 CommandMenuItem cmi = new CommandMenuItem(cmds, menuState, cmd, nCmd);
                 // Index keeps the slot position, counting skipped slots, not the position in
                 // menuItems.
@@ -250,6 +250,9 @@ namespace SysaVo.WinForms.Internal {
                 nID = -nID;
             }
             if ((this.menuState.handler != null)) {
+                if ((this.command == null)) {
+                    return;
+                }
                 object sender = null;
                 CommandsEventArgs args = null;
                 // An internal handler gets the unnegated id and a null sender.
