@@ -213,6 +213,7 @@ namespace SysaVo.WinForms.Internal
 			parent.MouseClick -= new MouseEventHandler(OnOwnerMouseClick);
 			parent.Move -= new EventHandler(OnOwnerFormMove);
 			((Control)this.owner).MouseClick -= new MouseEventHandler(OnOwnerMouseClick);
+			((Control)this.owner).VisibleChanged -= new EventHandler(ContextMenu_VisibleChanged);
 		}
 
 		internal void OnOwnerFormMove(object sender, EventArgs e)
