@@ -203,9 +203,11 @@ namespace SysaVo.WinForms.Internal
 		public void DrawString(string s, Font font, Brush brush, System.Drawing.RectangleF r, StringFormat format)
 		{
 			SizeF size = Graphics.MeasureString(s, font, r.Size, format);
-            // The anchor is the rectangle's top-left corner; the rectangle's own size only limits
-            // how the text wraps.
-            MeasureString(r.X, r.Y, size, format.Alignment, format.LineAlignment);
+            // The anchor is the rectangle's point that matches the alignment; the rectangle's own
+            // size also limits how the text wraps.
+            float ax = format.Alignment == StringAlignment.Near ? r.X : format.Alignment == StringAlignment.Far ? r.Right : r.X + r.Width / 2;
+            float ay = format.LineAlignment == StringAlignment.Near ? r.Y : format.LineAlignment == StringAlignment.Far ? r.Bottom : r.Y + r.Height / 2;
+            MeasureString(ax, ay, size, format.Alignment, format.LineAlignment);
 		}
 
 		public void DrawString(string s, Font font, Brush brush, float x, float y, StringFormat format)
