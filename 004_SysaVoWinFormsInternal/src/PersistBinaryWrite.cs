@@ -329,10 +329,10 @@ namespace SysaVo.WinForms.Internal
 					lb.Write(typeAssembly.GetName().Name);
 			}
 
-			string ns = type.Namespace;
+			string ns = type.Namespace ?? string.Empty;
 			// Strips the namespace and its dot, so nested types keep their "Outer+Inner" form. A
-			// type with no namespace makes ns null here.
-			string name = type.FullName.Substring(ns.Length + 1);
+			// type with no namespace writes an empty namespace and its full name.
+			string name = ns.Length == 0 ? type.FullName : type.FullName.Substring(ns.Length + 1);
 			lb.Write(ns);
 			lb.Write(name);
 
