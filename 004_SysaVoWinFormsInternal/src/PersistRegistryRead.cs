@@ -84,7 +84,8 @@ namespace SysaVo.WinForms.Internal
         public override void Close()
         {
             base.Close();
-            m_key.Close();
+            if (m_key != null)
+                m_key.Close();
         }
 
         public override bool Start(object mainObject, string signature)
