@@ -425,8 +425,10 @@ namespace SysaVo.WinForms.Internal
 			{
 				if (Enum.GetUnderlyingType(enumType) == typeof(int))
 					enumVal = (ulong)(int)Enum.Parse(enumType, number, true);
+				else if (Enum.GetUnderlyingType(enumType) == typeof(ulong))
+					enumVal = Convert.ToUInt64(Enum.Parse(enumType, number, true));
 				else
-					enumVal = (ulong)(long)Enum.Parse(enumType, number, true);
+					enumVal = (ulong)Convert.ToInt64(Enum.Parse(enumType, number, true));
 
 				wasRead = true;
 				return enumVal;
@@ -559,6 +561,9 @@ namespace SysaVo.WinForms.Internal
 		public void CloseElement()
 		{
 			ElementScope node = nodes.Pop();
+
+			if (node != null && node.ownsAssembly)
+				classAssemblies.Pop();
 
 			if (node != null)
 				CollapseNode(node.Node);
