@@ -78,7 +78,11 @@ namespace SysaVo.WinForms.Internal
 			this.expanded = false;
 			
 			if (this.xr.MoveToContent() != XmlNodeType.Text)
+			{
+				if (name != null && this.xr.NodeType == XmlNodeType.EndElement)
+					this.xr.Read();
 				return null;
+			}
 
 			result = this.xr.Value;
 			// With a null name the caller is positioned already and stays inside; only a looked-up
@@ -197,7 +201,7 @@ namespace SysaVo.WinForms.Internal
 
 				// An empty element counts as a child only when it carries attributes, since it has
 				// nothing else to read.
-				return r.AttributeCount > 0;
+				return r.AttributeCount > 0 || ((IEnumerator)this).MoveNext();
 			}
 
 			void IEnumerator.Reset()
