@@ -21,6 +21,7 @@ namespace SysaVo.WinForms.Internal
         private XmlWriter m_writer;
         private Stack<XmlElementState> m_path;
         private Stack<Assembly> m_assemblies;
+        private Stack<bool> m_writtenPushes;
         
 
         /// <summary>
@@ -35,6 +36,7 @@ namespace SysaVo.WinForms.Internal
             Style = PersistableStyle.HumanReadable;
             m_path = new Stack<XmlElementState>();
             m_assemblies = new Stack<Assembly>();
+            m_writtenPushes = new Stack<bool>();
             // A null culture falls back to the current culture. That culture is used to lowercase
             // element names and to format indexes and converted values.
             Culture = culture ?? CultureInfo.CurrentCulture;
@@ -55,6 +57,7 @@ namespace SysaVo.WinForms.Internal
 
             m_path.Clear();
             m_assemblies.Clear();
+            m_writtenPushes.Clear();
             m_assemblies.Push(MainAssembly);
 
             return true;
@@ -100,6 +103,8 @@ namespace SysaVo.WinForms.Internal
             if (0 == m_path.Count)
             {
                 m_writer.WriteEndElement();
+                if (0 < m_writtenPushes.Count && m_writtenPushes.Pop())
+                    m_assemblies.Pop();
                 return true;
             }
 
@@ -107,6 +112,8 @@ namespace SysaVo.WinForms.Internal
             {
                 WriteAttributesAndContentNewLine();
                 m_writer.WriteEndElement();
+                if (0 < m_writtenPushes.Count && m_writtenPushes.Pop())
+                    m_assemblies.Pop();
                 return true;
             }
 
@@ -124,7 +131,7 @@ namespace SysaVo.WinForms.Internal
             {
                 WriteAttributesAndContentNewLine();
                 // A null value becomes an empty element rather than being skipped.
-                m_writer.WriteElementString(propertyName.ToLower(Culture), (value ?? string.Empty).ToString());
+                m_writer.WriteElementString(propertyName.ToLower(Culture), Convert.ToString(value ?? string.Empty, Culture));
             }
         }
 
@@ -141,6 +148,7 @@ namespace SysaVo.WinForms.Internal
                 {
                     //new element
                     m_writer.WriteStartElement(records[index].ElementName);
+                    m_writtenPushes.Push(records[index].PushesAssembly);
 
                     if (records[index].Attributes != null)
                     {
