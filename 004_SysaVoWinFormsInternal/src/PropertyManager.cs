@@ -460,10 +460,12 @@ namespace SysaVo.WinForms.Internal
 				int count = 0;
 				foreach (var value in collection)
 				{
-					// Uses a hard cast, unlike the save path, so every item must be a container
-					// here or an InvalidCastException is thrown.
-					var container = (IPropertyManagerContainer) value;
-					container.RestorePropertyManagers(savedPropertyManagers, level + 1, count++, reverseOperations);
+					// Like the save path, items that are not containers are skipped and take no index.
+					var container = value as IPropertyManagerContainer;
+					if (container != null)
+					{
+						container.RestorePropertyManagers(savedPropertyManagers, level + 1, count++, reverseOperations);
+					}
 				}
 			}
 
@@ -480,8 +482,11 @@ namespace SysaVo.WinForms.Internal
 				}
 				foreach (var value in collection)
 				{
-					var container = (IPropertyManagerContainer) value;
-					container.ResetDirty();
+					var container = value as IPropertyManagerContainer;
+					if (container != null)
+					{
+						container.ResetDirty();
+					}
 				}
 			}
 
@@ -498,8 +503,11 @@ namespace SysaVo.WinForms.Internal
 				}
 				foreach (var value in collection)
 				{
-					var container = (IPropertyManagerContainer) value;
-					container.MakeSetDirty();
+					var container = value as IPropertyManagerContainer;
+					if (container != null)
+					{
+						container.MakeSetDirty();
+					}
 				}
 			}
 		}
