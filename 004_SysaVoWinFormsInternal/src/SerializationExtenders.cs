@@ -286,7 +286,7 @@ namespace SysaVo.WinForms.Internal {
                     } else if(type.IsEnum) {
                         // Enums are widened to ulong whatever their underlying type. The Read side
                         // rebuilds them with Enum.ToObject against the same type.
-                        writer.WriteEnum(propertyName, Convert.ToUInt64(value), type);
+                        writer.WriteEnum(propertyName, (Type.GetTypeCode(Enum.GetUnderlyingType(type)) == TypeCode.UInt64) ? Convert.ToUInt64(value) : unchecked((ulong)Convert.ToInt64(value)), type);
                     } else if(typeof(System.Collections.ICollection).IsAssignableFrom(type)) {
                         writer.WriteCollection(propertyName, (System.Collections.ICollection)value, type, type.GetElementType());
                     } else if((type == typeof(System.Globalization.CultureInfo))) {
@@ -585,7 +585,10 @@ namespace SysaVo.WinForms.Internal {
         public static IDictionary ReadDictionary(this IPersistReader reader, string propertyName, IDictionary dictionary, Type keyType, Type valueType, out bool wasRead) {
             wasRead = true;
             int count = 0;
-            reader.OpenElement(propertyName);
+            if(!reader.OpenElement(propertyName)) {
+                wasRead = false;
+                return dictionary;
+            }
             // A missing "Count" leaves count at 0, so the dictionary is created or cleared but
             // gets no items.
             reader.Read("Count", ref count);
