@@ -503,10 +503,15 @@ namespace SysaVo.WinForms.Internal
     public sealed class PersistInit : SerializerBase, IPersistReader
     {
         /// <summary>
-        /// Keys are hash codes, so two different objects whose hash codes are equal are treated as
-        /// the same one and only the first is walked.
+        /// Objects already walked, compared by reference.
         /// </summary>
-        System.Collections.Generic.Dictionary<long, object> objects;
+        System.Collections.Generic.Dictionary<object, object> objects;
+
+        private sealed class IdentityComparer : System.Collections.Generic.IEqualityComparer<object>
+        {
+            bool System.Collections.Generic.IEqualityComparer<object>.Equals(object x, object y) { return ReferenceEquals(x, y); }
+            int System.Collections.Generic.IEqualityComparer<object>.GetHashCode(object obj) { return System.Runtime.CompilerServices.RuntimeHelpers.GetHashCode(obj); }
+        }
 
         /// <summary>
         /// Initializes an instance.
@@ -523,7 +528,7 @@ namespace SysaVo.WinForms.Internal
         public PersistInit(PersistableStyle flags)
         {
             this.Style = flags;
-            this.objects = new System.Collections.Generic.Dictionary<long, object>();
+            this.objects = new System.Collections.Generic.Dictionary<object, object>(new IdentityComparer());
         }
 
         /// <summary>
@@ -761,10 +766,9 @@ namespace SysaVo.WinForms.Internal
             // The lookup runs before Load, so shared references and cycles are loaded only once
             // and cannot recurse forever.
             if (reference == null) return null;
-            // A reference seen before returns the object stored for its hash code and is not
-            // loaded again.
-            if (objects.TryGetValue(reference.GetHashCode(), out result)) return result;
-            objects.Add(reference.GetHashCode(), reference);
+            // A reference seen before returns the same object and is not loaded again.
+            if (objects.TryGetValue(reference, out result)) return result;
+            objects.Add(reference, reference);
             IPersistable p = reference as IPersistable;
             if (p != null) p.Load(this);
             return reference;
