@@ -318,6 +318,8 @@ namespace SysaVo.WinForms
                 }
                 if (pvRestoreOldValues && !found) ResetFlags();
             }
+            UpdateFlagMakeAbsolute();
+            UpdateLinkHasUrls();
         }
 
         private bool ShouldSerializeUrl()
