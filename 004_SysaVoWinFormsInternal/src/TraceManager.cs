@@ -49,9 +49,10 @@ namespace SysaVo.WinForms.Internal
         [Conditional("TRACE")]
         public static void TraceEvent(TraceEventType eventType, int id, Exception e, string titleFormat, params object[] args) 
         {
-            // The exception text is appended to the format string, so any braces in it are read as
-            // format placeholders.
-            TraceEvent(eventType, id, titleFormat + "\n" + e.ToString(), args);
+            // The title is formatted with its arguments first, and the exception text is passed as an
+            // argument, so any braces in it are kept as written.
+            string title = args == null ? titleFormat : string.Format(titleFormat, args);
+            TraceEvent(eventType, id, "{0}", title + "\n" + e.ToString());
         }
 
         [Conditional("TRACE")]
