@@ -272,9 +272,12 @@ namespace SysaVo.WinForms.Internal
                         break;
 
                     case OperationKind.Swap2:
-                        T temp = target[operation.Index];
-                        target[operation.Index] = target[operation.Index2];
-                        target[operation.Index2] = temp;
+                        if (operation.Index < target.Count && operation.Index2 < target.Count)
+                        {
+                            T temp = target[operation.Index];
+                            target[operation.Index] = target[operation.Index2];
+                            target[operation.Index2] = temp;
+                        }
                         break;
                 }
             }
@@ -484,7 +487,8 @@ namespace SysaVo.WinForms.Internal
                                 inserted.MakeSetDirty();
                             }
                         }
-                        else if (reverseOperations && operation.Code == OperationKind.Swap2)
+                        else if (reverseOperations && operation.Code == OperationKind.Swap2
+                            && operation.Index < buffer.Count && operation.Index2 < buffer.Count)
                         {
                             T temp = buffer[operation.Index];
                             buffer[operation.Index] = buffer[operation.Index2];
