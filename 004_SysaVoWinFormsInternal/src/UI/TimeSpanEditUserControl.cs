@@ -563,7 +563,7 @@ namespace SysaVo.WinForms.Internal.UI
 
 			// KeyPress is always marked handled, so non-digits are swallowed and the display text
 			// can only change through PopulateDisplay.
-			if ( char.IsNumber( c ) )
+			if ( c >= '0' && c <= '9' )
 				SetValueOfSelectedSegmentValue( c, m_txtDisplay.SelectionStart );
 
 			e.Handled = true;
