@@ -36,8 +36,8 @@ namespace SysaVo.WinForms.Internal.Vector
             while (index < this.shapes.Count)
             {
                 shape = this.shapes[index];
-                // Every child must have a Dock value set; the cast fails on a child without one.
-                dock = (DockPanel.Dock)shape.m_parentData;
+                // A child without a Dock value set fills the remaining space.
+                dock = shape.m_parentData is DockPanel.Dock ? (DockPanel.Dock)shape.m_parentData : DockPanel.Dock.Fill;
                 childBounds = bounds;
                 size = shape.m_size.ResolveSize(bounds);
                 // Left and Right carry the Vertical bit and take a column; Top and Bottom carry
