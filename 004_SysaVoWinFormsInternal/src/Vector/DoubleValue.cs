@@ -8,8 +8,8 @@ namespace SysaVo.WinForms.Internal.Vector
 		private double value;
 		public override bool AddChild(object child)
 		{
-			// Parses with the current culture and throws on text that is not a number.
-			value = double.Parse(child.ToString());
+			// Parses with the invariant culture and throws on text that is not a number.
+			value = double.Parse(child.ToString(), System.Globalization.CultureInfo.InvariantCulture);
 			return true;
 		}
 
