@@ -361,9 +361,9 @@ namespace SysaVo.WinForms.Internal.Vector
                             realBounds.Offset(loc);
                         }
                         realBounds = VectorUtils.ApplyMargin(realBounds, shape.m_margins);
-                        // The path is built from the cell bounds, not the offset and
-                        // margin-adjusted rectangle above.
-                        grPath = shape.GetPath(g, ref orig, ref bounds);
+                        // The path is built from the offset and margin-adjusted rectangle above,
+                        // matching where the shape is drawn.
+                        grPath = shape.GetPath(g, ref orig, ref realBounds);
                         // Each rounded rectangle replaces the previous result, so only the last
                         // one in child order forms the clip.
                         retVal = grPath;
