@@ -53,6 +53,11 @@ namespace SysaVo.WinForms.Internal.Vector
 				case "Source":
 					// Any value is turned into a path with ToString; a null value throws.
 					string source = val.ToString();
+					if(brush != null && source != mSource)
+					{
+						brush.Dispose();
+						brush = null;
+					} // if
 					mSource = source;
 					break;
 				default:
