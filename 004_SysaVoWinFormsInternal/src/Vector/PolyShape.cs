@@ -60,10 +60,16 @@ namespace SysaVo.WinForms.Internal.Vector {
 		public override void Paint(IGraphicsEx graphics,ref System.Drawing.RectangleF rect,System.Drawing.Brush brush,System.Drawing.Pen pen,ShapePaintInfo info ) {
 			var open = ((m_flags & Flags.Open) != 0);
 
-			// Float points are always painted as a closed polygon; the open flag only affects
-			// integer points.
+			// Float points are painted as a closed polygon unless the shape is open; an open
+			// shape is drawn as a polyline through the rounded integer points, only with a pen.
 			if (m_points != null) {
-				graphics.PaintPolygon(brush,pen,m_points);
+				if (open) {
+					if (pen != null)
+						graphics.DrawPolyLine(pen,Array.ConvertAll(m_points,System.Drawing.Point.Round));
+				}
+				else {
+					graphics.PaintPolygon(brush,pen,m_points);
+				}
 			}
 			else if (m_intPoints != null) {
 				if (open) {
