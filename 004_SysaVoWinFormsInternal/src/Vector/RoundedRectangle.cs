@@ -339,9 +339,9 @@ namespace SysaVo.WinForms.Internal.Vector
 
 		public override SizeF Measure(IGraphicsEx gx,SizeF size)
 		{
-			// Measure needs a child; it adds both stroke sides, or 2 when there is no stroke, plus
-			// the margins.
-			SizeF result=this.m_child.Measure(gx,size);
+			// Measure starts from the child's size, or empty without a child; it adds both stroke
+			// sides, or 2 when there is no stroke, plus the margins.
+			SizeF result=(this.m_child!=null)?this.m_child.Measure(gx,size):SizeF.Empty;
 
 			float thickness=(m_strokeThickness*2f);
 			if(thickness==0f)
