@@ -118,7 +118,7 @@ namespace SysaVo.WinForms.Internal.Vector
         dy = bounds.Top + this.center.Y * bounds.Height;
         // The center argument adds an extra pivot offset on top of the stored center.
         dx += center.X * bounds.Width;
-        dy += center.Y * bounds.Width;
+        dy += center.Y * bounds.Height;
         matrix.Translate(-dx, -dy, MatrixOrder.Append);
       }
       // In relative mode the factors are multiplied by the bounds size. For example, 0.5 on a
