@@ -364,6 +364,7 @@ namespace SysaVo.WinForms.Internal.Vector
 					gx.CurrentObject = currentObject;
 				if (t != null)
 					gx.Transform = savedMatrix2;
+				PostPaint(gx);
 				if (m_clip != null)
 				{
 					gx.Clip.Dispose();
