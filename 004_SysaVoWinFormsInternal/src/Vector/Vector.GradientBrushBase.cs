@@ -123,9 +123,9 @@ internal abstract class GradientBrushBase : VectorBrush, IXamlObject
 		if (this.ColorBlend == null && this.stops != null)
 		{
 			bool ascending = true;
-			// The direction is only inferred when there are more than two stops. With two stops
-			// the list is treated as ascending even if its offsets run downward.
-			if (this.stops.Count > 2)
+			// The direction is inferred whenever there are at least two stops, from the offsets
+			// of the first two.
+			if (this.stops.Count >= 2)
 			{
 				ascending = this.stops[0].GetOffset() < this.stops[1].GetOffset();
 			}
@@ -144,14 +144,17 @@ internal abstract class GradientBrushBase : VectorBrush, IXamlObject
 			{
 				if (this.stops[0].GetOffset() != 1f)
 				{
-					// The 1f stop is inserted at index 1, after the first stop rather than before
-					// it, so its colour copies stop 0.
-					this.stops.Insert(1, new GradientStop(1f, this.stops[0].GetColor()));
+					// The 1f stop is inserted at index 0, before the first stop, and its colour
+					// copies stop 0.
+					this.stops.Insert(0, new GradientStop(1f, this.stops[0].GetColor()));
 				}
 				if (this.stops[this.stops.Count - 1].GetOffset() != 0f)
 				{
 					this.stops.Add(new GradientStop(0f, this.stops[this.stops.Count - 1].GetColor()));
 				}
+				// The padded stops run from 1 down to 0; they are turned round so that the
+				// blend positions rise from 0 to 1.
+				this.stops.Reverse();
 			}
 			this.ColorBlend = this.BuildColorBlend(this.stops, this.Reverse, out this.StartColor, out this.EndColor);
 		}
