@@ -171,7 +171,7 @@ namespace SysaVo.WinForms.Internal.Vector
 						xmlReader.Read();
 						xmlReader.MoveToContent();
 					}
-					else if (xmlReader.NodeType == XmlNodeType.Whitespace)
+					else
 					{
 						xmlReader.Read();
 						xmlReader.MoveToContent();
