@@ -275,9 +275,9 @@ namespace DravoTec.WinForms.Gauge
     /// </summary>
     static public Customization.PaletteMappingTarget ConvertToPaletteMappingTarget(string value)
     {
-      // ToLower uses the current culture, so the lowered text can differ from the lowercase case
-      // labels under some cultures.
-      switch (value.ToLower().Trim())
+      // ToLowerInvariant keeps the lowered text equal to the lowercase case labels under every
+      // culture.
+      switch (value.ToLowerInvariant().Trim())
       {
         case "default": return Customization.PaletteMappingTarget.Default;
         case "outsideborder": return Customization.PaletteMappingTarget.OutsideBorder;
@@ -311,7 +311,7 @@ namespace DravoTec.WinForms.Gauge
     /// </summary>
     static public PerformanceSettings ConvertToPerformanceSettings(string value)
     {
-      switch (value.ToLower().Trim())
+      switch (value.ToLowerInvariant().Trim())
       {
         case "none": return PerformanceSettings.None;
         case "doublebuffer": return PerformanceSettings.DoubleBuffer;
@@ -326,7 +326,7 @@ namespace DravoTec.WinForms.Gauge
 
     static public System.Drawing.StringAlignment ConvertToStringAlignment(string value)
     {
-      switch (value.ToLower().Trim())
+      switch (value.ToLowerInvariant().Trim())
       {
         case "near": return System.Drawing.StringAlignment.Near;
         case "center": return System.Drawing.StringAlignment.Center;
@@ -337,7 +337,7 @@ namespace DravoTec.WinForms.Gauge
 
     static public System.Drawing.ContentAlignment ConvertToContentAlignment(string value)
     {
-      switch (value.ToLower().Trim())
+      switch (value.ToLowerInvariant().Trim())
       {
         case "topleft": return System.Drawing.ContentAlignment.TopLeft;
         case "topcenter": return System.Drawing.ContentAlignment.TopCenter;

@@ -87,7 +87,7 @@ namespace DravoTec.WinForms.Gauge
 			// The lookup key is trimmed and lowercased, so " Led01 " finds NativeStyle.Led01. An
 			// unknown key makes the Hashtable indexer return null, which leaves the style
 			// non-built-in.
-			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLower()];
+			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLowerInvariant()];
 			if (!BuiltIn)
 			{
 				try

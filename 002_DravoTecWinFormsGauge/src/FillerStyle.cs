@@ -112,7 +112,7 @@ namespace DravoTec.WinForms.Gauge
 				lock( s_lock ) { if( s_hash == null ) FillHash(); }
 			}
 			// A name with no key yields null, which marks the style as custom.
-			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLower()];
+			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLowerInvariant()];
             if( !BuiltIn )
 			{
                 // Any failure from the resolver surfaces as an ArgumentException on styleName,

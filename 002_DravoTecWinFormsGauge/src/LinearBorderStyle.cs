@@ -127,7 +127,7 @@ namespace DravoTec.WinForms.Gauge
 		
 			// Names are matched after trimming and lower-casing, while m_styleName still holds the
 			// untrimmed, original-case text.
-			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLower()];
+			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLowerInvariant()];
 
 			// A name missing from the table is treated as custom and must be known to the current
 			// resource library.

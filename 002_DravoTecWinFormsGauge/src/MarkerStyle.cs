@@ -91,7 +91,7 @@ namespace DravoTec.WinForms.Gauge
 		
 			// Lookup ignores case and surrounding blanks, but m_styleName keeps the text as given:
 			// " MARKER03 " resolves to Marker03 while Name stays " MARKER03 ".
-			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLower()];
+			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLowerInvariant()];
 
 			if (!BuiltIn)
 			{

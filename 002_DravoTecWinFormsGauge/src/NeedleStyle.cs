@@ -135,7 +135,7 @@ namespace DravoTec.WinForms.Gauge
 			}
 			// An unknown name returns null here, so BuiltIn is false and the name goes to the
 			// custom style library.
-			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLower()];
+			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLowerInvariant()];
             if( !BuiltIn )
 			{
                 // Whatever the resolver throws is rethrown as an ArgumentException on styleName,

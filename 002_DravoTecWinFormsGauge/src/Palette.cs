@@ -224,7 +224,7 @@ namespace DravoTec.WinForms.Gauge
 			// The indexer returns null for a missing key, so an unknown name leaves m_nativeStyle
 			// null and BuiltIn false. For example, " Autumn " and "AUTUMN" both resolve to
 			// NativeStyle.Autumn.
-			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLower()];
+			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLowerInvariant()];
 			// Both fields are assigned by now, which C# requires before a struct constructor may
 			// use this or its members.
 			if(!BuiltIn)

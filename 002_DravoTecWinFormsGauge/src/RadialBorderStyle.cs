@@ -129,7 +129,7 @@ namespace DravoTec.WinForms.Gauge {
             }
             // Hashtable returns null for a missing key, which leaves m_nativeStyle null and
             // BuiltIn false.
-            m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLower()];
+            m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLowerInvariant()];
             if (false == BuiltIn) {
                 // Names outside the table go to the custom style library. A failure there surfaces
                 // as ArgumentException, with the library's exception kept as the inner one.

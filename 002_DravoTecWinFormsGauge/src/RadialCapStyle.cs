@@ -100,7 +100,7 @@ namespace DravoTec.WinForms.Gauge {
                 }
             }
             // A missing key yields null, which makes BuiltIn false.
-            m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLower()];
+            m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLowerInvariant()];
             if (false == BuiltIn) {
                 try {
                     ResourceLibrary.Current.ResolveCustomStyle(this);

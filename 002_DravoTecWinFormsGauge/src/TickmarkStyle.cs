@@ -180,7 +180,7 @@ namespace DravoTec.WinForms.Gauge
 
 			// Hashtable returns null for a missing key, and casting null to Enum gives null. So an
 			// unknown name leaves m_nativeStyle null and BuiltIn false.
-			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLower()];
+			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLowerInvariant()];
 			if (!BuiltIn)
 				try
 				{

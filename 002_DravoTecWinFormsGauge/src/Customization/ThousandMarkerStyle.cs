@@ -75,7 +75,7 @@ namespace DravoTec.WinForms.Gauge.Customization
 			}
 			// A missing key yields null, which sends unknown names to custom resolution. "NORMAL "
 			// resolves to Normal but keeps its own spelling as Name.
-			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLower()];
+			m_nativeStyle = (Enum)s_hash[m_styleName.Trim().ToLowerInvariant()];
 			if(!BuiltIn)
 			{
 				try
