@@ -969,7 +969,7 @@ namespace DravoTec.WinForms.Gauge
 		/// <exclude/>
 		public void ResetAutoScaleExpansionInPercent() 
 		{
-			m_autoScaleExpansionInPercent = Properties.Reset<double>(PropertyIndex.AutoScaleExpansionInPercent, 0);
+			m_autoScaleExpansionInPercent = Properties.Reset<double>(PropertyIndex.AutoScaleExpansionInPercent, c_defaultAutoScaleExpansionInPercent);
 		}
 
 		[Obfuscation(Exclude=true)]
@@ -1112,7 +1112,7 @@ namespace DravoTec.WinForms.Gauge
 		/// <exclude/>
 		public void ResetLinearFontFactorSize() 
 		{
-			m_linearFontFactorSize = Properties.Reset<float>(PropertyIndex.LinearFontFactorSize, 0);
+			m_linearFontFactorSize = Properties.Reset<float>(PropertyIndex.LinearFontFactorSize, c_defaultLinearFontFactorSize);
 		}
 
 		[Obfuscation(Exclude=true)]
@@ -1138,7 +1138,7 @@ namespace DravoTec.WinForms.Gauge
 		/// <exclude/>
 		public void ResetCriticalPixelSize() 
 		{
-			m_criticalPixelSize = Properties.Reset<int>(PropertyIndex.CriticalPixelSize, 0);
+			m_criticalPixelSize = Properties.Reset<int>(PropertyIndex.CriticalPixelSize, c_defaultCriticalPixelSize);
 		}
 
 		[Obfuscation(Exclude=true)]
@@ -1164,7 +1164,7 @@ namespace DravoTec.WinForms.Gauge
 		/// <exclude/>
 		public void ResetDefaultMarginInPixel() 
 		{
-			m_defaultMarginInPixel = Properties.Reset<int>(PropertyIndex.DefaultMarginInPixel, 0);
+			m_defaultMarginInPixel = Properties.Reset<int>(PropertyIndex.DefaultMarginInPixel, c_defaultDefaultMarginInPixel);
 		}
 
 		[Obfuscation(Exclude=true)]
@@ -1190,7 +1190,7 @@ namespace DravoTec.WinForms.Gauge
 		/// <exclude/>
 		public void ResetToolTipAutomaticDelay() 
 		{
-			m_toolTipAutomaticDelay = Properties.Reset<int>(PropertyIndex.ToolTipAutomaticDelay, 0);
+			m_toolTipAutomaticDelay = Properties.Reset<int>(PropertyIndex.ToolTipAutomaticDelay, c_defaultToolTipAutomaticDelay);
 		}
 
 
