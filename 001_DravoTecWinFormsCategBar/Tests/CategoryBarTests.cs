@@ -118,5 +118,33 @@ namespace DravoTec.WinForms.CategBar.Tests
                 Assert.Equal(new Rectangle(9, 36 + 36, 142, 81), bar.Categories[1].Client.Bounds);
             }
         }
+
+        [Fact]
+        public void SelectedIndexMinusOneClearsTheSelection()
+        {
+            List<CategoryEventArgs> events = new List<CategoryEventArgs>();
+            using (CategoryBar bar = NewBar(events))
+            {
+                bar.SelectedIndex = 0;
+                bar.SelectedIndex = -1;
+
+                Assert.Equal(-1, bar.SelectedIndex);
+                Assert.Null(bar.SelectedCategory);
+            }
+        }
+
+        [Fact]
+        public void RemovingTheClientOfTheOpenCategoryCollapsesIt()
+        {
+            List<CategoryEventArgs> events = new List<CategoryEventArgs>();
+            using (CategoryBar bar = NewBar(events))
+            {
+                bar.SelectedIndex = 0;
+                bar.Categories[0].Client = null;
+
+                Assert.Null(bar.Categories[0].Client);
+                Assert.False(bar.Categories[0].Active);
+            }
+        }
     }
 }

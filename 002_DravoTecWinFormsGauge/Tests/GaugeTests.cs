@@ -1,6 +1,7 @@
 using System.Collections.Generic;
 using System.IO;
 using DravoTec.WinForms.Gauge;
+using DravoTec.WinForms.Gauge.CalculatedValues;
 using Xunit;
 
 namespace DravoTec.WinForms.Gauge.Tests
@@ -86,6 +87,21 @@ namespace DravoTec.WinForms.Gauge.Tests
 				Assert.Equal(7, copy.ValuePadding);
 				Assert.Equal(DigitalCharacterStyle.SevenSegments03, copy.Appearance.DigitalCharacterStyle);
 				Assert.True(copy.Appearance.Visible);
+			}
+		}
+
+		[Fact]
+		public void CalculatedMaximum_StartsFromItsInitialValue()
+		{
+			using (RadialGauge gauge = new RadialGauge())
+			using (DigitalPanel panel = new DigitalPanel())
+			{
+				CalculatedValueMax max = new CalculatedValueMax(gauge.MainIndicator, 100);
+				panel.Value = max;
+
+				gauge.MainIndicator.Value = 50.0;
+
+				Assert.Equal(100.0, max.CurrentValue);
 			}
 		}
 	}
