@@ -329,7 +329,7 @@ namespace DravoTec.WinForms.Gauge
 			// Name or NativeStyleValue.
 			if (m_styleName == null)
 			{
-				new DigitalCharacterStyle("DummyStyle"); //just to fill the map and to make sure the standard constructor is initialized:
+				new DigitalCharacterStyle("SevenSegments01"); //just to fill the map and to make sure the standard constructor is initialized:
 				m_nativeStyle = NativeStyle.SevenSegments01;
 				// The name comes from the table key, so a defaulted instance is named
 				// "sevensegments01", in lowercase.
