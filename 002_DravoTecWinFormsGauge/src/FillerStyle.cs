@@ -332,7 +332,7 @@ namespace DravoTec.WinForms.Gauge
 		{
 			if( m_styleName == null )
 			{
-				new FillerStyle( "DummyStyle" );
+				new FillerStyle( "Filler01" );
 				m_nativeStyle = NativeStyle.Filler01;
 				foreach( System.Collections.DictionaryEntry entry in s_hash )
 				{
