@@ -290,7 +290,7 @@ namespace DravoTec.WinForms.Gauge
 			if (m_styleName == null)
 			{
 				// Invoking the constructor just to force s_hash being initialized.
-				new LinearBorderStyle("DummyStyle");
+				new LinearBorderStyle("LinearBorder01");
 				m_nativeStyle = NativeStyle.LinearBorder01;
 
 				foreach (DictionaryEntry entry in s_hash)
@@ -357,9 +357,8 @@ namespace DravoTec.WinForms.Gauge
 		void IPersistable.Save(IPersistWriter writer)
 		{
 			this.UpdateDefaultStyle();
-			// Throws for a custom style, since a null m_nativeStyle cannot be unboxed to
-			// NativeStyle.
-			writer.WriteEnum("NativeStyle", (ulong) ((NativeStyle)m_nativeStyle), typeof(NativeStyle));
+			// A custom style has a null m_nativeStyle and writes LinearBorder01.
+			writer.WriteEnum("NativeStyle", m_nativeStyle == null ? (ulong) NativeStyle.LinearBorder01 : (ulong) ((NativeStyle)m_nativeStyle), typeof(NativeStyle));
 			writer.Write("Name", m_styleName);
 		}
 		#endregion
