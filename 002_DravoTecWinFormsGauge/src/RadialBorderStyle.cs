@@ -201,9 +201,7 @@ namespace DravoTec.WinForms.Gauge {
             if (null == m_styleName) {
                 #pragma warning disable 643
                 // Constructed only so that s_hash is filled before the loop below reads it.
-                // "DummyStyle" is not a built-in key, so this construction also passes through
-                // ResolveCustomStyle.
-                new RadialBorderStyle("DummyStyle");
+                new RadialBorderStyle("CircularBorder01");
                 #pragma warning restore 643
                 m_nativeStyle = NativeStyle.CircularBorder01;
                 // The name taken is the table key, so a default value's Name is the lower-case
