@@ -419,7 +419,7 @@ namespace DravoTec.WinForms.Gauge
 		{
 			if( m_styleName == null )
 			{
-				new NeedleStyle( "DummyStyle" );
+				new NeedleStyle( "Needle01" );
 				m_nativeStyle = NativeStyle.Needle01;
 				foreach( System.Collections.DictionaryEntry entry in s_hash )
 				{
@@ -482,8 +482,9 @@ namespace DravoTec.WinForms.Gauge
 		}
 		void IPersistable.Save( IPersistWriter writer )
 		{
-			// The unboxing cast needs a non-null m_nativeStyle, which only built-in styles have.
-			writer.WriteEnum( "NativeStyle", (ulong)(NativeStyle)m_nativeStyle, typeof( NativeStyle ) );
+			// Only built-in styles have a non-null m_nativeStyle; a custom style writes Needle01.
+			UpdateDefaultStyle();
+			writer.WriteEnum( "NativeStyle", m_nativeStyle == null ? (ulong)NativeStyle.Needle01 : (ulong)(NativeStyle)m_nativeStyle, typeof( NativeStyle ) );
 			writer.Write( "Name", m_styleName );
 		}
 		#endregion
