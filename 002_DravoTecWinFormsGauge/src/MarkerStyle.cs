@@ -190,7 +190,7 @@ namespace DravoTec.WinForms.Gauge
 			if (m_styleName == null)
 			{
 				// Invoking the constructor just to force s_hash being initialized.
-				new MarkerStyle("DummyStyle");
+				new MarkerStyle("Marker01");
 				m_nativeStyle = NativeStyle.Marker01;
 
 				foreach (DictionaryEntry entry in s_hash)
@@ -249,9 +249,9 @@ namespace DravoTec.WinForms.Gauge
 
 		void IPersistable.Save(IPersistWriter writer)
 		{
-			// Only a built-in style can be saved, because unboxing a null m_nativeStyle to
-			// NativeStyle throws.
-			writer.WriteEnum("NativeStyle", (ulong) ((NativeStyle)m_nativeStyle), typeof(NativeStyle));
+			// Only a built-in style has a non-null m_nativeStyle; a custom style writes Marker01.
+			UpdateDefaultStyle();
+			writer.WriteEnum("NativeStyle", m_nativeStyle == null ? (ulong) NativeStyle.Marker01 : (ulong) ((NativeStyle)m_nativeStyle), typeof(NativeStyle));
 			writer.Write("Name", m_styleName);
 		}
 		#endregion
