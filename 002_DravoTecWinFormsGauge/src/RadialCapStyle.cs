@@ -155,9 +155,8 @@ namespace DravoTec.WinForms.Gauge {
         private void UpdateDefaultStyle() {
             if (null == m_styleName) {
                 #pragma warning disable 643
-                // Constructed only so that s_hash is filled before the loop. "DummyStyle" is not a
-                // built-in key, so this also goes through ResolveCustomStyle.
-                new RadialCapStyle("DummyStyle");
+                // Constructed only so that s_hash is filled before the loop.
+                new RadialCapStyle("Cap01");
                 #pragma warning restore 643
                 m_nativeStyle = NativeStyle.Cap01;
                 // The key is lower case, so a default value's Name is "cap01".
@@ -198,8 +197,9 @@ namespace DravoTec.WinForms.Gauge {
         }
 
         void IPersistable.Save(IPersistWriter writer) {
-            // Unboxing requires m_nativeStyle to hold a NativeStyle here.
-            writer.WriteEnum("NativeStyle", (ulong)(NativeStyle)m_nativeStyle, typeof(NativeStyle));
+            // A custom style holds no NativeStyle and writes Cap01.
+            UpdateDefaultStyle();
+            writer.WriteEnum("NativeStyle", m_nativeStyle == null ? (ulong)NativeStyle.Cap01 : (ulong)(NativeStyle)m_nativeStyle, typeof(NativeStyle));
             writer.Write("Name", m_styleName);
         }
 
