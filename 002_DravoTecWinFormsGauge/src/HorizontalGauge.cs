@@ -85,20 +85,21 @@ namespace DravoTec.WinForms.Gauge
         }
 
         /// <summary>
-        /// Writes this control's property state into the shared stream and reports whether any
-        /// property is set or dirty. It has no nested containers to visit.
+        /// Writes this control's property state into the shared stream, then the base levels', and
+        /// reports whether any property is set or dirty. It has no nested containers to visit.
         /// </summary>
         [CLSCompliant(false)]
-        protected virtual void ResolveNestedProperties(BinaryWriter savedPropertyManagers, int level, int index,
+        protected override void ResolveNestedProperties(BinaryWriter savedPropertyManagers, int level, int index,
             bool reverseOperations, out bool isAnyPropertySet, out bool isAnyPropertyDirty)
         {
 
             // no sub-containers at this time
 
             Properties.SaveState(savedPropertyManagers, level, index);
+            base.ResolveNestedProperties(savedPropertyManagers, level + 1, 0, reverseOperations, out isAnyPropertySet, out isAnyPropertyDirty);
             // Taken after SaveState, so the flags describe the state that was just written.
-            isAnyPropertySet = Properties.IsAnySet;
-            isAnyPropertyDirty = Properties.IsAnyDirty;
+            isAnyPropertySet = isAnyPropertySet | Properties.IsAnySet;
+            isAnyPropertyDirty = isAnyPropertyDirty | Properties.IsAnyDirty;
         }
 
         void IPropertyManagerContainer.ResolveNestedProperties(BinaryWriter savedPropertyManagers, int level, int index,
@@ -109,12 +110,13 @@ namespace DravoTec.WinForms.Gauge
         }
 
         [CLSCompliant(false)]
-        protected virtual void RestorePropertyManagers(BinaryReader savedPropertyManagers, int level, int index,
+        protected override void RestorePropertyManagers(BinaryReader savedPropertyManagers, int level, int index,
             bool reverseOperations)
         {
             // no containers in this class
 
             Properties.RestoreFromState(savedPropertyManagers, level, index);
+            base.RestorePropertyManagers(savedPropertyManagers, level + 1, 0, reverseOperations);
         }
 
         void IPropertyManagerContainer.RestorePropertyManagers(BinaryReader savedPropertyManagers,
@@ -123,8 +125,9 @@ namespace DravoTec.WinForms.Gauge
             this.RestorePropertyManagers(savedPropertyManagers, level, index, reverseOperations);
         }
 
-        protected virtual void ResetDirty()
+        protected override void ResetDirty()
         {
+            base.ResetDirty();
             Properties.ResetDirty();
         }
 
@@ -133,8 +136,9 @@ namespace DravoTec.WinForms.Gauge
             this.ResetDirty();
         }
 
-        protected virtual void MakeSetDirty()
+        protected override void MakeSetDirty()
         {
+            base.MakeSetDirty();
             this.Properties.MakeSetDirty();
         }
 
