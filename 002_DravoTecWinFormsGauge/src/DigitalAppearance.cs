@@ -169,7 +169,7 @@ namespace DravoTec.WinForms.Gauge
       if (isFullVersion && !isloaded)
       {
         // Layout has no reset branch, so a missing layout always keeps the current m_layout.
-        m_digitalCharacterStyle = default(DigitalCharacterStyle);
+        m_digitalCharacterStyle = s_defaultStyle;
       }
 
       isloaded = false;
