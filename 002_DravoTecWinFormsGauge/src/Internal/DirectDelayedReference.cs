@@ -14,14 +14,14 @@ namespace DravoTec.WinForms.Gauge.Internal
 	public class DirectDelayedReference : DelayedReference, IPersistable, IPropertyManagerContainer
 	{
 		/// <summary>
-		/// ScaleIndex and Index are stored as given, with no range check; the property setters
-		/// reject negatives other than -1.
+		/// ScaleIndex and Index go through the property setters, which reject negatives other than
+		/// -1 and mark them as set.
 		/// </summary>
 		public DirectDelayedReference(DelayedReferenceType referenceType, string propertyName, int scaleIndex, int index, int gaugeIndex)
 			: base (referenceType, propertyName, gaugeIndex)
 		{
-			m_scaleIndex = scaleIndex;
-			m_index = index;
+			ScaleIndex = scaleIndex;
+			Index = index;
 		}
 
 		public DirectDelayedReference()
