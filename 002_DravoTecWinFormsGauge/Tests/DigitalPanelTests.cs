@@ -1,4 +1,5 @@
 using System.Globalization;
+using System.IO;
 using DravoTec.WinForms.Gauge;
 using Xunit;
 
@@ -36,6 +37,30 @@ namespace DravoTec.WinForms.Gauge.Tests
 				panel.Appearance.DigitalCharacterStyle = fourteenSegments ? DigitalCharacterStyle.FourteenSegments02 : DigitalCharacterStyle.SevenSegments01;
 
 				Assert.Equal(expected, panel.FormatValue("aB-1:5%!", 0));
+			}
+		}
+
+		// An empty style is the first built-in one, SevenSegments01.
+		[Theory]
+		[InlineData(FileFormat.Xml)]
+		[InlineData(FileFormat.Binary)]
+		public void DigitalPanel_WithAnEmptyCharacterStyle_IsExportedAndImported(FileFormat format)
+		{
+			MemoryStream stream = new MemoryStream();
+			using (DigitalPanel panel = new DigitalPanel())
+			{
+				panel.Appearance.DigitalCharacterStyle = new DigitalCharacterStyle();
+				panel.ValuePadding = 7;
+				panel.Export(format, stream);
+			}
+			stream.Position = 0;
+
+			using (DigitalPanel copy = new DigitalPanel())
+			{
+				copy.Import(format, stream);
+
+				Assert.Equal("sevensegments01", copy.Appearance.DigitalCharacterStyle.Name);
+				Assert.Equal(7, copy.ValuePadding);
 			}
 		}
 	}
