@@ -121,7 +121,7 @@ namespace DravoTec.WinForms.Gauge.Customization
 			if(m_styleName==null)
 			{
 				// Only forces s_hash to be filled before the loop reads it.
-				new ThousandMarkerStyle("DummyStyle");
+				new ThousandMarkerStyle("Normal");
 				m_nativeStyle = NativeStyle.Normal;
 				foreach(DictionaryEntry de in s_hash)
 				{
