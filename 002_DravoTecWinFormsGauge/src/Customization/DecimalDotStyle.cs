@@ -157,7 +157,7 @@ namespace DravoTec.WinForms.Gauge.Customization {
     /// </summary>
     private void UpdateDefaultStyle() {
       if (m_styleName == null) {
-        DecimalDotStyle dummyStyle = new DecimalDotStyle("DummyStyle");
+        DecimalDotStyle dummyStyle = new DecimalDotStyle("Circle");
         m_nativeStyle = NativeStyle.Circle;
         foreach (DictionaryEntry entry in s_hash) {
           if ((NativeStyle)entry.Value == 0) {
