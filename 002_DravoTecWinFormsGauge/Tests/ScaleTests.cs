@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Reflection;
 using DravoTec.WinForms.Gauge;
 using Xunit;
@@ -132,6 +133,20 @@ namespace DravoTec.WinForms.Gauge.Tests
 		public void NiceNumber_RejectsAValueCloserToZeroThanTheMinimum()
 		{
 			Assert.Throws<ArgumentException>(() => MakeNice(50, 100, "AbsoluteGreaterThanMinValue"));
+		}
+
+		// Auto decimals (the default) trim the trailing zeros, also before a percent sign.
+		[Fact]
+		public void PercentageFormat_WithAutoDecimals_TrimsTheZeros()
+		{
+			using (RadialGauge gauge = new RadialGauge())
+			{
+				ValueFormat format = gauge.GetMainScale().Tickmarks.Format;
+				format.Culture = CultureInfo.InvariantCulture;
+				format.FormatType = ValueFormatType.Percentage;
+
+				Assert.Equal("12.5%", format.FormatValue(0.125));
+			}
 		}
 	}
 }
