@@ -186,7 +186,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Serialization
 							// does not cover are white.
 							gEx.PaintRectangle(Brushes.White, null,0, 0, bitmap.Width, bitmap.Height);
 							vi.Draw(gEx, null);
-							using (FileStream fst = fi.OpenWrite())
+							using (FileStream fst = fi.Open(FileMode.Create, FileAccess.Write))
 							{
 								bitmap.Save(fst, format);
 							}
