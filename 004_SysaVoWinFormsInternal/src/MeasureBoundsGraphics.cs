@@ -256,7 +256,9 @@ namespace SysaVo.WinForms.Internal
 		#region Rotated strings support
 		public void DrawStringAngle(string s, System.Drawing.Font font, System.Drawing.Brush brush, System.Drawing.RectangleF rect, StringFormat format, float angle, System.Drawing.PointF ptCenter)
 		{
-			Point ptTemp = new Point((int)rect.X, (int)rect.Y);
+			float ax = format.Alignment == StringAlignment.Near ? rect.X : format.Alignment == StringAlignment.Far ? rect.Right : rect.X + rect.Width / 2;
+			float ay = format.LineAlignment == StringAlignment.Near ? rect.Y : format.LineAlignment == StringAlignment.Far ? rect.Bottom : rect.Y + rect.Height / 2;
+			Point ptTemp = new Point((int)ax, (int)ay);
 			Size sz;
 			// A zero width means unwrapped text, as in MeasureString above.
 			if (rect.Width == 0)
