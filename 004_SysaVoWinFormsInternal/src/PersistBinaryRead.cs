@@ -316,7 +316,7 @@ namespace SysaVo.WinForms.Internal {
 			else
 				nameSpace = SerializerBase.ResolveNamespace(nameSpace);
 
-			string fullName = nameSpace + '.' + name;
+			string fullName = nameSpace.Length == 0 ? name : nameSpace + '.' + name;
 			result = assembly.GetType(fullName);
 			if (result == null) {
 				Type[] types = assembly.GetTypes();
