@@ -627,6 +627,7 @@ namespace SysaVo.WinForms.Internal
 				if (String.Compare(childNodeName, "item", true, Culture) == 0)
 				{
 					childNode = ExpandNode(childNodeEnum);
+					nodes.Push(new ElementScope { Node = childNode });
 					item = null;
 
 					if (itemType != null && SerializerBase.IsBuiltInType(itemType))
@@ -652,7 +653,7 @@ namespace SysaVo.WinForms.Internal
 					if (item != null)
 						collection.Add(item);
 
-					CollapseNode(childNode);
+					CloseElement();
 				}
 			}
 		}
@@ -673,6 +674,7 @@ namespace SysaVo.WinForms.Internal
 				if (String.Compare(childNodeName, "item", true, Culture) == 0)
 				{
 					object node = ExpandNode(childNodeEnum);
+					nodes.Push(new ElementScope { Node = node });
 
 					int index = 0;
 					string[] attributes = attrnames;
@@ -698,7 +700,7 @@ namespace SysaVo.WinForms.Internal
 						ReadObject(null, item, itemType, out wasRead);
 					}
 
-					CollapseNode(node);
+					CloseElement();
 				}
 			}
 		}
@@ -713,6 +715,7 @@ namespace SysaVo.WinForms.Internal
 			{
 				int index;
 				object node = ExpandNode(childNodeNode);
+				nodes.Push(new ElementScope { Node = node });
 				string attribute;
 				object item;
 
@@ -756,7 +759,7 @@ namespace SysaVo.WinForms.Internal
 				}
 
 				items.Add(item);
-				CollapseNode(node);
+				CloseElement();
 			}
 
 			if (array == null || maxIndex >= array.Length)
