@@ -1,5 +1,8 @@
+using System.Collections;
 using System.Globalization;
 using System.IO;
+using System.Text;
+using System.Threading;
 using SysaVo.WinForms;
 using SysaVo.WinForms.Internal;
 using Xunit;
@@ -135,6 +138,83 @@ namespace SysaVo.WinForms.Internal.Tests
             Assert.Equal("de-DE", read.Name);
             Assert.Equal("EUR", read.NumberFormat.CurrencySymbol);
             Assert.Null(none);
+        }
+    
+
+        [Fact]
+        public void XmlNumberReadsBackWhateverTheThreadCulture()
+        {
+            CultureInfo threadCulture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                MemoryStream stream = new MemoryStream();
+                using (PersistXmlWrite writer = new PersistXmlWrite(stream, CultureInfo.InvariantCulture))
+                {
+                    writer.Start(this, Signature);
+                    writer.Write("Value", 1.5);
+                }
+                stream.Position = 0;
+
+                double value = 0;
+                using (PersistXmlRead reader = new PersistXmlRead(stream, CultureInfo.InvariantCulture))
+                {
+                    Assert.True(reader.Start(this, Signature));
+                    Assert.True(reader.Read("Value", ref value));
+                }
+                Assert.Equal(1.5, value);
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = threadCulture;
+            }
+        }
+
+        [Fact]
+        public void XmlReadKeepsValuesAfterAnEmptyElement()
+        {
+            MemoryStream stream = new MemoryStream(Encoding.UTF8.GetBytes(
+                "<LNK><first></first><second>x</second></LNK>"));
+
+            string first = null, second = null;
+            using (PersistXmlRead reader = new PersistXmlRead(stream, CultureInfo.InvariantCulture))
+            {
+                Assert.True(reader.Start(this, Signature));
+                reader.Read("First", ref first);
+                Assert.True(reader.Read("Second", ref second));
+            }
+            Assert.Equal("x", second);
+        }
+
+        public class NameList : ArrayList
+        {
+        }
+
+        [Fact]
+        public void XmlTypesResolveAfterItemsFromAnotherAssembly()
+        {
+            // The test assembly is the main one here, so the links carry an assembly attribute.
+            MemoryStream stream = new MemoryStream();
+            using (PersistXmlWrite writer = new PersistXmlWrite(stream, CultureInfo.InvariantCulture))
+            {
+                writer.Start(this, Signature);
+                writer.WriteCollection("Links", new ArrayList { CreateLink(), CreateLink() }, typeof(ArrayList), null);
+                writer.WriteCollection("Tail", new NameList { "x" }, null, typeof(string));
+            }
+            stream.Position = 0;
+
+            ArrayList links = new ArrayList();
+            ICollection tail;
+            using (PersistXmlRead reader = new PersistXmlRead(stream, CultureInfo.InvariantCulture))
+            {
+                Assert.True(reader.Start(this, Signature));
+                bool wasRead;
+                reader.ReadCollection("Links", links, typeof(ArrayList), null, out wasRead);
+                tail = reader.ReadCollection("Tail", null, null, typeof(string), out wasRead);
+            }
+            Assert.Equal(2, links.Count);
+            Assert.IsType<Link>(links[1]);
+            Assert.IsType<NameList>(tail);
         }
     }
 }
