@@ -9,8 +9,8 @@ namespace SysaVo.WinForms.Internal.Vector
 		{
 			// value must be a boxed float; a double or int throws InvalidCastException.
 			float w = (float) value;
-			// float.Parse uses the current culture, so the decimal separator must follow it.
-			float factor = float.Parse(factorText.ToString());
+			// Parsed with the invariant culture, like the other numbers in the markup.
+			float factor = float.Parse(factorText.ToString(), System.Globalization.CultureInfo.InvariantCulture);
 			return w * factor;
 		} // IValueConverter.Convert
 	} // MultiplyConverter
