@@ -117,6 +117,20 @@ namespace SysaVo.WinForms.Internal.Tests
 		}
 
 		[Fact]
+		public void SuperscriptDigitKey_LeavesTheValue()
+		{
+			using (TimeSpanEditUserControl editor = new TimeSpanEditUserControl())
+			{
+				editor.Value = new TimeSpan(1, 2, 3, 4);
+
+				// '²' counts as a number for char.IsNumber but is no decimal digit.
+				Type(editor, 9, 0, "\u00b2");
+
+				Assert.Equal(new TimeSpan(1, 2, 3, 4), editor.Value);
+			}
+		}
+
+		[Fact]
 		public void UnknownFormatCommand_Throws()
 		{
 			using (TimeSpanEditUserControl editor = new TimeSpanEditUserControl())

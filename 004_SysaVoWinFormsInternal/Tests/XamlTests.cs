@@ -1,5 +1,7 @@
 using System;
 using System.Drawing;
+using System.Globalization;
+using System.Threading;
 using SysaVo.WinForms.Internal;
 using SysaVo.WinForms.Internal.Vector;
 using Xunit;
@@ -85,6 +87,42 @@ namespace SysaVo.WinForms.Internal.Tests
 			Assert.Equal(new RectangleF(30, 130, 170, 190), Arranged(template, "canvas"));
 			// 25% of the canvas height 190 is 47.5.
 			Assert.Equal(new RectangleF(35, 177.5f, 10, 10), Arranged(template, "dot"));
+		}
+
+		[Fact]
+		public void GradientStopsListedFromOneDownToZero_PaintLikeAscendingStops()
+		{
+			DataTemplate template = new DataTemplate(Header +
+				"<Canvas><Rectangle Width='100' Height='10'><Rectangle.Fill><LinearGradientBrush StartPoint='0,0' EndPoint='1,0'>" +
+				"<GradientStop Offset='1' Color='#FF0000'/><GradientStop Offset='0.5' Color='#00FF00'/><GradientStop Offset='0' Color='#0000FF'/>" +
+				"</LinearGradientBrush></Rectangle.Fill></Rectangle></Canvas></DataTemplate>", null);
+
+			using (Bitmap bitmap = Paint(template, 100, 10))
+			{
+				Assert.True(bitmap.GetPixel(1, 5).B > 200);
+				Assert.True(bitmap.GetPixel(50, 5).G > 200);
+				Assert.True(bitmap.GetPixel(98, 5).R > 200);
+			}
+		}
+
+		[Fact]
+		public void DoubleElement_IsReadWithTheInvariantCulture()
+		{
+			CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+			Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+			try
+			{
+				DataTemplate template = new DataTemplate(Header +
+					"<Canvas><Rectangle x:Name='r' Height='10'><Rectangle.Width><Double>20.5</Double></Rectangle.Width></Rectangle></Canvas>" +
+					"</DataTemplate>", null);
+				Paint(template, 100, 100).Dispose();
+
+				Assert.Equal(20.5f, Arranged(template, "r").Width);
+			}
+			finally
+			{
+				Thread.CurrentThread.CurrentCulture = culture;
+			}
 		}
 
 		[Fact]
