@@ -317,7 +317,7 @@ namespace DravoTec.WinForms.Gauge
 				return;
 
 			Properties.Save(writer);
-			int phasyStyle = (int)writer.Style;
+			int style = (int)writer.Style;
 			if (Properties.ShouldSerialize(writer, PropertyIndex.Orientation))
 				writer.WriteEnum("Orientation", (ulong)m_orientation, typeof(LabelOrientation));
 			if (Properties.ShouldSerialize(writer, PropertyIndex.Position))
@@ -337,10 +337,10 @@ namespace DravoTec.WinForms.Gauge
 				return;
 
 			Properties.Load(reader);
-			int phasyStyle = (int)reader.Style;
+			int style = (int)reader.Style;
 			// Bit 0 of the style clear means differential loading: a property absent from the
 			// stream is reset to its default instead of keeping its current value.
-			bool serializeDifferential = ((phasyStyle & 1) == 0);
+			bool serializeDifferential = ((style & 1) == 0);
 			bool readAny = false;
 			// Orientation
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Orientation))

@@ -116,17 +116,17 @@ namespace DravoTec.WinForms.Gauge
         {
           for (int x = xsize - 1; x >= 0; x--)
           {
-            LedLeafFactory leaffactory = null;
+            LedLeafFactory leafFactory = null;
             // Unlit LEDs are skipped entirely when OffDigitTransparency is 0, but index still
             // advances.
             if ((!characterMapping[index]) && (Container.OffDigitTransparency != 0))
-              leaffactory = m_offLedFactory;
+              leafFactory = m_offLedFactory;
             else if (characterMapping[index])
-              leaffactory = m_onLedFactory;
-            if (leaffactory != null)
+              leafFactory = m_onLedFactory;
+            if (leafFactory != null)
             {
               GraphicalNode subNode = new GraphicalNode();
-              ImageLeaf leaf = leaffactory.CreateLeaf();
+              ImageLeaf leaf = leafFactory.CreateLeaf();
               subNode.Items.Add(leaf);
               characterFactory.Items.Add(subNode);
               float xresult = 1 - x * ledDistance;

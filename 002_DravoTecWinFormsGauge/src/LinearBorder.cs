@@ -265,10 +265,10 @@ namespace DravoTec.WinForms.Gauge {
             bool found = false;
 
             if (Properties.ShouldSerialize(reader, PropertyIndex.Inverted)) {
-                bool istruth = false;
-                found = reader.Read("Inverted", ref istruth);
+                bool inverted = false;
+                found = reader.Read("Inverted", ref inverted);
                 if (found)
-                    m_inverted = Properties.Set(istruth, PropertyIndex.Inverted);
+                    m_inverted = Properties.Set(inverted, PropertyIndex.Inverted);
             }
             // When Inverted is not read from a full-style stream, it is reset to false through the
             // manager, which also clears its set state.

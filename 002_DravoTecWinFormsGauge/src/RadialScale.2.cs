@@ -619,11 +619,11 @@ namespace DravoTec.WinForms.Gauge
 			bool hasBeenLoaded = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Pivot))
 			{
-				PointF Pivotx = default(PointF);
-				hasBeenLoaded = SerializationExtenders.Read(reader, "Pivot", ref Pivotx);
+				PointF pivot = default(PointF);
+				hasBeenLoaded = SerializationExtenders.Read(reader, "Pivot", ref pivot);
 				if (hasBeenLoaded)
 				{
-					m_pivot = Properties.Set(Pivotx, PropertyIndex.Pivot);
+					m_pivot = Properties.Set(pivot, PropertyIndex.Pivot);
 				}
 			}
 			if (wasReadForDifferentialLoad && !hasBeenLoaded)
@@ -631,11 +631,11 @@ namespace DravoTec.WinForms.Gauge
 			hasBeenLoaded = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Radius))
 			{
-				float Radiusx = 0;
-				hasBeenLoaded = reader.Read("Radius", ref Radiusx);
+				float radius = 0;
+				hasBeenLoaded = reader.Read("Radius", ref radius);
 				if (hasBeenLoaded)
 				{
-					m_radius = Properties.Set(Radiusx, PropertyIndex.Radius);
+					m_radius = Properties.Set(radius, PropertyIndex.Radius);
 				}
 			}
 			if (wasReadForDifferentialLoad && !hasBeenLoaded)
@@ -643,12 +643,12 @@ namespace DravoTec.WinForms.Gauge
 			hasBeenLoaded = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Stripes))
 			{
-				RadialStripCollection Stripesx = (RadialStripCollection)reader.ReadCollection("Stripes", m_stripes, typeof(RadialStripCollection), null, out hasBeenLoaded);
+				RadialStripCollection stripes = (RadialStripCollection)reader.ReadCollection("Stripes", m_stripes, typeof(RadialStripCollection), null, out hasBeenLoaded);
 				if (hasBeenLoaded)
 				{
 					// The collection read may replace the one created in the constructor, so
 					// m_stripes may no longer be the instance added to the root node.
-					m_stripes = Stripesx;
+					m_stripes = stripes;
 				}
 			}
 			if (wasReadForDifferentialLoad && !hasBeenLoaded)
@@ -656,12 +656,12 @@ namespace DravoTec.WinForms.Gauge
 			hasBeenLoaded = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.StartAngle))
 			{
-				float StartAnglex = 0;
-				hasBeenLoaded = reader.Read("StartAngle", ref StartAnglex);
+				float startAngle = 0;
+				hasBeenLoaded = reader.Read("StartAngle", ref startAngle);
 				if (hasBeenLoaded)
 				{
 					// Loaded angles are reduced the same way the public setters reduce them.
-					m_startAngle = Properties.Set(ShareUtils.ReduceAngle(StartAnglex), PropertyIndex.StartAngle);
+					m_startAngle = Properties.Set(ShareUtils.ReduceAngle(startAngle), PropertyIndex.StartAngle);
 				}
 			}
 			if (wasReadForDifferentialLoad && !hasBeenLoaded)
@@ -669,11 +669,11 @@ namespace DravoTec.WinForms.Gauge
 			hasBeenLoaded = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.SweepAngle))
 			{
-				float SweepAnglex = 0;
-				hasBeenLoaded = reader.Read("SweepAngle", ref SweepAnglex);
+				float sweepAngle = 0;
+				hasBeenLoaded = reader.Read("SweepAngle", ref sweepAngle);
 				if (hasBeenLoaded)
 				{
-					m_sweepAngle = Properties.Set(ShareUtils.ReduceSweepAngle(SweepAnglex), PropertyIndex.SweepAngle);
+					m_sweepAngle = Properties.Set(ShareUtils.ReduceSweepAngle(sweepAngle), PropertyIndex.SweepAngle);
 				}
 			}
 			if (wasReadForDifferentialLoad && !hasBeenLoaded)
@@ -682,10 +682,10 @@ namespace DravoTec.WinForms.Gauge
 			hasBeenLoaded = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Cap))
 			{
-				RadialCap Capx = (RadialCap)reader.ReadObject("Cap", m_cap, typeof(RadialCap), out hasBeenLoaded);
+				RadialCap cap = (RadialCap)reader.ReadObject("Cap", m_cap, typeof(RadialCap), out hasBeenLoaded);
 				if (hasBeenLoaded)
 				{
-					m_cap = Capx;
+					m_cap = cap;
 				}
 			}
 		}

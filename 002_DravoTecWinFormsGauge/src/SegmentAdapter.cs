@@ -21,11 +21,11 @@ namespace DravoTec.WinForms.Gauge {
 		}
 		public CharacterSets SupportedCharacterSet {
 			get {
-				MetaDataSegmentCharacter metcha = (MetaDataSegmentCharacter)ResourceLibrary.Current.GetDigitalCharacter(m_container.DigitalCharacterStyle);
+				MetaDataSegmentCharacter segmentCharacter = (MetaDataSegmentCharacter)ResourceLibrary.Current.GetDigitalCharacter(m_container.DigitalCharacterStyle);
 
 				// Only the fourteen-segment mapping adds uppercase letters. Every other mapping
 				// supports digits only.
-				switch (metcha.Mapping) {
+				switch (segmentCharacter.Mapping) {
 					case DigitalMappingType.FourteenSegments:
 						return CharacterSets.DigitCharacter | CharacterSets.NonDigitUpperCaseCharacter;
 					default:

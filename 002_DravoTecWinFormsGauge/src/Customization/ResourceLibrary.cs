@@ -1165,19 +1165,19 @@ namespace DravoTec.WinForms.Gauge.Customization
         private static void CreateDefaultThousandMarker(object sender, CustomMetaDataResolveEventArgs e)
         {
             IStyle style = e.Style;
-            MetaDataThousandMarker mih = null;
+            MetaDataThousandMarker thousandMarker = null;
             switch ((ThousandMarkerStyle.NativeStyle)style.NativeStyleValue)
             {
                 case ThousandMarkerStyle.NativeStyle.Italic:
-                    mih = new MetaDataThousandMarker("ThousandMarkerNormal");
+                    thousandMarker = new MetaDataThousandMarker("ThousandMarkerNormal");
                     break;
                 case ThousandMarkerStyle.NativeStyle.Normal:
-                    mih = new MetaDataThousandMarker("ThousandMarkerItalic");
+                    thousandMarker = new MetaDataThousandMarker("ThousandMarkerItalic");
                     break;                
                 default:
                     throw new InvalidOperationException("ThousandMarker not defined.");
             }
-            e.MetaData = mih;
+            e.MetaData = thousandMarker;
         }
 
         internal MetaDataDecimalDot GetDecimalDot(DecimalDotStyle style)
@@ -1188,27 +1188,27 @@ namespace DravoTec.WinForms.Gauge.Customization
         private static void CreateDefaultDecimalDot(object sender, CustomMetaDataResolveEventArgs e)
         {
             IStyle style = e.Style;
-            MetaDataDecimalDot dih = null;
+            MetaDataDecimalDot decimalDot = null;
             // The Circle and Square dots reuse the Led03 and Led02 images. The italic variants
             // have their own images.
             switch ((DecimalDotStyle.NativeStyle) style.NativeStyleValue)
             {
                 case DecimalDotStyle.NativeStyle.Circle:
-                    dih = new MetaDataDecimalDot("Led03");
+                    decimalDot = new MetaDataDecimalDot("Led03");
                     break;
                 case DecimalDotStyle.NativeStyle.Square:
-                    dih = new MetaDataDecimalDot("Led02");
+                    decimalDot = new MetaDataDecimalDot("Led02");
                     break;
                 case DecimalDotStyle.NativeStyle.CircleItalic:
-                    dih = new MetaDataDecimalDot("DecimalDotCircleItalic");
+                    decimalDot = new MetaDataDecimalDot("DecimalDotCircleItalic");
                     break;
                 case DecimalDotStyle.NativeStyle.SquareItalic:
-                    dih = new MetaDataDecimalDot("DecimalDotSquareItalic");
+                    decimalDot = new MetaDataDecimalDot("DecimalDotSquareItalic");
                     break;
                 default:
                     throw new InvalidOperationException("DecimalDot not defined.");
             }
-            e.MetaData = dih;
+            e.MetaData = decimalDot;
         }
         
         /// <summary>

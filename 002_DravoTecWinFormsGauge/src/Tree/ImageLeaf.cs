@@ -170,9 +170,9 @@ namespace DravoTec.WinForms.Gauge.Tree
 			}
 			if(m_subHitZones != null)
 			{
-				foreach(SubHitTest subHitZed in m_subHitZones)
+				foreach(SubHitTest subHitZone in m_subHitZones)
 				{
-					subHitZed.Dispose();
+					subHitZone.Dispose();
 				}
 			}
 			foreach(HitZoneShapeBinaryRelation hzsr in m_hitZoneShapeRelations)

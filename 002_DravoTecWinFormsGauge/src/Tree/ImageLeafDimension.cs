@@ -96,9 +96,9 @@ namespace DravoTec.WinForms.Gauge.Tree
                 m_localTransform.Translate(m_imageCenter.X,0f);
 
 
-                using (Matrix flipming = new Matrix(-1, 0, 0, 1, 0, 0))
+                using (Matrix flipMatrix = new Matrix(-1, 0, 0, 1, 0, 0))
                 {
-                    m_localTransform.Multiply(flipming);
+                    m_localTransform.Multiply(flipMatrix);
                 }
                 m_localTransform.Translate(-m_imageCenter.X, 0f);
             }

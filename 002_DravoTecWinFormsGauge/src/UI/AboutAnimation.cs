@@ -185,9 +185,9 @@ namespace DravoTec.WinForms.Gauge.UI
             }
 
             using (Pen pen = new Pen(m_colorCurrentBack, 3F))
-            using (SolidBrush soldBrush = new SolidBrush(m_colorCurrentBack))
+            using (SolidBrush solidBrush = new SolidBrush(m_colorCurrentBack))
             {
-                g.FillEllipse(soldBrush, m_rectCurrent);
+                g.FillEllipse(solidBrush, m_rectCurrent);
                 g.DrawEllipse(pen, m_rectCurrent);
                 g.DrawLine(pen, xArrow, yArrow, xArrowEnd, yArrowEnd);
             }

@@ -382,15 +382,15 @@ namespace DravoTec.WinForms.Gauge.Customization.Loading
       {
         // GetObject returns null for a missing name, and then GetType throws. Callers must check
         // CanGetResourceStream first.
-        object rsrcrObj = m_resourceManager.GetObject(resourceName);
+        object resourceObject = m_resourceManager.GetObject(resourceName);
         Stream ms;
-        if (rsrcrObj.GetType() == typeof(string))
+        if (resourceObject.GetType() == typeof(string))
         {
-          ms = new MemoryStream(encoding.GetBytes((string)rsrcrObj));
+          ms = new MemoryStream(encoding.GetBytes((string)resourceObject));
         }
         else
         {
-          ms = new MemoryStream((byte[])rsrcrObj);
+          ms = new MemoryStream((byte[])resourceObject);
         }
         return ms;
       }

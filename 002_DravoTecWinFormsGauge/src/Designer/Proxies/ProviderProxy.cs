@@ -26,8 +26,8 @@ namespace DravoTec.WinForms.Gauge.Designer.Proxies
                     try
                     {
                         designerAssembly = ShareUtils.GetDesignerAssembly();
-                        Type dasdType = designerAssembly.GetType("DravoTec.Designer.Gauge.Services.DesignerServiceProvider");
-                        ConstructorInfo cinfo = dasdType.GetConstructor(new Type[0]);
+                        Type serviceProviderType = designerAssembly.GetType("DravoTec.Designer.Gauge.Services.DesignerServiceProvider");
+                        ConstructorInfo cinfo = serviceProviderType.GetConstructor(new Type[0]);
                         object designerProvider = cinfo.Invoke(new object[0]);
                         s_designerProvider = new ProviderProxy(designerProvider);
                     }

@@ -30,7 +30,7 @@ namespace DravoTec.WinForms.Gauge.Tree.Processing
 
 		#region IProcessingTask Members
 
-		void IProcessingTask.ProcessLeaf(GraphicalLeaf leaf, IProcessingContext context, TreeProcessor processort)
+		void IProcessingTask.ProcessLeaf(GraphicalLeaf leaf, IProcessingContext context, TreeProcessor processor)
 		{
 			if (m_leavesToDraw != null && !m_leavesToDraw.Contains(leaf))
 			{

@@ -35,17 +35,17 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 		{
 			State.ResetMasks();
 			TypeConverter tc = TypeDescriptor.GetConverter(typeof(MaskTypes));
-			foreach (string maskTypeSiri in value.Split('|'))
+			foreach (string maskTypeName in value.Split('|'))
 			{
 				MaskTypes maskType;
 				try
 				{
-					maskType = (MaskTypes) tc.ConvertFromInvariantString(maskTypeSiri.Trim());
+					maskType = (MaskTypes) tc.ConvertFromInvariantString(maskTypeName.Trim());
 				}
 				catch
 				{
 					maskType = MaskTypes.Color;
-					Trace.WriteLine(string.Format("Convertion Error: {0}", maskTypeSiri));
+					Trace.WriteLine(string.Format("Convertion Error: {0}", maskTypeName));
 				}
 				State.AddMasks(maskType);
 			}
