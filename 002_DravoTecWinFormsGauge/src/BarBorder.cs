@@ -159,17 +159,17 @@ namespace DravoTec.WinForms.Gauge
             // Under a non-legacy style, a missing Thickness falls back to 0.005 through
             // ResetThickness, which also repaints.
             bool resetMembersDefaultsIfObseleteOrNotArchived = (reader.Style & PersistableStyle.LegacyDesigner) == PersistableStyle.Default;
-            bool flag = false;
+            bool loaded = false;
 			if (Properties.ShouldSerialize(reader, 0))
 			{
 				float value = 0f;
-				flag = reader.Read("Thickness", ref value);
-				if (flag)
+				loaded = reader.Read("Thickness", ref value);
+				if (loaded)
 				{
 					this.m_thickness = Properties.Set<float >(value, 0);
 				}
 			}
-			if (resetMembersDefaultsIfObseleteOrNotArchived && !flag)
+			if (resetMembersDefaultsIfObseleteOrNotArchived && !loaded)
 			{
 				this.ResetThickness();
 			}

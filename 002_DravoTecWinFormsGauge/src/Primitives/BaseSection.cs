@@ -199,16 +199,16 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			}
 			// Maps the Min/Max flags onto the low and high values, so a section given as min 10,
 			// max 0 uses MaxAlwaysDisplayed for value 0.
-			bool flag = (this.Min < this.Max) ? this.MinAlwaysDisplayed : this.MaxAlwaysDisplayed;
-			bool flag2 = (this.Min > this.Max) ? this.MinAlwaysDisplayed : this.MaxAlwaysDisplayed;
+			bool minValueAlwaysDisplayed = (this.Min < this.Max) ? this.MinAlwaysDisplayed : this.MaxAlwaysDisplayed;
+			bool maxValueAlwaysDisplayed = (this.Min > this.Max) ? this.MinAlwaysDisplayed : this.MaxAlwaysDisplayed;
 			// An end tickmark is only required when that end lies inside the related scale's
 			// range.
-			if (flag && this.MinValue >= this.RelatedScale.MinValue)
+			if (minValueAlwaysDisplayed && this.MinValue >= this.RelatedScale.MinValue)
 			{
 				TickmarkDent tickmarkDent = new TickmarkDent(highestPriorityVisibleTickmark, this.MinValue);
 				hashAccessor.AddRequiredTickmark(tickmarkDent);
 			}
-			if (flag2 && this.MaxValue <= this.RelatedScale.MaxValue)
+			if (maxValueAlwaysDisplayed && this.MaxValue <= this.RelatedScale.MaxValue)
 			{
 				TickmarkDent tickmarkDent = new TickmarkDent(highestPriorityVisibleTickmark, this.MaxValue);
 				hashAccessor.AddRequiredTickmark(tickmarkDent);
@@ -226,38 +226,38 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			{
 				return;
 			}
-			bool flag = this.RelatedScale.IsFromMinToMax;
+			bool fromMinToMax = this.RelatedScale.IsFromMinToMax;
 			float coordinateStart;
 			float displayCoordinateStep;
-			double num;
-			if (flag)
+			double startValue;
+			if (fromMinToMax)
 			{
 				coordinateStart = this.RelatedScale.GetCoordinate(interval.MinValue);
 				// Pixel distance of one step, measured from the scale's own end so it is the same
 				// for every interval; for a non-linear scale it is only exact near that end.
 				displayCoordinateStep = this.RelatedScale.GetCoordinate(this.RelatedScale.MinValue) - this.RelatedScale.GetCoordinate(this.RelatedScale.MinValue + appliedStep);
-				num = interval.MinValue;
+				startValue = interval.MinValue;
 			}
 			else
 			{
 				coordinateStart = this.RelatedScale.GetCoordinate(interval.MaxValue);
 				displayCoordinateStep = this.RelatedScale.GetCoordinate(this.RelatedScale.MaxValue) - this.RelatedScale.GetCoordinate(this.RelatedScale.MaxValue - appliedStep);
-				num = interval.MaxValue;
+				startValue = interval.MaxValue;
 			}
-			int num2 = 1;
-			double num3 = num;
+			int stepCount = 1;
+			double tickmarkValue = startValue;
 			// Values come from start + step * count, not repeated addition, so rounding does not
 			// build up. E.g. start 0, step 0.1: the 10th value is 0.1 * 10, not ten summed 0.1s.
 			while (true)
 			{
-				if (flag)
+				if (fromMinToMax)
 				{
-					if (num3 - num > interval.MaxValue - num)
+					if (tickmarkValue - startValue > interval.MaxValue - startValue)
 					{
 						break;
 					}
 				}
-				else if (num3 - interval.MinValue < 0.0)
+				else if (tickmarkValue - interval.MinValue < 0.0)
 				{
 					break;
 				}
@@ -267,18 +267,18 @@ namespace DravoTec.WinForms.Gauge.Primitives
 				{
 					break;
 				}
-				TickmarkDent tickmarkDent = new TickmarkDent(tickmark, num3, coordinateStart);
+				TickmarkDent tickmarkDent = new TickmarkDent(tickmark, tickmarkValue, coordinateStart);
 				hashAccessor.AddTickmark(tickmarkDent);
-				if (flag)
+				if (fromMinToMax)
 				{
-					num3 = num + appliedStep * (double)num2;
+					tickmarkValue = startValue + appliedStep * (double)stepCount;
 				}
 				else
 				{
-					num3 = num - appliedStep * (double)num2;
+					tickmarkValue = startValue - appliedStep * (double)stepCount;
 				}
 				coordinateStart -= displayCoordinateStep;
-				num2++;
+				stepCount++;
 			}
 		}
 
@@ -370,41 +370,41 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			// Under a non-legacy style, a value absent from the stream is reset to its default
 			// instead of keeping the current one.
 			bool resetMembersDefaultsIfObseleteOrNotArchived = (reader.Style & PersistableStyle.LegacyDesigner) == PersistableStyle.Default;
-			bool flag = false;
+			bool loaded = false;
 			if (Properties.ShouldSerialize(reader, 0))
 			{
-				TickmarkSet tickmarkSet = (TickmarkSet)reader.ReadObject("Tickmarks", this.m_tickmarks, typeof(TickmarkSet), out flag);
-				if (flag)
+				TickmarkSet tickmarkSet = (TickmarkSet)reader.ReadObject("Tickmarks", this.m_tickmarks, typeof(TickmarkSet), out loaded);
+				if (loaded)
 				{
 					this.m_tickmarks = tickmarkSet;
 				}
 			}
 			// Cleared so the reset test below depends only on the MaxAlwaysDisplayed read.
-			flag = false;
+			loaded = false;
 			if (Properties.ShouldSerialize(reader, 1))
 			{
 				bool value = false;
-				flag = reader.Read("MaxAlwaysDisplayed", ref value);
-				if (flag)
+				loaded = reader.Read("MaxAlwaysDisplayed", ref value);
+				if (loaded)
 				{
 					this.m_maxAlwaysDisplayed = Properties.Set<bool >(value, 1);
 				}
 			}
-			if (resetMembersDefaultsIfObseleteOrNotArchived && !flag)
+			if (resetMembersDefaultsIfObseleteOrNotArchived && !loaded)
 			{
 				this.ResetMaxAlwaysDisplayed();
 			}
-			flag = false;
+			loaded = false;
 			if (Properties.ShouldSerialize(reader, 2))
 			{
-				bool value2 = false;
-				flag = reader.Read("MinAlwaysDisplayed", ref value2);
-				if (flag)
+				bool value = false;
+				loaded = reader.Read("MinAlwaysDisplayed", ref value);
+				if (loaded)
 				{
-					this.m_minAlwaysDisplayed = Properties.Set<bool >(value2, 2);
+					this.m_minAlwaysDisplayed = Properties.Set<bool >(value, 2);
 				}
 			}
-			if (resetMembersDefaultsIfObseleteOrNotArchived && !flag)
+			if (resetMembersDefaultsIfObseleteOrNotArchived && !loaded)
 			{
 				this.ResetMinAlwaysDisplayed();
 			}

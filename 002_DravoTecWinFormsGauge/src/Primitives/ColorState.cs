@@ -162,32 +162,32 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			PersistableStyle persistStyle = reader.Style;
 			// Under a non-legacy style, values missing from the stream reset: Visible to false,
 			// Color to Color.Empty, not to the constructor's colour.
-			bool flag = (reader.Style & PersistableStyle.LegacyDesigner) == PersistableStyle.Default;
-			bool flag2 = false;
+			bool resetMissing = (reader.Style & PersistableStyle.LegacyDesigner) == PersistableStyle.Default;
+			bool loaded = false;
 			if (Properties.ShouldSerialize(reader, 0))
 			{
-				bool flag3 = false;
-				flag2 = reader.Read("Visible", ref flag3);
-				if (flag2)
+				bool visible = false;
+				loaded = reader.Read("Visible", ref visible);
+				if (loaded)
 				{
-					this.m_visible = Properties.Set<bool >(flag3, 0);
+					this.m_visible = Properties.Set<bool >(visible, 0);
 				}
 			}
-			if (flag && !flag2)
+			if (resetMissing && !loaded)
 			{
 				this.ResetVisible();
 			}
-			flag2 = false;
+			loaded = false;
 			if (Properties.ShouldSerialize(reader, 1))
 			{
 				Color c = default(Color);
-				flag2 = reader.Read("Color", ref c);
-				if (flag2)
+				loaded = reader.Read("Color", ref c);
+				if (loaded)
 				{
 					this.m_color = Properties.Set<Color >(c, 1);
 				}
 			}
-			if (flag && !flag2)
+			if (resetMissing && !loaded)
 			{
 				this.ResetColor();
 			}
