@@ -175,7 +175,7 @@ namespace DravoTec.WinForms.Gauge
 		}
 	
 	
-		[DefaultValue(0.01F)]
+		[DefaultValue(c_defaultToleranceWithBorderCollidingInPercent)]
 		/// <exclude/>
 		public float ToleranceWithBorderCollidingInPercent
 		{
@@ -393,8 +393,8 @@ namespace DravoTec.WinForms.Gauge
 		{
 			get
 			{				
-			// The fallback given here is 4, matching the constructor's starting value.
-			return Properties.Get<int>(m_criticalPixelSize,PropertyIndex.CriticalPixelSize, 4);
+			// The fallback given here matches the constructor's starting value.
+			return Properties.Get<int>(m_criticalPixelSize,PropertyIndex.CriticalPixelSize, c_defaultCriticalPixelSize);
 			}
 			set
 			{				
@@ -424,8 +424,8 @@ namespace DravoTec.WinForms.Gauge
 		{
 			get
 			{				
-			// The fallback given here is 3, matching the constructor's starting value.
-			return Properties.Get<int>(m_defaultMarginInPixel,PropertyIndex.DefaultMarginInPixel, 3);
+			// The fallback given here matches the constructor's starting value.
+			return Properties.Get<int>(m_defaultMarginInPixel,PropertyIndex.DefaultMarginInPixel, c_defaultDefaultMarginInPixel);
 			}
 			set
 			{				

@@ -40,7 +40,7 @@ namespace DravoTec.WinForms.Gauge
 		{
 			this.m_range = range;
 			this.m_paletteTarget = paletteTarget;
-			this.m_thickness = 0.005f;
+			this.m_thickness = s_defaultTickness;
 		}
 
 		internal override BaseGauge RelatedGauge
@@ -65,7 +65,7 @@ namespace DravoTec.WinForms.Gauge
 			}
 		}
 
-		[System.ComponentModel.DefaultValue(0.005f)]
+		[System.ComponentModel.DefaultValue(s_defaultTickness)]
 		[EldevexDescription("BarBorder.Thickness")]
 		[System.ComponentModel.NotifyParentProperty(true)]
 		[System.ComponentModel.Editor("DravoTec.Designer.Gauge.PercentageEditor, DravoTec.Designer.Gauge.8, Version=8.0.5199.27385, Culture=neutral, PublicKeyToken=a1878e2052c08dce", typeof(UITypeEditor))]
@@ -83,7 +83,7 @@ namespace DravoTec.WinForms.Gauge
 				{
 					throw new ArgumentOutOfRangeException("Width should be greater than zero.");
 				}
-				this.m_thickness = Properties.Set<float >(value, 0);
+				this.m_thickness = Properties.Set<float >(value, PropertyIndex.Thickness);
 				this.InvalidateGauge();
 			}
 		}
@@ -144,7 +144,7 @@ namespace DravoTec.WinForms.Gauge
 			base.Save(writer);
 			this.Properties.Save(writer);
 			PersistableStyle persistStyle = writer.Style;
-			if (Properties.ShouldSerialize(writer, 0))
+			if (Properties.ShouldSerialize(writer, PropertyIndex.Thickness))
 			{
 				writer.Write("Thickness", this.m_thickness);
 			}
@@ -160,13 +160,13 @@ namespace DravoTec.WinForms.Gauge
             // ResetThickness, which also repaints.
             bool resetMembersDefaultsIfObseleteOrNotArchived = (reader.Style & PersistableStyle.LegacyDesigner) == PersistableStyle.Default;
             bool loaded = false;
-			if (Properties.ShouldSerialize(reader, 0))
+			if (Properties.ShouldSerialize(reader, PropertyIndex.Thickness))
 			{
 				float value = 0f;
 				loaded = reader.Read("Thickness", ref value);
 				if (loaded)
 				{
-					this.m_thickness = Properties.Set<float >(value, 0);
+					this.m_thickness = Properties.Set<float >(value, PropertyIndex.Thickness);
 				}
 			}
 			if (resetMembersDefaultsIfObseleteOrNotArchived && !loaded)
@@ -178,13 +178,13 @@ namespace DravoTec.WinForms.Gauge
 		[System.Reflection.Obfuscation(Exclude = true)]
 		private bool ShouldSerializeThickness()
 		{
-			return Properties.IsSet(0);
+			return Properties.IsSet(PropertyIndex.Thickness);
 		}
 
 		[System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)]
 		public void ResetThickness()
 		{
-			this.m_thickness = Properties.Reset<float >(0, 0.005f);
+			this.m_thickness = Properties.Reset<float >(PropertyIndex.Thickness, s_defaultTickness);
 			Repaint();
 		}
 	}

@@ -52,7 +52,7 @@ namespace DravoTec.WinForms.Gauge
     private float m_size;
     private LayerCacheType m_cache = LayerCacheType.Uncompressed;
     private DigitalCharacterStyle m_digitalCharacterStyle;
-    private float m_distanceBetweenSegments = 0.25f;
+    private float m_distanceBetweenSegments = c_defaultDistanceBetweenSegments;
     private byte m_offDigitTransparency;
     private LayoutAttributes m_layout;
     /// <summary>
@@ -280,7 +280,7 @@ namespace DravoTec.WinForms.Gauge
     {
       m_gauge = gauge;
       m_size = c_defaultSize;
-      m_offDigitTransparency = 15;
+      m_offDigitTransparency = c_defaultOffDigitTransparency;
       m_layout = new LayoutAttributes (this, false);
       m_digitalCharacterStyle = s_defaultStyle;
     }

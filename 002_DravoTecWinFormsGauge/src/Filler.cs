@@ -257,7 +257,7 @@ namespace DravoTec.WinForms.Gauge
 		/// <summary>
 		/// A single group of four properties, indexed by PropertyIndex.
 		/// </summary>
-		PropertyManager Properties = new PropertyManager(PropertyNames, new int[1] {3});
+		PropertyManager Properties = new PropertyManager(PropertyNames, new int[1] {PropertyIndex.FillerStyle});
 
 		PropertyManager.ContainerCollection GetPropertyManagerContainers()
 		{

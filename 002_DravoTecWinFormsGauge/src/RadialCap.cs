@@ -39,8 +39,8 @@ namespace DravoTec.WinForms.Gauge
         IPropertyManagerContainer
     {
         /// <summary>
-        /// Default size ratio. ResetSize restores it, and it matches the DefaultValue(0.1f)
-        /// attribute on Size.
+        /// Default size ratio. ResetSize restores it, and the DefaultValue attribute on Size
+        /// names it.
         /// </summary>
         private const float c_defaultSize = 0.1f;
         private RadialCapStyle m_radialCapStyle;
@@ -216,7 +216,7 @@ namespace DravoTec.WinForms.Gauge
 
         #region Designer generated attributes section
 
-            Editor("DravoTec.Designer.Gauge.PercentageEditor, DravoTec.Designer.Gauge.8, Version=8.0.5199.27385, Culture=neutral, PublicKeyToken=a1878e2052c08dce", typeof(UITypeEditor)), DefaultValue(0.1f)
+            Editor("DravoTec.Designer.Gauge.PercentageEditor, DravoTec.Designer.Gauge.8, Version=8.0.5199.27385, Culture=neutral, PublicKeyToken=a1878e2052c08dce", typeof(UITypeEditor)), DefaultValue(c_defaultSize)
 
         #endregion
 

@@ -514,9 +514,8 @@ namespace DravoTec.WinForms.Gauge
 			style = reader.Style;
 			bool read = false;
 
-			// Indexes 0 to 3 follow PropertyIndex; an entry is read only if it was marked for
-			// serialization.
-			if (Properties.ShouldSerialize(reader, 0))
+			// An entry is read only if it was marked for serialization.
+			if (Properties.ShouldSerialize(reader, PropertyIndex.Major))
 			{
 				Tickmark tmpMajor = (Tickmark)reader.ReadObject("Major", m_tickmarks[0], typeof(DravoTec.WinForms.Gauge.Tickmark), out read);
 				// The stored object replaces the current one only when the reader reports a read;
@@ -529,7 +528,7 @@ namespace DravoTec.WinForms.Gauge
 			// Cleared before each entry so a skipped entry cannot reuse the previous entry's
 			// result.
 			read = false;
-			if (Properties.ShouldSerialize(reader, 1))
+			if (Properties.ShouldSerialize(reader, PropertyIndex.Medium))
 			{
 				Tickmark tmpMedium = (Tickmark)reader.ReadObject("Medium", m_tickmarks[1], typeof(DravoTec.WinForms.Gauge.Tickmark), out read);
 				if (read)
@@ -538,7 +537,7 @@ namespace DravoTec.WinForms.Gauge
 				}
 			}
 			read = false;
-			if (Properties.ShouldSerialize(reader, 2))
+			if (Properties.ShouldSerialize(reader, PropertyIndex.Minor))
 			{
 				Tickmark tmpMinor = (Tickmark)reader.ReadObject("Minor", m_tickmarks[2], typeof(DravoTec.WinForms.Gauge.Tickmark), out read);
 				if (read)
@@ -547,7 +546,7 @@ namespace DravoTec.WinForms.Gauge
 				}
 			}
 			read = false;
-			if (Properties.ShouldSerialize(reader, 3))
+			if (Properties.ShouldSerialize(reader, PropertyIndex.Format))
 			{
 				ValueFormat tmpFormat = (ValueFormat)reader.ReadObject("Format", m_format, typeof(ValueFormat), out read);
 				if (read)

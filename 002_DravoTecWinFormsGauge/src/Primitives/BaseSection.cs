@@ -18,8 +18,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 	{
 		/// <summary>
 		/// Slot indexes used with this manager follow PropertyIndex: 0 Tickmarks, 1
-		/// MaxAlwaysDisplayed, 2 MinAlwaysDisplayed; the literal indexes below must stay in step
-		/// with it.
+		/// MaxAlwaysDisplayed, 2 MinAlwaysDisplayed.
 		/// </summary>
 		private SysaVo.WinForms.Internal.PropertyManager Properties = new SysaVo.WinForms.Internal.PropertyManager(PropertyNames, new int[1]);
 
@@ -108,7 +107,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			}
 			set
 			{
-				this.m_maxAlwaysDisplayed = Properties.Set<bool >(value, 1);
+				this.m_maxAlwaysDisplayed = Properties.Set<bool >(value, PropertyIndex.MaxAlwaysDisplayed);
 				this.InvalidateGauge();
 			}
 		}
@@ -125,7 +124,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			}
 			set
 			{
-				this.m_minAlwaysDisplayed = Properties.Set<bool >(value, 2);
+				this.m_minAlwaysDisplayed = Properties.Set<bool >(value, PropertyIndex.MinAlwaysDisplayed);
 				this.InvalidateGauge();
 			}
 		}
@@ -351,11 +350,11 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			this.Properties.Save(writer);
 			PersistableStyle persistStyle = writer.Style;
 			writer.WriteObject("Tickmarks", this.m_tickmarks, typeof(TickmarkSet));
-			if (Properties.ShouldSerialize(writer, 1))
+			if (Properties.ShouldSerialize(writer, PropertyIndex.MaxAlwaysDisplayed))
 			{
 				writer.Write("MaxAlwaysDisplayed", this.m_maxAlwaysDisplayed);
 			}
-			if (Properties.ShouldSerialize(writer, 2))
+			if (Properties.ShouldSerialize(writer, PropertyIndex.MinAlwaysDisplayed))
 			{
 				writer.Write("MinAlwaysDisplayed", this.m_minAlwaysDisplayed);
 			}
@@ -371,7 +370,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			// instead of keeping the current one.
 			bool resetMembersDefaultsIfObseleteOrNotArchived = (reader.Style & PersistableStyle.LegacyDesigner) == PersistableStyle.Default;
 			bool loaded = false;
-			if (Properties.ShouldSerialize(reader, 0))
+			if (Properties.ShouldSerialize(reader, PropertyIndex.Tickmarks))
 			{
 				TickmarkSet tickmarkSet = (TickmarkSet)reader.ReadObject("Tickmarks", this.m_tickmarks, typeof(TickmarkSet), out loaded);
 				if (loaded)
@@ -381,13 +380,13 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			}
 			// Cleared so the reset test below depends only on the MaxAlwaysDisplayed read.
 			loaded = false;
-			if (Properties.ShouldSerialize(reader, 1))
+			if (Properties.ShouldSerialize(reader, PropertyIndex.MaxAlwaysDisplayed))
 			{
 				bool value = false;
 				loaded = reader.Read("MaxAlwaysDisplayed", ref value);
 				if (loaded)
 				{
-					this.m_maxAlwaysDisplayed = Properties.Set<bool >(value, 1);
+					this.m_maxAlwaysDisplayed = Properties.Set<bool >(value, PropertyIndex.MaxAlwaysDisplayed);
 				}
 			}
 			if (resetMembersDefaultsIfObseleteOrNotArchived && !loaded)
@@ -395,13 +394,13 @@ namespace DravoTec.WinForms.Gauge.Primitives
 				this.ResetMaxAlwaysDisplayed();
 			}
 			loaded = false;
-			if (Properties.ShouldSerialize(reader, 2))
+			if (Properties.ShouldSerialize(reader, PropertyIndex.MinAlwaysDisplayed))
 			{
 				bool value = false;
 				loaded = reader.Read("MinAlwaysDisplayed", ref value);
 				if (loaded)
 				{
-					this.m_minAlwaysDisplayed = Properties.Set<bool >(value, 2);
+					this.m_minAlwaysDisplayed = Properties.Set<bool >(value, PropertyIndex.MinAlwaysDisplayed);
 				}
 			}
 			if (resetMembersDefaultsIfObseleteOrNotArchived && !loaded)
@@ -413,26 +412,26 @@ namespace DravoTec.WinForms.Gauge.Primitives
 		[System.Reflection.Obfuscation(Exclude = true)]
 		private bool ShouldSerializeMaxAlwaysDisplayed()
 		{
-			return Properties.IsSet(1);
+			return Properties.IsSet(PropertyIndex.MaxAlwaysDisplayed);
 		}
 
 		[System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)]
 		public void ResetMaxAlwaysDisplayed()
 		{
-			this.m_maxAlwaysDisplayed = Properties.Reset<bool >(1, false);
+			this.m_maxAlwaysDisplayed = Properties.Reset<bool >(PropertyIndex.MaxAlwaysDisplayed, false);
 			Repaint();
 		}
 
 		[System.Reflection.Obfuscation(Exclude = true)]
 		private bool ShouldSerializeMinAlwaysDisplayed()
 		{
-			return Properties.IsSet(2);
+			return Properties.IsSet(PropertyIndex.MinAlwaysDisplayed);
 		}
 
 		[System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)]
 		public void ResetMinAlwaysDisplayed()
 		{
-			this.m_minAlwaysDisplayed = Properties.Reset<bool >(2, false);
+			this.m_minAlwaysDisplayed = Properties.Reset<bool >(PropertyIndex.MinAlwaysDisplayed, false);
 			Repaint();
 		}
 	}

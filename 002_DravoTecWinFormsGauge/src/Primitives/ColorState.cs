@@ -36,7 +36,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			}
 			set
 			{
-				this.m_visible = Properties.Set<bool >(value, 0);
+				this.m_visible = Properties.Set<bool >(value, PropertyIndex.Visible);
 			}
 		}
 
@@ -61,7 +61,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			}
 			set
 			{
-				this.m_color = Properties.Set<Color >(value, 1);
+				this.m_color = Properties.Set<Color >(value, PropertyIndex.Color);
 			}
 		}
 
@@ -141,11 +141,11 @@ namespace DravoTec.WinForms.Gauge.Primitives
 		{
 			this.Properties.Save(writer);
 			PersistableStyle persistStyle = writer.Style;
-			if (Properties.ShouldSerialize(writer, 0))
+			if (Properties.ShouldSerialize(writer, PropertyIndex.Visible))
 			{
 				writer.Write("Visible", this.m_visible);
 			}
-			if (Properties.ShouldSerialize(writer, 1))
+			if (Properties.ShouldSerialize(writer, PropertyIndex.Color))
 			{
 				writer.Write("Color", this.m_color);
 			}
@@ -164,13 +164,13 @@ namespace DravoTec.WinForms.Gauge.Primitives
 			// Color to Color.Empty, not to the constructor's colour.
 			bool resetMissing = (reader.Style & PersistableStyle.LegacyDesigner) == PersistableStyle.Default;
 			bool loaded = false;
-			if (Properties.ShouldSerialize(reader, 0))
+			if (Properties.ShouldSerialize(reader, PropertyIndex.Visible))
 			{
 				bool visible = false;
 				loaded = reader.Read("Visible", ref visible);
 				if (loaded)
 				{
-					this.m_visible = Properties.Set<bool >(visible, 0);
+					this.m_visible = Properties.Set<bool >(visible, PropertyIndex.Visible);
 				}
 			}
 			if (resetMissing && !loaded)
@@ -178,13 +178,13 @@ namespace DravoTec.WinForms.Gauge.Primitives
 				this.ResetVisible();
 			}
 			loaded = false;
-			if (Properties.ShouldSerialize(reader, 1))
+			if (Properties.ShouldSerialize(reader, PropertyIndex.Color))
 			{
 				Color c = default(Color);
 				loaded = reader.Read("Color", ref c);
 				if (loaded)
 				{
-					this.m_color = Properties.Set<Color >(c, 1);
+					this.m_color = Properties.Set<Color >(c, PropertyIndex.Color);
 				}
 			}
 			if (resetMissing && !loaded)
@@ -196,26 +196,26 @@ namespace DravoTec.WinForms.Gauge.Primitives
 		[System.Reflection.Obfuscation(Exclude = true)]
 		private bool ShouldSerializeVisible()
 		{
-			return Properties.IsSet(0);
+			return Properties.IsSet(PropertyIndex.Visible);
 		}
 
 		[System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)]
 		public void ResetVisible()
 		{
-			this.m_visible = Properties.Reset<bool >(0, false);
+			this.m_visible = Properties.Reset<bool >(PropertyIndex.Visible, false);
 		}
 
 		[System.Reflection.Obfuscation(Exclude = true)]
 		private bool ShouldSerializeColor()
 		{
-			return Properties.IsSet(1);
+			return Properties.IsSet(PropertyIndex.Color);
 		}
 
 		[System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)]
 		public void ResetColor()
 		{
 			// Resets to Color.Empty whatever colour the constructor was given.
-			this.m_color = Properties.Reset<Color >(1, Color.Empty);
+			this.m_color = Properties.Reset<Color >(PropertyIndex.Color, Color.Empty);
 		}
 	}
 }

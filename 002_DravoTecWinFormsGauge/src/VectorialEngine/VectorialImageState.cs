@@ -43,11 +43,10 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 		};
 
 		/// <summary>
-		/// The numbers after the names list the indexes of the complex members: PreferredLocation,
-		/// Factories and Brushes.
+		/// The indexes after the names are those of the complex members.
 		/// </summary>
 		SysaVo.WinForms.Internal.PropertyManager Properties = new global::SysaVo.WinForms.Internal.PropertyManager(PropertyNames,
-			0, 5, 6);
+			PropertyIndex.PreferredLocation, PropertyIndex.Factories, PropertyIndex.Brushes);
 		#endregion
 		
 		#region Constructors
@@ -105,7 +104,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 			get { return m_svgSize; }
 			// Every setter goes through the property manager so the value is marked as set and can
 			// be saved and restored.
-			set { m_svgSize = Properties.Set<System.Drawing.SizeF>(value, 1); }
+			set { m_svgSize = Properties.Set<System.Drawing.SizeF>(value, PropertyIndex.SvgSize); }
 		}
 		#endregion
 		
@@ -115,7 +114,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 		internal RectangleF BoundingBox
 		{
 			get { return m_boundingBox; }
-			set { m_boundingBox = Properties.Set<System.Drawing.RectangleF>(value, 2); }
+			set { m_boundingBox = Properties.Set<System.Drawing.RectangleF>(value, PropertyIndex.BoundingBox); }
 		}
 		#endregion
 		
@@ -125,7 +124,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 		internal RectangleF PenBoundingBox
 		{
 			get { return m_penBoundingBox; }
-			set { m_penBoundingBox = Properties.Set<System.Drawing.RectangleF>(value, 3); }
+			set { m_penBoundingBox = Properties.Set<System.Drawing.RectangleF>(value, PropertyIndex.PenBoundingBox); }
 		}
 		#endregion
 		
@@ -165,7 +164,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 			// exception is thrown.
 			set
 			{
-				m_engineVersion = Properties.Set<EngineSerializationFileVersion>(value, 4);
+				m_engineVersion = Properties.Set<EngineSerializationFileVersion>(value, PropertyIndex.EngineVersion);
 				if (value != EngineSerializationFileVersion.InitialVersion)
 				{
 					throw new global::System.IO.IOException("Mismatch version in the serialization of the vectorial image.");
