@@ -43,9 +43,9 @@ namespace DravoTec.WinForms.Gauge
 			Properties.Save(writer);
 
 			// The collections are always written, like the scales of a gauge.
-			writer.WriteCollection("Titles", (ICollection)m_titles, (Type)null, (Type)null);
-			writer.WriteCollection("Images", (ICollection)m_images, (Type)null, (Type)null);
-			writer.WriteCollection("InnerGauges", (ICollection)m_innerGauges, (Type)null, (Type)null);
+			writer.WriteCollection("Titles", m_titles, null, null);
+			writer.WriteCollection("Images", m_images, null, null);
+			writer.WriteCollection("InnerGauges", m_innerGauges, null, null);
 
 			if (Properties.ShouldSerialize(writer, PropertyIndex.Font))
 			{
@@ -85,7 +85,7 @@ namespace DravoTec.WinForms.Gauge
 
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Titles))
 			{
-				TitleCollection titles = (TitleCollection)reader.ReadCollection("Titles", (ICollection)m_titles, (Type)null, (Type)null, out read);
+				TitleCollection titles = (TitleCollection)reader.ReadCollection("Titles", m_titles, null, null, out read);
 				if (read)
 				{
 					m_titles = titles;
@@ -95,7 +95,7 @@ namespace DravoTec.WinForms.Gauge
 			read = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Images))
 			{
-				ImageCollection images = (ImageCollection)reader.ReadCollection("Images", (ICollection)m_images, (Type)null, (Type)null, out read);
+				ImageCollection images = (ImageCollection)reader.ReadCollection("Images", m_images, null, null, out read);
 				if (read)
 				{
 					m_images = images;
@@ -105,7 +105,7 @@ namespace DravoTec.WinForms.Gauge
 			read = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.InnerGauges))
 			{
-				InnerGaugeCollection innerGauges = (InnerGaugeCollection)reader.ReadCollection("InnerGauges", (ICollection)m_innerGauges, (Type)null, (Type)null, out read);
+				InnerGaugeCollection innerGauges = (InnerGaugeCollection)reader.ReadCollection("InnerGauges", m_innerGauges, null, null, out read);
 				if (read)
 				{
 					m_innerGauges = innerGauges;

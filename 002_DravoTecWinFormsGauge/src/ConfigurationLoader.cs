@@ -215,7 +215,7 @@ namespace DravoTec.WinForms.Gauge
 			// receives that null.
 			persistable.Load(persist as IPersistReader);
 
-			((IDisposable)persist).Dispose();
+			persist.Dispose();
 
 		}
 

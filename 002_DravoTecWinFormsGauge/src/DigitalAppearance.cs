@@ -130,7 +130,7 @@ namespace DravoTec.WinForms.Gauge
       var isFullVersion = (reader.Style & PersistableStyle.DefaultAndFullValues) == PersistableStyle.None;
       var isloaded = false;
 
-      if (Properties.ShouldSerialize(reader, (int)PropertyIndex.OffDigitTransparency))
+      if (Properties.ShouldSerialize(reader, PropertyIndex.OffDigitTransparency))
       {
         byte offDigitTransparency = 0;
         isloaded = reader.Read(PropertyNames[PropertyIndex.OffDigitTransparency], ref offDigitTransparency);
@@ -186,7 +186,7 @@ namespace DravoTec.WinForms.Gauge
 
       // Size uses its own flag, so isloaded from Layout has no effect on the Size reset.
       var loaded = false;
-      if (Properties.ShouldSerialize(reader, (int)PropertyIndex.Size))
+      if (Properties.ShouldSerialize(reader, PropertyIndex.Size))
       {
         float size = 0;
         loaded = reader.Read(PropertyNames[PropertyIndex.Size], ref size);

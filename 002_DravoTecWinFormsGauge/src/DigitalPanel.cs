@@ -62,7 +62,7 @@ namespace DravoTec.WinForms.Gauge
 
             base.ResolveNestedProperties(savedPropertyManagers, level + 1, 0, reverseOperations, out isAnyPropertySet, out isAnyPropertyDirty);
 
-            GetPropertyManagerContainers().ResolveNestedProperties(ref this.Properties, savedPropertyManagers, level + 1, (int)DigitalPanel.PropertyIndex.Appearance,
+            GetPropertyManagerContainers().ResolveNestedProperties(ref this.Properties, savedPropertyManagers, level + 1, DigitalPanel.PropertyIndex.Appearance,
                 reverseOperations, ref isAnyPropertySet, ref isAnyPropertyDirty);
         }
         /// <param name="savedPropertyManagers">The span of memory that contains saved values of property managers</param>
@@ -78,7 +78,7 @@ namespace DravoTec.WinForms.Gauge
 
             base.RestorePropertyManagers(savedPropertyManagers, level + 1, 0, reverseOperations);
 
-            GetPropertyManagerContainers().RestorePropertyManagers(ref this.Properties, savedPropertyManagers, level + 1, (int)DigitalPanel.PropertyIndex.Appearance,
+            GetPropertyManagerContainers().RestorePropertyManagers(ref this.Properties, savedPropertyManagers, level + 1, DigitalPanel.PropertyIndex.Appearance,
                                                                      reverseOperations);
         }
 
@@ -176,7 +176,7 @@ namespace DravoTec.WinForms.Gauge
             // The binding is removed first so the default assigned next is not overwritten by the
             // data source.
             BindingManager.RemoveDataBinding(this, nameof(this.Value));
-            Value = (double)c_defaultValue;
+            Value = c_defaultValue;
         }
         /// <summary>
         /// Gets the appearance.

@@ -724,7 +724,7 @@ namespace DravoTec.WinForms.Gauge
 							// part, and it takes the filler colour. Other intervals take their
 							// range's colour.
 							IColorable useColorable = ((object)interval.BaseRange == (object)Provider.RelatedScale) ? colorable : interval.BaseRange.Support;
-							node.Items.Add(CreateFilledRectangle(useColorable, target, (Interval)interval));
+							node.Items.Add(CreateFilledRectangle(useColorable, target, interval));
 						}
 					}
 					else

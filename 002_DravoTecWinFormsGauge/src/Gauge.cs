@@ -1014,7 +1014,7 @@ namespace DravoTec.WinForms.Gauge
 			}
 			this.Properties.Save(writer);
 			// Scales are always written; only Shadow depends on ShouldSerialize.
-			writer.WriteCollection("Scales", (ICollection)this.m_scales, (Type)null, (Type)null);
+			writer.WriteCollection("Scales", this.m_scales, null, null);
 
 			if (this.Properties.ShouldSerialize(writer, PropertyIndex.Shadow))
 			{
@@ -1041,7 +1041,7 @@ namespace DravoTec.WinForms.Gauge
 
 			if (this.Properties.ShouldSerialize(reader, PropertyIndex.Scales))
 			{
-				ScaleCollection scales = (ScaleCollection)reader.ReadCollection("Scales", (ICollection)this.m_scales, (Type)null, (Type)null, out propertyWasLoaded);
+				ScaleCollection scales = (ScaleCollection)reader.ReadCollection("Scales", this.m_scales, null, null, out propertyWasLoaded);
 				if (propertyWasLoaded)
 				{
 					this.m_scales = scales;

@@ -323,9 +323,9 @@ namespace DravoTec.WinForms.Gauge
 			if (Properties.ShouldSerialize(writer, PropertyIndex.Position))
 				writer.WriteEnum("Position", (ulong)m_position, typeof(Position));
 			if (Properties.ShouldSerialize(writer, PropertyIndex.PositionCustom))
-				writer.Write("PositionCustom", (float)m_positionCustom);
+				writer.Write("PositionCustom", m_positionCustom);
 			if (Properties.ShouldSerialize(writer, PropertyIndex.Font))
-				writer.WriteObject("Font", (object)m_font, typeof(GaugeFont));
+				writer.WriteObject("Font", m_font, typeof(GaugeFont));
 		}
 		[System.CLSCompliant(false)]
 		protected override void Load(IPersistReader reader)
@@ -399,7 +399,7 @@ namespace DravoTec.WinForms.Gauge
 			{
 				// Font has no constant default; resetting stores null so the getter falls back to
 				// the link, the gauge or the default font.
-				m_font = Properties.Reset<GaugeFont>(PropertyIndex.Font, (GaugeFont)null);
+				m_font = Properties.Reset<GaugeFont>(PropertyIndex.Font, null);
 			}
 		}
 		#endregion

@@ -612,7 +612,7 @@ namespace DravoTec.WinForms.Gauge
 
 			Properties.Load(reader);
 
-			IPersistBase info = (IPersistBase)reader;
+			IPersistBase info = reader;
 			// When the load style flag is missing, every property that was not read goes back to
 			// its default, so the object ends up matching the stored data exactly.
 			bool wasReadForDifferentialLoad = (info.Style & PersistableStyle.Load) == 0;

@@ -83,18 +83,18 @@ namespace DravoTec.WinForms.Gauge {
 				GraphicalNode result = new GraphicalNode();
 
 				if (c == ':') {
-					ImageLeaf topDot = new ImageLeaf((IHitTestTarget)ap, (IColorable)ap, m_dotImage);
-					ImageLeaf bottomDot = new ImageLeaf((IHitTestTarget)ap, (IColorable)ap, m_dotImage);
+					ImageLeaf topDot = new ImageLeaf(ap, ap, m_dotImage);
+					ImageLeaf bottomDot = new ImageLeaf(ap, ap, m_dotImage);
 					topDot.Offset = new System.Drawing.PointF(0, m_metaData.ColonDotVerticalOffset);
 					bottomDot.Offset = new System.Drawing.PointF(0, m_metaData.ColonDotVerticalOffset + m_metaData.ColonDotVerticalSpace);
 					topDot.Size = bottomDot.Size = m_metaData.DotSize;
 					result.Items.Add(topDot);
 					result.Items.Add(bottomDot);
 				} else if (c == '.') {
-					ImageLeaf dot = new ImageLeaf((IHitTestTarget)ap, (IColorable)ap, m_dotImage);
+					ImageLeaf dot = new ImageLeaf(ap, ap, m_dotImage);
 					AddSeparator(dot, result, SeparatorCharacterPosition.Bottom);
 				} else { // ','
-					ImageLeaf comma = new ImageLeaf((IHitTestTarget)ap, (IColorable)ap, m_commaImage);
+					ImageLeaf comma = new ImageLeaf(ap, ap, m_commaImage);
 					AddSeparator(comma, result, AssemblySettings.Current.ThousandMarkerAtTop ? SeparatorCharacterPosition.Top : SeparatorCharacterPosition.Bottom);
 				}
 
@@ -104,7 +104,7 @@ namespace DravoTec.WinForms.Gauge {
 			public DravoTec.WinForms.Gauge.Tree.GraphicalNode CreateCharacter(char c) {
 				DigitalAppearance ap = m_adapter.Container;				
 				GraphicalNode result = new GraphicalNode();
-				ImageLeaf leaf = new ImageLeaf((IHitTestTarget)ap, (IColorable)ap, m_characterImage);								
+				ImageLeaf leaf = new ImageLeaf(ap, ap, m_characterImage);								
 				int maskIndex = 0;
 				// The n-th flag drives mask n of the leaf, so the mapping must not have more flags
 				// than the image has masks.

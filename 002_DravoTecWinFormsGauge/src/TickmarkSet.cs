@@ -442,10 +442,10 @@ namespace DravoTec.WinForms.Gauge
 			// Four entries: the three tickmarks and the format, each tied to the index it has in
 			// PropertyNames.
 			PropertyManager.ContainerCollection containers = new PropertyManager.ContainerCollection(4);
-			containers.Add(((IPropertyManagerContainer)m_tickmarks[0]), PropertyIndex.Major);
-			containers.Add(((IPropertyManagerContainer)m_tickmarks[1]), PropertyIndex.Medium);
-			containers.Add(((IPropertyManagerContainer)m_tickmarks[2]), PropertyIndex.Minor);
-			containers.Add((IPropertyManagerContainer)m_format, PropertyIndex.Format);
+			containers.Add(m_tickmarks[0], PropertyIndex.Major);
+			containers.Add(m_tickmarks[1], PropertyIndex.Medium);
+			containers.Add(m_tickmarks[2], PropertyIndex.Minor);
+			containers.Add(m_format, PropertyIndex.Format);
 			return containers;
 		}
 

@@ -42,7 +42,7 @@ namespace DravoTec.WinForms.Gauge.Customization
     /// A single shared instance with no image, used by composites in place of a missing end.
     /// Because it is shared, its Ratio setter changes every composite that uses it.
     /// </summary>
-    public static MetaDataCompositeExtremity EmptyExtremity = new MetaDataCompositeExtremity( (MetaDataImage)null , SymmetricProjection.None );
+    public static MetaDataCompositeExtremity EmptyExtremity = new MetaDataCompositeExtremity( null , SymmetricProjection.None );
     #endregion Fields 
     #region Properties (4) 
     public bool IsEmpty

@@ -104,7 +104,7 @@ namespace DravoTec.WinForms.Gauge.Designer
 
 			if ( destType == typeof(InstanceDescriptor) )
 			{
-				System.Type type = ((object)ts).GetType();
+				System.Type type = ts.GetType();
 
 				// Serializes as the (days, hours, minutes, seconds, milliseconds) constructor, so
 				// sub-millisecond ticks are lost.

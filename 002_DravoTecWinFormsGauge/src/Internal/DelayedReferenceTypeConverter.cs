@@ -465,7 +465,7 @@ namespace DravoTec.WinForms.Gauge.Internal
 
             if( Properties.ShouldSerialize( reader, PropertyIndex.ReferenceType ) )
             {
-                DelayedReferenceType v = (DelayedReferenceType)((int)(ulong)reader.ReadEnum( "ReferenceType", typeof(DelayedReferenceType), out loaded ));
+                DelayedReferenceType v = (DelayedReferenceType)((int)reader.ReadEnum( "ReferenceType", typeof(DelayedReferenceType), out loaded ));
                 if( loaded )
                 	m_referenceType = Properties.Set<DelayedReferenceType>( v, PropertyIndex.ReferenceType );
             }

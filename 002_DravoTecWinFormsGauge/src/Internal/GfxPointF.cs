@@ -48,7 +48,7 @@ namespace DravoTec.WinForms.Gauge.Internal
 			// A PointF is wrapped and boxed so the call re-enters Equals on the GfxPointF branch,
 			// where matching X and Y count as equal.
 			if(obj is PointF)
-				return this.Equals((object)new GfxPointF((PointF)obj));
+				return this.Equals(new GfxPointF((PointF)obj));
 			return (obj is GfxPointF && this == (GfxPointF)obj);
 		}
 		public override int GetHashCode()

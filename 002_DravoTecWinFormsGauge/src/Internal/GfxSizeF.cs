@@ -49,7 +49,7 @@ namespace DravoTec.WinForms.Gauge.Internal
 		{
 			// A SizeF is converted and boxed, then compared through the GfxSizeF branch below.
 			if(obj is SizeF)
-				return this.Equals((object)new GfxSizeF((SizeF)obj));
+				return this.Equals(new GfxSizeF((SizeF)obj));
 			return (obj is GfxSizeF && this == (GfxSizeF)obj);
 		}
 		public override int GetHashCode()

@@ -79,7 +79,7 @@ namespace DravoTec.WinForms.Gauge.Labeling
                 }
                 for( int j = i + 1; j < m_labelBoundingBoxes.Count; j++ )
                 {
-                	LeafBoundingBox rightBoundingBox = ( LeafBoundingBox ) m_labelBoundingBoxes[ j ];
+                	LeafBoundingBox rightBoundingBox = m_labelBoundingBoxes[ j ];
 
                     if( !rightBoundingBox.IsLeafVisible )
                     {

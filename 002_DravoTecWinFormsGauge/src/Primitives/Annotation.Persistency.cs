@@ -27,7 +27,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 		private PropertyManager.ContainerCollection GetPropertyManagerContainers()
 		{
 			PropertyManager.ContainerCollection collection = new PropertyManager.ContainerCollection(1);
-			collection.Add((IPropertyManagerContainer) m_layout, PropertyIndex.Layout);
+			collection.Add(m_layout, PropertyIndex.Layout);
 			return collection;
 		}
 

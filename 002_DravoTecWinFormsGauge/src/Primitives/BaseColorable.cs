@@ -154,7 +154,7 @@ namespace DravoTec.WinForms.Gauge.Primitives
 		{
 			// Transparency replaces the alpha of the resolved color: a color with alpha 255 and
 			// transparency 64 gives alpha 64.
-			get { return Color.FromArgb((int)this.ColorTransparency, this.Color); }
+			get { return Color.FromArgb(this.ColorTransparency, this.Color); }
 		}
 
     byte IColorable.AlphaTransparency

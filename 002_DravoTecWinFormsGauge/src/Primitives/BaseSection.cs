@@ -270,11 +270,11 @@ namespace DravoTec.WinForms.Gauge.Primitives
 				hashAccessor.AddTickmark(tickmarkDent);
 				if (fromMinToMax)
 				{
-					tickmarkValue = startValue + appliedStep * (double)stepCount;
+					tickmarkValue = startValue + appliedStep * stepCount;
 				}
 				else
 				{
-					tickmarkValue = startValue - appliedStep * (double)stepCount;
+					tickmarkValue = startValue - appliedStep * stepCount;
 				}
 				coordinateStart -= displayCoordinateStep;
 				stepCount++;

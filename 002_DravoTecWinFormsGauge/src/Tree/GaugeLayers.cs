@@ -222,10 +222,10 @@ namespace DravoTec.WinForms.Gauge.Tree {
         /// <param name="sender">The sender.</param>
         private void AddScaleItem(object value, Type sender) {
             Scale scale = (Scale)value;
-            Add(scale.GraphicalScaleLayer, (ILayerableElement) scale);
+            Add(scale.GraphicalScaleLayer, scale);
             GraphicalLayerRootNode tickmarkTitleNode = new GraphicalLayerRootNode(GaugeLayerType.Tickmarks);
             tickmarkTitleNode.Add((ILayerableGraphicalNode)(((ITreeElement)scale.Tickmarks).Root), scale.Tickmarks);
-            Add(tickmarkTitleNode, (ILayerableElement)scale.Tickmarks);
+            Add(tickmarkTitleNode, scale.Tickmarks);
 
             foreach (Indicator indicator in scale.Indicators) {
                 AddCollectionItem(indicator, typeof(IndicatorCollection));

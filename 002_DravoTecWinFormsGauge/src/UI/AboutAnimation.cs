@@ -41,7 +41,7 @@ namespace DravoTec.WinForms.Gauge.UI
 		/// <summary>
 		/// Indexed by the same counter as m_sText, so both arrays must keep the same length.
 		/// </summary>
-		private readonly Color[] m_colors =  new Color[] {Color.FromArgb(128,(byte)(81),(byte)(121), (byte)(214)),
+		private readonly Color[] m_colors =  new Color[] {Color.FromArgb(128,81,121, 214),
                                                           Color.FromArgb(128, Color.Olive), 
                                                           Color.FromArgb(128, Color.LightBlue), 
                                                           Color.FromArgb(128,Color.Salmon), 

@@ -375,7 +375,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 
 			// Unless style bit 1 is set, a property missing from the stream is reset to Empty
 			// instead of being kept.
-			bool resetMissing = ((int)((IPersistBase)reader).Style & 1) == 0;
+			bool resetMissing = ((int)reader.Style & 1) == 0;
 
 			bool isRead = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Start))

@@ -124,7 +124,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
                 {
                     // The lookup is by this shape's position in the image, so it depends on the
                     // image's shape order.
-                    mask = masks[image.Shapes.IndexOf((VectorialShape)this)];
+                    mask = masks[image.Shapes.IndexOf(this)];
                 }
                 else
                 {
@@ -316,7 +316,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 			// Each state must implement IDisposable, otherwise the cast throws.
 			foreach (IVectorialShapeState shape in this)
 			{
-				((IDisposable)shape).Dispose();
+				shape.Dispose();
 			}
 		}
 

@@ -355,7 +355,7 @@ namespace DravoTec.WinForms.Gauge.Customization.Loading
       PaletteLocalizator = new EmbeddedResourceLocalizator("Palettes");
       MappingLocalizator = new EmbeddedResourceLocalizator("DigitalMappings");
     }
-    private EmbeddedResourceLocalizator() : this((string)null)
+    private EmbeddedResourceLocalizator() : this(null)
     {
     }
     private EmbeddedResourceLocalizator( string resourceFileName)

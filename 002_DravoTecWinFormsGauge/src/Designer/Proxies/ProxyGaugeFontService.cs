@@ -29,7 +29,7 @@ namespace DravoTec.WinForms.Gauge.Designer.Proxies
 
 				// The cast to object does nothing; the size comes back in whatever type the target
 				// uses.
-				return (object)info.GetValue(this.Target, new object[]{});
+				return info.GetValue(this.Target, new object[]{});
 			}
 		}
 
@@ -49,7 +49,7 @@ namespace DravoTec.WinForms.Gauge.Designer.Proxies
 			{
 				PropertyInfo info = this.GetPropertyInfo("DefaultFixedFontSize");
 
-				return (object)info.GetValue(this.Target, new object[]{});
+				return info.GetValue(this.Target, new object[]{});
 			}
 		}
 

@@ -959,7 +959,7 @@ namespace DravoTec.WinForms.Gauge.Designer.Services
             {
                 // Inner gauges report their outer gauge as the root, so designer changes land on
                 // the component the host actually owns.
-                get { return m_gauge.OuterGauge != null ? m_gauge.OuterGauge : (IComponent)m_gauge; }
+                get { return m_gauge.OuterGauge != null ? m_gauge.OuterGauge : m_gauge; }
             }
 
             bool IBaseGaugeCoreService.IsWebForms

@@ -135,7 +135,7 @@ namespace DravoTec.WinForms.Gauge.Tree.Processing
 		private bool IsPointVisible(Region region, IProcessingContext context)
 		{
 			// The region is in device space, as the point is.
-			Region tmpRegion = (Region)region.Clone();
+			Region tmpRegion = region.Clone();
 
 			bool result = tmpRegion.IsVisible(m_point);
 			tmpRegion.Dispose();

@@ -449,7 +449,7 @@ namespace DravoTec.WinForms.Gauge.Tree.Processing
                             {
                                 if (treeItem.Visible)
                                 {
-                                    this.ProcessTree((GraphicalTreeItem)node);
+                                    this.ProcessTree(node);
                                 }
                             }
 

@@ -108,7 +108,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
             // same order.
             base.Save(writer);
             this.Properties.Save(writer);
-            IPersistBase adapter = (IPersistBase) writer;
+            IPersistBase adapter = writer;
             PersistableStyle style = adapter.Style;
 
 			if (this.Properties.ShouldSerialize(writer, PropertyIndex.Center))
@@ -122,7 +122,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
         {
             base.Load(reader);
             this.Properties.Load(reader);
-            IPersistBase adapter = (IPersistBase) reader;
+            IPersistBase adapter = reader;
             // As in the base class, a partial persist style resets any missing centre or size to
             // zero.
             bool requireDefaultInit = (adapter.Style & PersistableStyle.All) != PersistableStyle.All;

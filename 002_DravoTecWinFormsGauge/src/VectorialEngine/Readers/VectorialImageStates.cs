@@ -297,7 +297,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 
 			// Unless style bit 1 is set, a missing Path leaves m_path null, so CreatePath would
 			// then throw.
-			bool resetMissing = ((int)((IPersistBase)reader).Style & 1) == 0;
+			bool resetMissing = ((int)reader.Style & 1) == 0;
 
 			bool isRead = false;
 			if (Properties.ShouldSerialize(reader, PropertyIndex.Path))

@@ -183,7 +183,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
         private SysaVo.WinForms.Internal.PropertyManager.ContainerCollection GetPropertyManagerContainers()
         {
             SysaVo.WinForms.Internal.PropertyManager.ContainerCollection containers = new SysaVo.WinForms.Internal.PropertyManager.ContainerCollection(1);
-            containers.Add((SysaVo.WinForms.Internal.IPropertyManagerContainer) this.m_pen, PropertyIndex.Pen);
+            containers.Add(this.m_pen, PropertyIndex.Pen);
             return containers;
         }
 
@@ -252,7 +252,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
             // The property manager is saved before any value, so ShouldSerialize below can look at
             // what it recorded.
             this.Properties.Save(writer);
-            IPersistBase adapter = (IPersistBase) writer;
+            IPersistBase adapter = writer;
             PersistableStyle style = adapter.Style;
 
 			if (this.Properties.ShouldSerialize(writer, PropertyIndex.Flags))
@@ -288,7 +288,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
         protected virtual void Load(IPersistReader reader)
 		{
             this.Properties.Load(reader);
-			IPersistBase persist = (IPersistBase) reader;
+			IPersistBase persist = reader;
             // Anything short of a full persist style means a missing value must be reset to its
             // default, so no stale state from before the load survives.
             bool requireDefaultInit = (persist.Style & PersistableStyle.All) != PersistableStyle.All;

@@ -40,7 +40,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Serialization
       {
         // pers stays null if its constructor throws.
         if( pers != null )
-          ( (IDisposable) pers ).Dispose();
+          pers.Dispose();
       }
     }
 
@@ -75,7 +75,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Serialization
       finally
       {
         if( pers != null )
-          ( (IDisposable) pers ).Dispose();
+          pers.Dispose();
       }
 
       return image;

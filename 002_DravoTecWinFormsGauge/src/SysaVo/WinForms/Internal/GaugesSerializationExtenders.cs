@@ -15,7 +15,7 @@ namespace SysaVo.WinForms.Internal
     {
         public static void Write(this IPersistWriter writer, string propertyName, System.Drawing.Drawing2D.GraphicsPath path)
         {
-            ((IPersistBase)writer).OpenElement(propertyName);
+            writer.OpenElement(propertyName);
 
             // One count covers both arrays, since a GraphicsPath has one type byte per point.
             int numPoints = path.PathTypes.Length;
@@ -30,12 +30,12 @@ namespace SysaVo.WinForms.Internal
             }
             writer.WriteEnum("FillMode", (ulong)path.FillMode, typeof(FillMode));
 
-            ((IPersistBase)writer).CloseElement();
+            writer.CloseElement();
         }
 
         public static bool Read(this IPersistReader reader, string propertyName, ref System.Drawing.Drawing2D.GraphicsPath path)
         {
-            if (((IPersistBase)reader).OpenElement(propertyName))
+            if (reader.OpenElement(propertyName))
             {
                 int numPoints = 0;
                 reader.Read(null, ref numPoints);
@@ -56,7 +56,7 @@ namespace SysaVo.WinForms.Internal
                 // Returns true whenever the element opens, even if single values inside were
                 // missing.
                 path = new GraphicsPath(pathPoints, pathTypes, fillMode);
-                ((IPersistBase)reader).CloseElement();
+                reader.CloseElement();
 
                 return true;
             }
@@ -66,7 +66,7 @@ namespace SysaVo.WinForms.Internal
 
         public static void Write(this IPersistWriter writer, string propertyName, System.Drawing.Drawing2D.Matrix matrix)
         {
-            ((IPersistBase)writer).OpenElement(propertyName);
+            writer.OpenElement(propertyName);
 
             // An Exists flag is written first so a null matrix can round-trip.
             bool exists = !(matrix == null);
@@ -83,14 +83,14 @@ namespace SysaVo.WinForms.Internal
                 }
             }
 
-            ((IPersistBase)writer).CloseElement();
+            writer.CloseElement();
         }
 
 
        public static bool Read(this IPersistReader reader, string propertyName, ref System.Drawing.Drawing2D.Matrix matrix)
         {
             bool retReadSuccessfull = false;
-            if (((IPersistBase)reader).OpenElement(propertyName))
+            if (reader.OpenElement(propertyName))
             {
 
                 // The Exists flag is the return value, so a stored null matrix reports false and
@@ -116,7 +116,7 @@ namespace SysaVo.WinForms.Internal
                         array[0], array[1], array[2], array[3], array[4], array[5]);
                 }
 
-                ((IPersistBase)reader).CloseElement();
+                reader.CloseElement();
             }
             return retReadSuccessfull;
         }
@@ -124,18 +124,18 @@ namespace SysaVo.WinForms.Internal
         public static void Write(this IPersistWriter writer, string propertyName, VectorialOpacity opacity)
         {
 
-            ((IPersistBase)writer).OpenElement(propertyName);
+            writer.OpenElement(propertyName);
 
             writer.Write("Value", opacity.Value);
 
-            ((IPersistBase)writer).CloseElement();
+            writer.CloseElement();
         }
 
         public static bool Read(this IPersistReader reader, string propertyName, ref VectorialOpacity opacity)
         {
             bool result = false;
 
-            if (((IPersistBase)reader).OpenElement(propertyName))
+            if (reader.OpenElement(propertyName))
             {
                 // Success depends only on the element opening, not on whether Value was read; a
                 // missing Value gives an opacity of zero.
@@ -143,7 +143,7 @@ namespace SysaVo.WinForms.Internal
                 float f = 0;
                 reader.Read("Value", ref f);
                 opacity = new VectorialOpacity(f);
-                ((IPersistBase)reader).CloseElement();
+                reader.CloseElement();
             }
 
             return result;
