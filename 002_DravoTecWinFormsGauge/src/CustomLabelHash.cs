@@ -131,8 +131,7 @@ namespace DravoTec.WinForms.Gauge {
         StringBuilder sb = new StringBuilder();
         double[] keys = SortedKeys;
 
-        foreach (double lkey in keys) {
-          double key = (double)lkey;
+        foreach (double key in keys) {
           string value = this[key];
           if (value != null) {
             // Keys are formatted and later parsed with the current culture, so text saved under

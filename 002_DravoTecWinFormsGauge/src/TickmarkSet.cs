@@ -511,7 +511,6 @@ namespace DravoTec.WinForms.Gauge
 			Properties.Load(reader);
 			PersistableStyle style;
 			style = reader.Style;
-			style = reader.Style;
 			bool read = false;
 
 			// An entry is read only if it was marked for serialization.

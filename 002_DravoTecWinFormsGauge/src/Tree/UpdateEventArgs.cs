@@ -58,8 +58,7 @@ namespace DravoTec.WinForms.Gauge.Tree
 		public SizeF MesureString(string displayedText, GaugeFont font)
 		{
 			// Measured with width 0 and false, using the graphics of the current update.
-			SizeF az = m_g.MeasureString(displayedText, font.GdiFont, 0, false);
-			return az;
+			return m_g.MeasureString(displayedText, font.GdiFont, 0, false);
 		}
 	}
 
