@@ -555,7 +555,7 @@ namespace DravoTec.WinForms.Gauge
 
         internal abstract IMetaDataBorder GetLibraryItem();
 
-        #region Setronizable
+        #region Serializable
 
         #region visible properties
 
