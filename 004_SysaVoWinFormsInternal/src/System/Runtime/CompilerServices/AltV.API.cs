@@ -288,8 +288,7 @@ namespace SysaVo.WinForms.Internal.UI
         {
             // The screen DPI is read once and cached for the life of the process. A later DPI
             // change is not picked up. -1 marks it as not yet read.
-            bool flag = ControlStyleUtils.dpi < 0;
-            if (flag)
+            if (ControlStyleUtils.dpi < 0)
             {
                 Graphics graphics = Graphics.FromHwnd(IntPtr.Zero);
                 ControlStyleUtils.dpi = (int)graphics.DpiX;
@@ -477,8 +476,7 @@ namespace SysaVo.WinForms.Internal.UI
                 finally
                 {
                     IDisposable disposable = enumerator as IDisposable;
-                    bool flag = disposable != null;
-                    if (flag)
+                    if (disposable != null)
                     {
                         disposable.Dispose();
                     }
@@ -608,8 +606,7 @@ namespace SysaVo.WinForms.Internal.UI
         {
             // The check avoids calling Invalidate, through the Hovered setter, on every mouse
             // move. Base MouseMove handlers are not raised here.
-            bool flag = !this.Hovered;
-            if (flag)
+            if (!this.Hovered)
             {
                 this.Hovered = true;
             }
@@ -624,8 +621,7 @@ namespace SysaVo.WinForms.Internal.UI
         //     A System.EventArgs that contains the event data.
         protected override void OnMouseLeave(EventArgs e)
         {
-            bool flag = this.Hovered;
-            if (flag)
+            if (this.Hovered)
             {
                 this.Hovered = false;
             }
@@ -645,16 +641,13 @@ namespace SysaVo.WinForms.Internal.UI
             Graphics graphics = e.Graphics;
 
             // Draw background.
-            bool hovered = this.Hovered;
-            if (hovered)
+            if (this.Hovered)
             {
-                Color menuBackHighlighted = MenuColors.MenuBackHighlighted;
-                graphics.Clear(menuBackHighlighted);
+                graphics.Clear(MenuColors.MenuBackHighlighted);
             }
             else
             {
-                Color menuBackNotSelected = MenuColors.MenuBackNotSelected;
-                graphics.Clear(menuBackNotSelected);
+                graphics.Clear(MenuColors.MenuBackNotSelected);
             }
 
             // Draw border.
@@ -672,8 +665,7 @@ namespace SysaVo.WinForms.Internal.UI
                 }
             }
 
-            bool flag = this.OwnerPaint != null;
-            if (flag)
+            if (this.OwnerPaint != null)
             {
                 // Custom painting replaces the image and text, but the background and hover border
                 // above are still drawn first.
@@ -783,8 +775,7 @@ namespace SysaVo.WinForms.Internal.UI
         {
             Width = 4;
             Width = Width + (image != null ? image.Width : 0);
-            bool flag = gr != null;
-            if (!flag)
+            if (gr == null)
             {
                 Width += 8;
             }
@@ -862,8 +853,7 @@ namespace SysaVo.WinForms.Internal.UI
         {
             get
             {
-                bool flag = this.formClosedHandler == null;
-                if (flag)
+                if (this.formClosedHandler == null)
                 {
                     // The delegate is cached so that the same instance can be removed with -=
                     // later. A new delegate each time would not match.
@@ -897,11 +887,9 @@ namespace SysaVo.WinForms.Internal.UI
         {
             base.OnPaint(pevent);
             Graphics graphics = pevent.Graphics;
-            bool flag = this.PaintArrow;
-            if (flag)
+            if (this.PaintArrow)
             {
-                bool flag2 = this.AlwaysPaintBorderAndArrow || this.highlighted;
-                if (flag2)
+                if (this.AlwaysPaintBorderAndArrow || this.highlighted)
                 {
                     // A small downward triangle about 6 pixels wide, placed near the right edge.
                     // These positions are measured from the right edge and assume the fixed 23
@@ -922,8 +910,7 @@ namespace SysaVo.WinForms.Internal.UI
                         }
                         finally
                         {
-                            bool flag3 = pen != null;
-                            if (flag3)
+                            if (pen != null)
                             {
                                 pen.Dispose();
                             }
@@ -963,8 +950,7 @@ namespace SysaVo.WinForms.Internal.UI
         {
             // While the panel is open, the button stays highlighted after the mouse leaves.
             this.highlighted = this.dropDownOpen;
-            bool flag = !this.AlwaysPaintBorderAndArrow;
-            if (flag)
+            if (!this.AlwaysPaintBorderAndArrow)
             {
                 this.FlatAppearance.BorderSize = 0;
             }
@@ -1015,8 +1001,7 @@ namespace SysaVo.WinForms.Internal.UI
             // When the button itself sits inside a drop-down form, the new panel is registered as
             // that form's inner form, so nested drop-downs can be tracked.
             DropDownForm dropDownForm = this.FindForm() as DropDownForm;
-            bool flag = this.panel != null;
-            if (flag)
+            if (this.panel != null)
             {
                 // The old panel's close handler is detached before disposing it, so that its close
                 // event cannot reset this button's state after the new panel opens.
@@ -1075,8 +1060,7 @@ namespace SysaVo.WinForms.Internal.UI
             // Restoring the standard style reattaches the press handlers that the checked style
             // had removed.
             ControlStyleUtils.ApplyButtonStyles(this, ButtonStyles.Standard);
-            bool flag = !this.AlwaysPaintBorderAndArrow;
-            if (flag)
+            if (!this.AlwaysPaintBorderAndArrow)
             {
                 this.FlatAppearance.BorderSize = 0;
             }
