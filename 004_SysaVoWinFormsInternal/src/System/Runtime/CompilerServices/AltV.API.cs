@@ -120,11 +120,11 @@ namespace SysaVo.WinForms.Internal.UI
         {
             // Adding 1 before scaling lets a full 255 channel keep its scale cleanly. 256*7/8 =
             // 224 and 256*6/8 = 192. A zero channel stays 0, since 1*7/8 truncates to 0.
-            int num = color.R + 1;
-            int num2 = color.G + 1;
-            int num3 = color.B + 1;
-            dark = ControlStyleUtils.FromArgbValues(color.A, num * 7 / 8, num2 * 7 / 8, num3 * 7 / 8);
-            darker = ControlStyleUtils.FromArgbValues(color.A, num * 6 / 8, num2 * 6 / 8, num3 * 6 / 8);
+            int red = color.R + 1;
+            int green = color.G + 1;
+            int blue = color.B + 1;
+            dark = ControlStyleUtils.FromArgbValues(color.A, red * 7 / 8, green * 7 / 8, blue * 7 / 8);
+            darker = ControlStyleUtils.FromArgbValues(color.A, red * 6 / 8, green * 6 / 8, blue * 6 / 8);
         }
 
         internal static void ComputeLightShades(Color color, out Color light, out Color lighter)
@@ -298,10 +298,10 @@ namespace SysaVo.WinForms.Internal.UI
             // The product is formed in int before widening to long, so the long cast does not
             // guard against overflow. Inputs must stay small enough that n times dpi fits in an
             // int.
-            long num = (long)(n * ControlStyleUtils.dpi);
+            long scaled = (long)(n * ControlStyleUtils.dpi);
             // Scales from the 96 DPI baseline with integer division, truncating toward zero. At
             // 144 DPI, 23 becomes 23*144/96 = 34.
-            return (int)(num / 96L);
+            return (int)(scaled / 96L);
         }
 
         public static Size LogicalToPhysical(Size size)
@@ -452,15 +452,15 @@ namespace SysaVo.WinForms.Internal.UI
                 {
                     while (enumerator.MoveNext())
                     {
-                        Control control2 = (Control)enumerator.Current;
-                        TextBox textBox = control2 as TextBox;
+                        Control child = (Control)enumerator.Current;
+                        TextBox textBox = child as TextBox;
                         Button button;
                         if (textBox == null)
                         {
-                            button = (control2 as Button);
+                            button = (child as Button);
                             if (button == null)
                             {
-                                ControlStyleUtils.ApplyStandardControlStyles(control2, true);
+                                ControlStyleUtils.ApplyStandardControlStyles(child, true);
                             }
                             else
                             {
@@ -738,30 +738,30 @@ namespace SysaVo.WinForms.Internal.UI
         //     The graphics object to use to measure the text.
         private void UpdateHeight(Graphics gr)
         {
-            int num;
+            int imageHeight;
             if (image != null)
             {
-                num = 8 + image.Height;
+                imageHeight = 8 + image.Height;
             }
             else
             {
-                num = 0;
+                imageHeight = 0;
             }
 
-            int num2;
+            int textHeight;
             if (gr != null)
             {
                 SizeF sizeF = gr.MeasureString(Text, ControlStyleUtils.UIFont);
-                num2 = (int)sizeF.Height + 8;
+                textHeight = (int)sizeF.Height + 8;
             }
             else
             {
-                num2 = 0;
+                textHeight = 0;
             }
 
             // With neither image nor text the height becomes 0. Otherwise there are 8 pixels of
             // padding around the taller of the two.
-            Height = Math.Max(num, num2);
+            Height = Math.Max(imageHeight, textHeight);
         }
 
         //
