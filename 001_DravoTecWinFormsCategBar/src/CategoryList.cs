@@ -380,10 +380,10 @@ namespace DravoTec.WinForms.CategBar
         private void PaintItems(IGraphicsEx gr, Rectangle rect)
         {
             Point location = new Point(rect.Left, rect.Top + PaintState.ItemGap);
-            int num = items.Count;
+            int count = items.Count;
             PaintState.BeginPaint(gr, this, ClipBounds);
             int i = scrollPosition;
-            while (i < num)
+            while (i < count)
             {
                 location.Y += items[i].Paint(gr, location, i, false, PaintState, buttonColors, PaintState.CurrentPaintFlags);
                 if (location.Y > rect.Bottom)
@@ -553,12 +553,12 @@ namespace DravoTec.WinForms.CategBar
             }
             int yPosition;
             CategoryItem.Click click;
-            int num = HitTestDetailed(e.X, e.Y, items, scrollPosition, PaintState, out yPosition, out click);
+            int index = HitTestDetailed(e.X, e.Y, items, scrollPosition, PaintState, out yPosition, out click);
             // Only the text, icon and check parts count as hover targets. Other parts, such as the
             // plus sign or children, clear the hot item.
             if (click != CategoryItem.Click.Text && click != CategoryItem.Click.Icon && click != CategoryItem.Click.Check)
             {
-                num = -1;
+                index = -1;
             }
             // The cursor is changed only when the MouseCursor flag is set. While a button is held,
             // the cursor shows whether releasing it here would complete the click on the pressed
@@ -567,7 +567,7 @@ namespace DravoTec.WinForms.CategBar
             {
                 if (pressedIndex != -1)
                 {
-                    if (num == pressedIndex)
+                    if (index == pressedIndex)
                     {
                         categoryBar.Cursor = Cursors.Hand;
                     }
@@ -578,7 +578,7 @@ namespace DravoTec.WinForms.CategBar
                 }
                 else
                 {
-                    if (num != -1)
+                    if (index != -1)
                     {
                         categoryBar.Cursor = Cursors.Hand;
                     }
@@ -588,9 +588,9 @@ namespace DravoTec.WinForms.CategBar
                     }
                 }
             }
-            // This runs even when num is -1 so that the previous hot item is repainted without its
+            // This runs even when index is -1 so that the previous hot item is repainted without its
             // highlight.
-            SetHotItem(num, yPosition);
+            SetHotItem(index, yPosition);
             return false;
         }
 
@@ -610,14 +610,14 @@ namespace DravoTec.WinForms.CategBar
             int y = e.Y;
             int yPosition;
             CategoryItem.Click click;
-            int num = HitTestDetailed(x, y, items, scrollPosition, PaintState, out yPosition, out click);
-            if (num == -1)
+            int index = HitTestDetailed(x, y, items, scrollPosition, PaintState, out yPosition, out click);
+            if (index == -1)
             {
                 return false;
             }
             if (e.Button == MouseButtons.Left)
             {
-                CategoryItem categoryItem = items[num];
+                CategoryItem categoryItem = items[index];
                 // checkPressed decides on release whether the click toggles the check state
                 // instead of only selecting.
                 checkPressed = false;
@@ -651,7 +651,7 @@ namespace DravoTec.WinForms.CategBar
                         categoryItem.HandleClick(new Point(x, y), yPosition, click, PaintState);
                         return false;
                 }
-                pressedIndex = num;
+                pressedIndex = index;
                 categoryBar.CaptureChild(true, ownerCategory);
                 return false;
             }
@@ -661,7 +661,7 @@ namespace DravoTec.WinForms.CategBar
             }
             // A right press is recorded so that a release on the same item raises ContextMenu.
             // Other buttons are ignored.
-            pressedIndex = num;
+            pressedIndex = index;
             categoryBar.CaptureChild(true, ownerCategory);
             return false;
         }
@@ -889,10 +889,10 @@ namespace DravoTec.WinForms.CategBar
         /// </summary>
         internal int HitTestDetailed(int x, int y, CategoryItems items, int scrollPosition, CategoryPaint paint, out int yPosition, out CategoryItem.Click click)
         {
-            int num2 = items.Count;
+            int count = items.Count;
             yPosition = -1;
             click = CategoryItem.Click.None;
-            if (num2 == 0)
+            if (count == 0)
             {
                 return -1;
             }
@@ -901,7 +901,7 @@ namespace DravoTec.WinForms.CategBar
                 return -1;
             }
             Rectangle rect = paint.ItemRect;
-            int num = rect.Top + paint.ItemGap;
+            int firstRowTop = rect.Top + paint.ItemGap;
             int left = rect.Left;
             Point location = new Point(x, y);
             // With uniform rows the row is found by division. Example: Top 10, ItemGap 4,
@@ -911,53 +911,53 @@ namespace DravoTec.WinForms.CategBar
                 // Integer division truncates toward zero, so a y just above the first row, up to
                 // one row height, still yields 0 and is tested as the top row. Anything higher
                 // gives a negative offset that the range check below rejects.
-                yPosition = (y - num) / paint.RowHeight;
-                int num3 = scrollPosition + yPosition;
-                if (num3 >= num2 || num3 < 0)
+                yPosition = (y - firstRowTop) / paint.RowHeight;
+                int index = scrollPosition + yPosition;
+                if (index >= count || index < 0)
                 {
                     return -1;
                 }
-                yPosition = num + (num3 - scrollPosition) * paint.RowHeight;
-                click = items[num3].DetectMouse(location, new Point(left, yPosition), paint);
+                yPosition = firstRowTop + (index - scrollPosition) * paint.RowHeight;
+                click = items[index].DetectMouse(location, new Point(left, yPosition), paint);
                 if (click == CategoryItem.Click.None)
                 {
                     return -1;
                 }
-                return num3;
+                return index;
             }
             else
             {
                 // Rows of differing heights are walked from the first visible item and their
                 // heights are summed until one contains y.
-                int top2 = num;
-                int bottom = num;
+                int rowTop = firstRowTop;
+                int bottom = firstRowTop;
                 CategoryItem categoryItem = null;
-                int num4;
-                for (num4 = scrollPosition; num4 < num2; num4++)
+                int index;
+                for (index = scrollPosition; index < count; index++)
                 {
-                    categoryItem = items[num4];
-                    bottom = top2 + categoryItem.GetHeight(paint, num4, false);
+                    categoryItem = items[index];
+                    bottom = rowTop + categoryItem.GetHeight(paint, index, false);
                     // Strict comparisons mean a point lying exactly on a boundary between two rows
                     // matches neither of them.
-                    if (y > top2 && y < bottom)
+                    if (y > rowTop && y < bottom)
                     {
                         break;
                     }
-                    top2 = bottom;
+                    rowTop = bottom;
                 }
                 // Reaching the end of the loop means no row contained y, which also covers an
                 // empty scrolled range.
-                if (num4 == num2)
+                if (index == count)
                 {
                     return -1;
                 }
-                yPosition = top2;
-                click = categoryItem.DetectMouse(location, new Point(left, top2), paint);
+                yPosition = rowTop;
+                click = categoryItem.DetectMouse(location, new Point(left, rowTop), paint);
                 if (click == CategoryItem.Click.None)
                 {
                     return -1;
                 }
-                return num4;
+                return index;
             }
         }
 
@@ -1062,16 +1062,16 @@ namespace DravoTec.WinForms.CategBar
         /// </summary>
         private int CalcScrollBar(ref Rectangle rect)
         {
-            int num = items.Count * PaintState.RowHeight;
-            if (num > rect.Height)
+            int totalHeight = items.Count * PaintState.RowHeight;
+            if (totalHeight > rect.Height)
             {
                 // Rounding up lets the last partly visible row scroll fully into view. A RowHeight
                 // of 0 is not guarded here, so metrics must be computed before this runs.
-                maxScrollPosition = (int)Math.Ceiling((double)(num - rect.Height) / (double)PaintState.RowHeight);
+                maxScrollPosition = (int)Math.Ceiling((double)(totalHeight - rect.Height) / (double)PaintState.RowHeight);
                 // Clamps the top row so that shrinking the list or enlarging the box never leaves
                 // the view scrolled past the last page.
                 scrollPosition = Math.Min(scrollPosition, maxScrollPosition);
-                scrollRatio = (double)rect.Height / (double)num;
+                scrollRatio = (double)rect.Height / (double)totalHeight;
                 scrollBar.Initialize(rect.Height, scrollRatio, maxScrollPosition, EmbeddedScrollBar.Flags.Active | EmbeddedScrollBar.Flags.Closable);
                 return 8;
             }
