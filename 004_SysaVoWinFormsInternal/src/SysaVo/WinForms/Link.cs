@@ -184,127 +184,127 @@ namespace SysaVo.WinForms
 
         private void Load(IPersistReader reader)
         {
-            string s_1;
-            string s_2;
-            string s_3;
-            string s_4;
-            string s_5;
-            string s_6;
-            string s_7;
-            string s_8;
-            string s_9;
-            LinkFlags __flags;
-            bool b_1;
+            string url;
+            string target;
+            string postBackUrl;
+            string onMouseOver;
+            string onMouseOut;
+            string onClick;
+            string onMouseDown;
+            string onMouseUp;
+            string onContextMenu;
+            LinkFlags flags;
+            bool reload;
             bool found;
             mProperties.Load(reader);
-            bool pvUpgradable = (reader.Style & PersistableStyle.HumanReadable) != 0;
+            bool verbose = (reader.Style & PersistableStyle.HumanReadable) != 0;
             // When KeepOldValues is not in the style, every property missing from the data is
             // reset to its default. When it is set, values already held are kept.
-            bool pvRestoreOldValues = (reader.Style & PersistableStyle.KeepOldValues) == 0;
+            bool resetMissing = (reader.Style & PersistableStyle.KeepOldValues) == 0;
 
             found = false;
             if (mProperties.ShouldSerialize(reader, 0))
             {
-                s_1 = null;
-                found = reader.Read("Url", ref s_1);
-                if (found) mUrl = mProperties.Set<string>(s_1, 0);
+                url = null;
+                found = reader.Read("Url", ref url);
+                if (found) mUrl = mProperties.Set<string>(url, 0);
             }
             // A property skipped by ShouldSerialize counts as not found, so it is also reset when
             // old values are not kept.
-            if (pvRestoreOldValues && !found) ResetUrl();
+            if (resetMissing && !found) ResetUrl();
 
             found = false;
             if (mProperties.ShouldSerialize(reader, 1))
             {
-                s_2 = null;
-                found = reader.Read("Target", ref s_2);
-                if (found) mTarget = mProperties.Set<string>(s_2, 1);
+                target = null;
+                found = reader.Read("Target", ref target);
+                if (found) mTarget = mProperties.Set<string>(target, 1);
             }
-            if (pvRestoreOldValues && !found) ResetTarget();
+            if (resetMissing && !found) ResetTarget();
 
             found = false;
             if (mProperties.ShouldSerialize(reader, 2))
             {
-                s_3 = null;
-                found = reader.Read("PostBackUrl", ref s_3);
-                if (found) mPostBackUrl = mProperties.Set<string>(s_3, 2);
+                postBackUrl = null;
+                found = reader.Read("PostBackUrl", ref postBackUrl);
+                if (found) mPostBackUrl = mProperties.Set<string>(postBackUrl, 2);
             }
-            if (pvRestoreOldValues && !found) ResetPostBackUrl();
+            if (resetMissing && !found) ResetPostBackUrl();
 
             found = false;
             if (mProperties.ShouldSerialize(reader, 3))
             {
-                s_4 = null;
-                found = reader.Read("OnMouseOver", ref s_4);
-                if (found) mOnMouseOver = mProperties.Set<string>(s_4, 3);
+                onMouseOver = null;
+                found = reader.Read("OnMouseOver", ref onMouseOver);
+                if (found) mOnMouseOver = mProperties.Set<string>(onMouseOver, 3);
             }
-            if (pvRestoreOldValues && !found) ResetOnMouseOver();
+            if (resetMissing && !found) ResetOnMouseOver();
 
             found = false;
             if (mProperties.ShouldSerialize(reader, 4))
             {
-                s_5 = null;
-                found = reader.Read("OnMouseOut", ref s_5);
-                if (found) mOnMouseOut = mProperties.Set<string>(s_5, 4);
+                onMouseOut = null;
+                found = reader.Read("OnMouseOut", ref onMouseOut);
+                if (found) mOnMouseOut = mProperties.Set<string>(onMouseOut, 4);
             }
-            if (pvRestoreOldValues && !found) ResetOnMouseOut();
+            if (resetMissing && !found) ResetOnMouseOut();
 
             found = false;
             if (mProperties.ShouldSerialize(reader, 5))
             {
-                s_6 = null;
-                found = reader.Read("OnClick", ref s_6);
-                if (found) mOnClick = mProperties.Set<string>(s_6, 5);
+                onClick = null;
+                found = reader.Read("OnClick", ref onClick);
+                if (found) mOnClick = mProperties.Set<string>(onClick, 5);
             }
-            if (pvRestoreOldValues && !found) ResetOnClick();
+            if (resetMissing && !found) ResetOnClick();
 
             found = false;
             if (mProperties.ShouldSerialize(reader, 6))
             {
-                s_7 = null;
-                found = reader.Read("OnMouseDown", ref s_7);
-                if (found) mOnMouseDown = mProperties.Set<string>(s_7, 6);
+                onMouseDown = null;
+                found = reader.Read("OnMouseDown", ref onMouseDown);
+                if (found) mOnMouseDown = mProperties.Set<string>(onMouseDown, 6);
             }
-            if (pvRestoreOldValues && !found) ResetOnMouseDown();
+            if (resetMissing && !found) ResetOnMouseDown();
 
             found = false;
             if (mProperties.ShouldSerialize(reader, 7))
             {
-                s_8 = null;
-                found = reader.Read("OnMouseUp", ref s_8);
-                if (found) mOnMouseUp = mProperties.Set<string>(s_8, 7);
+                onMouseUp = null;
+                found = reader.Read("OnMouseUp", ref onMouseUp);
+                if (found) mOnMouseUp = mProperties.Set<string>(onMouseUp, 7);
             }
-            if (pvRestoreOldValues && !found) ResetOnMouseUp();
+            if (resetMissing && !found) ResetOnMouseUp();
 
             found = false;
             if (mProperties.ShouldSerialize(reader, 8))
             {
-                s_9 = null;
-                found = reader.Read("OnContextMenu", ref s_9);
-                if (found) mOnContextMenu = mProperties.Set<string>(s_9, 8);
+                onContextMenu = null;
+                found = reader.Read("OnContextMenu", ref onContextMenu);
+                if (found) mOnContextMenu = mProperties.Set<string>(onContextMenu, 8);
             }
-            if (pvRestoreOldValues && !found) ResetOnContextMenu();
+            if (resetMissing && !found) ResetOnContextMenu();
 
             // Human-readable data stores the reload option as the "Reload" boolean. Compact data
             // stores the whole flag set as "Flags". This matches the branch in Save, so the same
             // style must be used to read as was used to write.
-            if (pvUpgradable)
+            if (verbose)
             {
                 found = false;
                 if (mProperties.ShouldSerialize(reader, 10))
                 {
-                    // The new flag value is worked out even when "Reload" is absent, because b_1
+                    // The new flag value is worked out even when "Reload" is absent, because reload
                     // starts false. It is applied only when the key was found, so a missing key
                     // leaves the flags alone unless the reset below applies.
-                    b_1 = false;
-                    found = reader.Read("Reload", ref b_1);
-                    if (b_1)
-                        __flags = Flags | LinkFlags.Reload2;
+                    reload = false;
+                    found = reader.Read("Reload", ref reload);
+                    if (reload)
+                        flags = Flags | LinkFlags.Reload2;
                     else
-                        __flags = Flags & ~LinkFlags.Reload2;
-                    if (found) Flags = mProperties.Set<LinkFlags>(__flags, 10);
+                        flags = Flags & ~LinkFlags.Reload2;
+                    if (found) Flags = mProperties.Set<LinkFlags>(flags, 10);
                 }
-                if (pvRestoreOldValues && !found) ResetReload();
+                if (resetMissing && !found) ResetReload();
             }
             else
             {
@@ -313,10 +313,10 @@ namespace SysaVo.WinForms
                 {
                     // The stored enum is read back and cast through int into LinkFlags, which
                     // matches the int-based enum declared above.
-                    __flags = (LinkFlags)(int)reader.ReadEnum("Flags", typeof(LinkFlags), out found);
-                    if (found) Flags = mProperties.Set<LinkFlags>(__flags, 9);
+                    flags = (LinkFlags)(int)reader.ReadEnum("Flags", typeof(LinkFlags), out found);
+                    if (found) Flags = mProperties.Set<LinkFlags>(flags, 9);
                 }
-                if (pvRestoreOldValues && !found) ResetFlags();
+                if (resetMissing && !found) ResetFlags();
             }
             UpdateFlagMakeAbsolute();
             UpdateLinkHasUrls();
