@@ -1184,19 +1184,19 @@ namespace SysaVo.WinForms.Internal
             public override void Composite(System.Drawing.Graphics target)
             {
                 System.Drawing.Size sz = bitmap.Size;
-                System.Drawing.Bitmap tmp_2 = new System.Drawing.Bitmap(sz.Width / 3, bitmap.Size.Height / 3);
-                System.Drawing.Graphics tmp = System.Drawing.Graphics.FromImage(tmp_2);
-                tmp.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBilinear;
-                tmp.DrawImage(bitmap, new RectangleF(0, 0, tmp_2.Width, tmp_2.Height));
-                tmp.Dispose();
+                System.Drawing.Bitmap small = new System.Drawing.Bitmap(sz.Width / 3, bitmap.Size.Height / 3);
+                System.Drawing.Graphics smallGraphics = System.Drawing.Graphics.FromImage(small);
+                smallGraphics.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBilinear;
+                smallGraphics.DrawImage(bitmap, new RectangleF(0, 0, small.Width, small.Height));
+                smallGraphics.Dispose();
 
                 // The target's interpolation mode is put back so later image draws on the outer
                 // surface keep their setting.
                 System.Drawing.Drawing2D.InterpolationMode mode = target.InterpolationMode;
                 target.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic;
-                target.DrawImage(tmp_2, new RectangleF(0, 0, bitmap.Size.Width, bitmap.Size.Height));
+                target.DrawImage(small, new RectangleF(0, 0, bitmap.Size.Width, bitmap.Size.Height));
                 target.InterpolationMode = mode;
-                tmp_2.Dispose();
+                small.Dispose();
             }
         }
 
