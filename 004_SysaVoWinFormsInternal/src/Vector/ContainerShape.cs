@@ -24,7 +24,7 @@ namespace SysaVo.WinForms.Internal.Vector
 			GraphicsRegion graphicsRegion = null;
 			Matrix matrix = null;
 			Matrix matrix2 = null;
-			m_arrrange = arrange;
+			m_arrange = arrange;
 			if(Visible)
 			{
 				if(shapes != null && shapes.Count > 0)
@@ -91,7 +91,7 @@ namespace SysaVo.WinForms.Internal.Vector
 			GraphicsPath path = null;
 			Matrix previousMatrix = null;
 			Matrix matrix = null;
-			m_arrrange = arrange;
+			m_arrange = arrange;
 			if(Visible)
 			{
 				if(shapes != null && shapes.Count > 0)

@@ -308,7 +308,7 @@ namespace SysaVo.WinForms.Internal.Vector
 		public virtual GraphicsPath GetPath(IGraphicsEx gx, ref RectangleF parentTarget, ref RectangleF target)
 		{
 			// Kept for BoundsArrange even when gx is null and nothing else is done.
-			m_arrrange = target;
+			m_arrange = target;
 			GraphicsPath pathRev = null;
 			if (gx == null)
 				return GetPath(null, ref target);
@@ -380,7 +380,7 @@ namespace SysaVo.WinForms.Internal.Vector
 		public virtual void Draw(IGraphicsEx gx, ref RectangleF parentTarget, ref RectangleF target,
 			float opacity, ShapePaintInfo paintInfo)
 		{
-			m_arrrange = target;
+			m_arrange = target;
 			if (gx == null)
 			{
 				Paint(null, ref target, null, null, paintInfo);
@@ -562,7 +562,7 @@ namespace SysaVo.WinForms.Internal.Vector
 
 		public override RectangleF BoundsArrange
 		{
-			get { return m_arrrange; }
+			get { return m_arrange; }
 		}
 
 		public virtual object FindChild(string name)
@@ -642,7 +642,7 @@ namespace SysaVo.WinForms.Internal.Vector
 		StrokeAttributes m_strokeAttr;
 
 		protected string m_name;
-		protected RectangleF m_arrrange;
+		protected RectangleF m_arrange;
 		internal Flags m_flags;
 		protected float m_alpha;
 		internal Position m_location;
