@@ -20,7 +20,7 @@ namespace DravoTec.WinForms.CategBar
 		private Color activetext;
 		private Color border;
 		private bool bold;
-		private Font famActive;
+		private Font boldCaptionFont;
 		private Color highlight;
 		private ColorButton c3dStyle;
 		private Rectangle gaps;
@@ -37,7 +37,7 @@ namespace DravoTec.WinForms.CategBar
 			UpdateColors2((IAmbientDisplay) null);
 
 			cb.BorderGaps = new Rectangle(8, SeparatorWidth, 8, 8);
-			cb.CaptionFont = famActive = new Font(cb.ItemFont, FontStyle.Bold);
+			cb.CaptionFont = boldCaptionFont = new Font(cb.ItemFont, FontStyle.Bold);
 
 			cb.Flags |= CategoryBar.BarFlags.HotTracking;
 			cb.Flags &= ~CategoryBar.BarFlags.Scroll;
@@ -231,10 +231,10 @@ namespace DravoTec.WinForms.CategBar
 			
 			// The bold caption font was created by this painter, so it is disposed here; the
 			// original font belongs to the bar.
-			if (this.famActive != null)
+			if (this.boldCaptionFont != null)
 			{
-				this.famActive.Dispose();
-				this.famActive = null;
+				this.boldCaptionFont.Dispose();
+				this.boldCaptionFont = null;
 			}
 
 			cb.CaptionFont = origFont;
