@@ -36,7 +36,7 @@ namespace DravoTec.WinForms.CategBar
 			c3dStyle = cb.Colors.Clone();
 			UpdateColors2((IAmbientDisplay) null);
 
-			cb.BorderGaps = new Rectangle(8, SeparatorWidth, 8, 8);
+			cb.BorderGaps = new Rectangle(BorderGap, SeparatorWidth, BorderGap, BorderGap);
 			cb.CaptionFont = boldCaptionFont = new Font(cb.ItemFont, FontStyle.Bold);
 
 			cb.Flags |= CategoryBar.BarFlags.HotTracking;
