@@ -34,7 +34,7 @@ namespace DravoTec.WinForms.CategBar
 			origFont = cb.CaptionFont;
 
 			c3dStyle = cb.Colors.Clone();
-			UpdateColors2((IAmbientDisplay) null);
+			UpdateColors2(null);
 
 			cb.BorderGaps = new Rectangle(BorderGap, SeparatorWidth, BorderGap, BorderGap);
 			cb.CaptionFont = boldCaptionFont = new Font(cb.ItemFont, FontStyle.Bold);
