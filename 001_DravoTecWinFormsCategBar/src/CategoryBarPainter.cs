@@ -34,7 +34,7 @@ namespace DravoTec.WinForms.CategBar
 			origFont = cb.CaptionFont;
 
 			c3dStyle = cb.Colors.Clone();
-			UpdateColors2(null);
+			ApplyAmbientColors(null);
 
 			cb.BorderGaps = new Rectangle(BorderGap, SeparatorWidth, BorderGap, BorderGap);
 			cb.CaptionFont = boldCaptionFont = new Font(cb.ItemFont, FontStyle.Bold);
@@ -270,11 +270,11 @@ namespace DravoTec.WinForms.CategBar
 
 		void IAmbientNotification.UpdateColors(IAmbientDisplay display)
 		{
-			UpdateColors2(display);
+			ApplyAmbientColors(display);
 		}
 
 
-		void UpdateColors2(IAmbientDisplay display)
+		void ApplyAmbientColors(IAmbientDisplay display)
 		{
 			Color dark, base1, light;
 			
