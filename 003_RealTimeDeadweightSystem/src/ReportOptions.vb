@@ -399,7 +399,7 @@ Public Class ReportOptions
 
         Dim FileNum As Integer
         Dim FileName As String
-        Dim Int_Renamed1 As Integer
+        Dim NotePadProcessId As Integer
 
         ' *** DEFAULT LOCATION AND NAME FOR THIS REPORT FILE
         'SERIALA_SERIALB_DATE.TXT
@@ -596,8 +596,8 @@ Public Class ReportOptions
         FileClose(FileNum)
 
         ' *** OPEN NOTEPAD TO VIEW THE FINALIZED REPORTING FILE
-        Int_Renamed1 = Shell("NotePad.EXE """ & FileName & """", AppWinStyle.MaximizedFocus)
-        AppActivate(Int_Renamed1)
+        NotePadProcessId = Shell("NotePad.EXE """ & FileName & """", AppWinStyle.MaximizedFocus)
+        AppActivate(NotePadProcessId)
 
 
     End Sub
