@@ -118,7 +118,7 @@ namespace DravoTec.WinForms.CategBar {
             pers.Serialize("Build", ref version, 0);
 
             CategoryBarStyle newStyle = (CategoryBarStyle)pers.Serialize("Style", (Enum)style, (Enum)CategoryBarStyle.WinXP);
-            pers.Serialize("Colors", colors, (string)null, ObjFlags.InfiniteDepth | ObjFlags.LimitedPoly);
+            pers.Serialize("Colors", colors, null, ObjFlags.InfiniteDepth | ObjFlags.LimitedPoly);
             // Assigning Style rebuilds the painter. On load, that happens only after Colors has
             // been read, so the new painter sees the loaded colours.
             if(!saving)

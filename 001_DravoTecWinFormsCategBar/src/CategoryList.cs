@@ -1067,11 +1067,11 @@ namespace DravoTec.WinForms.CategBar
             {
                 // Rounding up lets the last partly visible row scroll fully into view. A RowHeight
                 // of 0 is not guarded here, so metrics must be computed before this runs.
-                maxScrollPosition = (int)Math.Ceiling((double)(totalHeight - rect.Height) / (double)PaintState.RowHeight);
+                maxScrollPosition = (int)Math.Ceiling((double)(totalHeight - rect.Height) / PaintState.RowHeight);
                 // Clamps the top row so that shrinking the list or enlarging the box never leaves
                 // the view scrolled past the last page.
                 scrollPosition = Math.Min(scrollPosition, maxScrollPosition);
-                scrollRatio = (double)rect.Height / (double)totalHeight;
+                scrollRatio = (double)rect.Height / totalHeight;
                 scrollBar.Initialize(rect.Height, scrollRatio, maxScrollPosition, EmbeddedScrollBar.Flags.Active | EmbeddedScrollBar.Flags.Closable);
                 return 8;
             }
