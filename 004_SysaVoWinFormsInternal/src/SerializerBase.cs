@@ -469,8 +469,8 @@ namespace SysaVo.WinForms.Internal
         /// <returns>The converted name.</returns>
         public static string ReplaceComponentType(string name)
         {
-            var a = new[] { "DravoTec.", "SysaVo.", };
-            foreach (string s in a)
+            var prefixes = new[] { "DravoTec.", "SysaVo.", };
+            foreach (string s in prefixes)
             {
                 //Convert names like DravoTec.WinForms or SysaVo.WinForms to the current component type.
                 int index = name.IndexOf(s);
@@ -479,14 +479,14 @@ namespace SysaVo.WinForms.Internal
                 // name with WebForms in that segment comes back with WinForms there instead, and
                 // the rest of the name is kept.
                 index += s.Length;
-                int index2 = name.IndexOf('.', index);
-                if (index2 < 0) index2 = name.Length;
-                string type = name.Substring(index, index2 - index);
+                int segmentEnd = name.IndexOf('.', index);
+                if (segmentEnd < 0) segmentEnd = name.Length;
+                string type = name.Substring(index, segmentEnd - index);
                 // Array.BinarySearch only works while availableComponents stays sorted ordinally,
                 // so any new entry must keep that order or lookups will miss it. Segments that are
                 // not in the list are left unchanged.
                 if (Array.BinarySearch(availableComponents, type) < 0) continue;
-                name = name.Remove(index, index2 - index);
+                name = name.Remove(index, segmentEnd - index);
                 name = name.Insert(index, ComponentType);
                 // Only the first prefix that matches a known component is rewritten.
                 break;

@@ -88,29 +88,29 @@ internal abstract class GradientBrushBase : VectorBrush, IXamlObject
 		Color[] colors;
 		float[] positions;
 		GradientStop.SplitStops(array, out colors, out positions);
-		// The code indexes colors[0] and colors[num - 1], so at least one stop is required.
-		int num = colors.Length;
+		// The code indexes colors[0] and colors[count - 1], so at least one stop is required.
+		int count = colors.Length;
 		if (reverse)
 		{
-			Color[] reversedColors = new Color[num];
-			float[] reversedPositions = new float[num];
-			for (int i = 0; i < num; i++)
+			Color[] reversedColors = new Color[count];
+			float[] reversedPositions = new float[count];
+			for (int i = 0; i < count; i++)
 			{
-				reversedColors[i] = colors[num - i - 1];
-				if (i > 0 && i < num - 1)
+				reversedColors[i] = colors[count - i - 1];
+				if (i > 0 && i < count - 1)
 				{
 					// Interior stops are mirrored, so offset 0.3 becomes 0.7. The two ends are
 					// forced to 0 and 1 just below instead.
-					reversedPositions[i] = 1f - positions[num - i - 1];
+					reversedPositions[i] = 1f - positions[count - i - 1];
 				}
 			}
 			colors = reversedColors;
 			positions = reversedPositions;
 			positions[0] = 0f;
-			positions[num - 1] = 1f;
+			positions[count - 1] = 1f;
 		}
 		startColor = colors[0];
-		endColor = colors[num - 1];
+		endColor = colors[count - 1];
 		ColorBlend colorBlend = new ColorBlend(colors.Length);
 		colorBlend.Positions = positions;
 		colorBlend.Colors = colors;

@@ -43,10 +43,10 @@ internal sealed class GradientStop : XamlObject, IXamlObject
 
 	public static void SplitStops(GradientStop[] stops, out Color[] colors, out float[] offsets)
 	{
-		int num = stops.Length;
-		colors = new Color[num];
-		offsets = new float[num];
-		for (int i = 0; i < num; i++)
+		int count = stops.Length;
+		colors = new Color[count];
+		offsets = new float[count];
+		for (int i = 0; i < count; i++)
 		{
 			GradientStop stop = stops[i];
 			colors[i] = stop.GetColor();
