@@ -22,8 +22,8 @@ namespace SysaVo.WinForms.Internal.Vector
 		{
 			GraphicsPath graphicsPath = null;
 			GraphicsRegion graphicsRegion = null;
+			Matrix previousMatrix = null;
 			Matrix matrix = null;
-			Matrix matrix2 = null;
 			m_arrange = arrange;
 			if(Visible)
 			{
@@ -31,30 +31,30 @@ namespace SysaVo.WinForms.Internal.Vector
 				{
 					// The transform origin is shifted by half so that a default of 0.5 maps to the
 					// centre, matching the arrange rectangle's midpoint.
-					matrix2 = Transform.GetMatrix(m_matrixOperations, arrange, new PointF(m_renderTransformOrigin.X - 0.5f, m_renderTransformOrigin.Y - 0.5f));
-					if(matrix2 != null)
+					matrix = Transform.GetMatrix(m_matrixOperations, arrange, new PointF(m_renderTransformOrigin.X - 0.5f, m_renderTransformOrigin.Y - 0.5f));
+					if(matrix != null)
 					{
-						matrix = graphics.Transform;
-						if(matrix != null)
+						previousMatrix = graphics.Transform;
+						if(previousMatrix != null)
 						{
 							// Appending the current transform makes the shape's own transform
 							// apply first and the parent's after it.
-							matrix2.Multiply(matrix, MatrixOrder.Append);
+							matrix.Multiply(previousMatrix, MatrixOrder.Append);
 						}
 						// The arrange offset is appended last, so children are drawn relative to
 						// the arrange origin and PaintChildren is told to reset bounds to zero.
-						matrix2.Translate(arrange.Left, arrange.Top, MatrixOrder.Append);
-						graphics.Transform = matrix2;
+						matrix.Translate(arrange.Left, arrange.Top, MatrixOrder.Append);
+						graphics.Transform = matrix;
 					}
 					if(m_clip != null)
 					{
 						graphicsPath = m_clip;
-						if(matrix2 != null)
+						if(matrix != null)
 						{
 							// The stored clip is cloned before transforming so the shape's own
 							// path stays untransformed for later paints.
 							graphicsPath = (GraphicsPath)graphicsPath.Clone();
-							graphicsPath.Transform(matrix2);
+							graphicsPath.Transform(matrix);
 						}
 						graphicsRegion = graphics.Clip;
 						graphics.Clip = graphics.CreateRegion(graphicsPath);
@@ -66,7 +66,7 @@ namespace SysaVo.WinForms.Internal.Vector
 					}
 					// Opacity multiplies down the tree; for example 0.5 here inside a parent at
 					// 0.8 paints children at 0.4.
-					this.PaintChildren(graphics, arrange, alpha * m_alpha, matrix2 != null, info);
+					this.PaintChildren(graphics, arrange, alpha * m_alpha, matrix != null, info);
 					if(m_clip != null)
 					{
 						if(graphics.Clip != null)
@@ -77,11 +77,11 @@ namespace SysaVo.WinForms.Internal.Vector
 						}
 						graphics.Clip = graphicsRegion;
 					}
-					if(matrix2 != null)
+					if(matrix != null)
 					{
 						// Restores the transform that was current before this shape, which may be
 						// null.
-						graphics.Transform = matrix;
+						graphics.Transform = previousMatrix;
 					}
 				}
 			}
