@@ -80,7 +80,7 @@ namespace SysaVo.WinForms.Internal {
 		void ShowMenu(Object objSource, Point pntWhere, ICommandCollection cmdBar, ICommand cmd,
 			CommandEventHandler handler, CommandMenuFlags flags, CommandEventHandler handlerSetup,
 			ICommandContext context, EventHandler itemClear, EventHandler menuClosed, String title);
-		void ShowDropDownForm(Object objSource, Point pntWhere, Rectangle rcContent, Object obd);
+		void ShowDropDownForm(Object objSource, Point pntWhere, Rectangle rcContent, Object objEmbed);
 		Font MenuFont { get; }
 		Size MenuCheckSize { get; }
 		bool IsClient { get; }

@@ -24,11 +24,11 @@ namespace SysaVo.WinForms.Internal {
 			menu.Closed += menuClosed;
 		}
 
-		void ICommandUI.ShowDropDownForm(Object objSource, Point pntWhere, Rectangle rcContent, Object obd) {
-			if (obd != null) {
-				// obd must be a Form and objSource a Control, or the casts throw; a null obd shows
+		void ICommandUI.ShowDropDownForm(Object objSource, Point pntWhere, Rectangle rcContent, Object objEmbed) {
+			if (objEmbed != null) {
+				// objEmbed must be a Form and objSource a Control, or the casts throw; a null objEmbed shows
 				// nothing.
-				Form frmEmbed = (Form)obd;
+				Form frmEmbed = (Form)objEmbed;
 				Control ctControl = (Control)objSource;
 				frmEmbed.Location = ctControl.PointToScreen(pntWhere);
 				Form frmPopup = new Form();
