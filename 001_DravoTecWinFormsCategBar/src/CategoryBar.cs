@@ -686,8 +686,8 @@ namespace DravoTec.WinForms.CategBar {
         private void Update() {
             Control.Update();
         }
-        void ICategoryBar.CaptureChild(bool res, Category c) {
-            if(res) {
+        void ICategoryBar.CaptureChild(bool capture, Category c) {
+            if(capture) {
                 Flags |= BarFlags.ChildCaptured;
                 captureChild = c;
             }
@@ -697,7 +697,7 @@ namespace DravoTec.WinForms.CategBar {
             }
             // The bar's capture follows the child's request, so the child keeps receiving mouse
             // events outside its bounds.
-            base.Capture = res;
+            base.Capture = capture;
         }
 
         IUIPaint ICategoryBar.UIPaintSmall {
