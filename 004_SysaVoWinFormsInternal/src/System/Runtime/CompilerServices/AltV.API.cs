@@ -311,23 +311,23 @@ namespace SysaVo.WinForms.Internal.UI
 
         public static Brush CreateBackgroundBrush(Rectangle clientArea, bool useGradient)
         {
-            Brush controlLight;
+            Brush brush;
             if (!useGradient)
             {
-                controlLight = SystemBrushes.Control;
+                brush = SystemBrushes.Control;
             }
             else
             {
-                Color controlLight2 = SystemColors.ControlLight;
+                Color controlLight = SystemColors.ControlLight;
                 // Moves each channel four fifths of the way toward white for the gradient's start
                 // color. A channel of 200 becomes 200 + 55*4/5 = 244.
-                Color color = Color.FromArgb(controlLight2.R + (255 - controlLight2.R) * 4 / 5, controlLight2.G + (255 - controlLight2.G) * 4 / 5, controlLight2.B + (255 - controlLight2.B) * 4 / 5);
+                Color startColor = Color.FromArgb(controlLight.R + (255 - controlLight.R) * 4 / 5, controlLight.G + (255 - controlLight.G) * 4 / 5, controlLight.B + (255 - controlLight.B) * 4 / 5);
                 // A new brush is created here, but the non-gradient branch returns a shared system
                 // brush. Callers must not dispose the returned brush unless useGradient was true.
-                controlLight = new LinearGradientBrush(clientArea, color, controlLight2, LinearGradientMode.Horizontal);
+                brush = new LinearGradientBrush(clientArea, startColor, controlLight, LinearGradientMode.Horizontal);
             }
 
-            return controlLight;
+            return brush;
         }
 
         public static void DrawGrayScaleImage(Graphics g, Image image, Rectangle r)
