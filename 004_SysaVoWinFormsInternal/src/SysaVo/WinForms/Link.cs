@@ -155,24 +155,24 @@ namespace SysaVo.WinForms
             // back in the same order before it reads values.
             mProperties.Save(writer);
             bool verbose = (writer.Style & PersistableStyle.HumanReadable) != 0;
-            if (mProperties.ShouldSerialize(writer, 0)) writer.Write("Url", mUrl);
-            if (mProperties.ShouldSerialize(writer, 1)) writer.Write("Target", mTarget);
-            if (mProperties.ShouldSerialize(writer, 2)) writer.Write("PostBackUrl", mPostBackUrl);
-            if (mProperties.ShouldSerialize(writer, 3)) writer.Write("OnMouseOver", mOnMouseOver);
-            if (mProperties.ShouldSerialize(writer, 4)) writer.Write("OnMouseOut", mOnMouseOut);
-            if (mProperties.ShouldSerialize(writer, 5)) writer.Write("OnClick", mOnClick);
-            if (mProperties.ShouldSerialize(writer, 6)) writer.Write("OnMouseDown", mOnMouseDown);
-            if (mProperties.ShouldSerialize(writer, 7)) writer.Write("OnMouseUp", mOnMouseUp);
-            if (mProperties.ShouldSerialize(writer, 8)) writer.Write("OnContextMenu", mOnContextMenu);
+            if (mProperties.ShouldSerialize(writer, PropertyIndex.UrlIndex)) writer.Write("Url", mUrl);
+            if (mProperties.ShouldSerialize(writer, PropertyIndex.TargetIndex)) writer.Write("Target", mTarget);
+            if (mProperties.ShouldSerialize(writer, PropertyIndex.PostBackUrlIndex)) writer.Write("PostBackUrl", mPostBackUrl);
+            if (mProperties.ShouldSerialize(writer, PropertyIndex.OnMouseOverIndex)) writer.Write("OnMouseOver", mOnMouseOver);
+            if (mProperties.ShouldSerialize(writer, PropertyIndex.OnMouseOutIndex)) writer.Write("OnMouseOut", mOnMouseOut);
+            if (mProperties.ShouldSerialize(writer, PropertyIndex.OnClickIndex)) writer.Write("OnClick", mOnClick);
+            if (mProperties.ShouldSerialize(writer, PropertyIndex.OnMouseDownIndex)) writer.Write("OnMouseDown", mOnMouseDown);
+            if (mProperties.ShouldSerialize(writer, PropertyIndex.OnMouseUpIndex)) writer.Write("OnMouseUp", mOnMouseUp);
+            if (mProperties.ShouldSerialize(writer, PropertyIndex.OnContextMenuIndex)) writer.Write("OnContextMenu", mOnContextMenu);
             // Human-readable output writes the single "Reload" value, which is slot 10. Compact
             // output writes the raw flag set, which is slot 9. Never both.
             if (verbose)
             {
-                if (mProperties.ShouldSerialize(writer, 10)) writer.Write("Reload", Reload);
+                if (mProperties.ShouldSerialize(writer, PropertyIndex.ReloadIndex)) writer.Write("Reload", Reload);
             }
             else
             {
-                if (mProperties.ShouldSerialize(writer, 9)) writer.WriteEnum("Flags", (ulong)Flags, typeof(LinkFlags));
+                if (mProperties.ShouldSerialize(writer, PropertyIndex.FlagsIndex)) writer.WriteEnum("Flags", (ulong)Flags, typeof(LinkFlags));
             }
         }
 
@@ -203,85 +203,85 @@ namespace SysaVo.WinForms
             bool resetMissing = (reader.Style & PersistableStyle.KeepOldValues) == 0;
 
             found = false;
-            if (mProperties.ShouldSerialize(reader, 0))
+            if (mProperties.ShouldSerialize(reader, PropertyIndex.UrlIndex))
             {
                 url = null;
                 found = reader.Read("Url", ref url);
-                if (found) mUrl = mProperties.Set<string>(url, 0);
+                if (found) mUrl = mProperties.Set<string>(url, PropertyIndex.UrlIndex);
             }
             // A property skipped by ShouldSerialize counts as not found, so it is also reset when
             // old values are not kept.
             if (resetMissing && !found) ResetUrl();
 
             found = false;
-            if (mProperties.ShouldSerialize(reader, 1))
+            if (mProperties.ShouldSerialize(reader, PropertyIndex.TargetIndex))
             {
                 target = null;
                 found = reader.Read("Target", ref target);
-                if (found) mTarget = mProperties.Set<string>(target, 1);
+                if (found) mTarget = mProperties.Set<string>(target, PropertyIndex.TargetIndex);
             }
             if (resetMissing && !found) ResetTarget();
 
             found = false;
-            if (mProperties.ShouldSerialize(reader, 2))
+            if (mProperties.ShouldSerialize(reader, PropertyIndex.PostBackUrlIndex))
             {
                 postBackUrl = null;
                 found = reader.Read("PostBackUrl", ref postBackUrl);
-                if (found) mPostBackUrl = mProperties.Set<string>(postBackUrl, 2);
+                if (found) mPostBackUrl = mProperties.Set<string>(postBackUrl, PropertyIndex.PostBackUrlIndex);
             }
             if (resetMissing && !found) ResetPostBackUrl();
 
             found = false;
-            if (mProperties.ShouldSerialize(reader, 3))
+            if (mProperties.ShouldSerialize(reader, PropertyIndex.OnMouseOverIndex))
             {
                 onMouseOver = null;
                 found = reader.Read("OnMouseOver", ref onMouseOver);
-                if (found) mOnMouseOver = mProperties.Set<string>(onMouseOver, 3);
+                if (found) mOnMouseOver = mProperties.Set<string>(onMouseOver, PropertyIndex.OnMouseOverIndex);
             }
             if (resetMissing && !found) ResetOnMouseOver();
 
             found = false;
-            if (mProperties.ShouldSerialize(reader, 4))
+            if (mProperties.ShouldSerialize(reader, PropertyIndex.OnMouseOutIndex))
             {
                 onMouseOut = null;
                 found = reader.Read("OnMouseOut", ref onMouseOut);
-                if (found) mOnMouseOut = mProperties.Set<string>(onMouseOut, 4);
+                if (found) mOnMouseOut = mProperties.Set<string>(onMouseOut, PropertyIndex.OnMouseOutIndex);
             }
             if (resetMissing && !found) ResetOnMouseOut();
 
             found = false;
-            if (mProperties.ShouldSerialize(reader, 5))
+            if (mProperties.ShouldSerialize(reader, PropertyIndex.OnClickIndex))
             {
                 onClick = null;
                 found = reader.Read("OnClick", ref onClick);
-                if (found) mOnClick = mProperties.Set<string>(onClick, 5);
+                if (found) mOnClick = mProperties.Set<string>(onClick, PropertyIndex.OnClickIndex);
             }
             if (resetMissing && !found) ResetOnClick();
 
             found = false;
-            if (mProperties.ShouldSerialize(reader, 6))
+            if (mProperties.ShouldSerialize(reader, PropertyIndex.OnMouseDownIndex))
             {
                 onMouseDown = null;
                 found = reader.Read("OnMouseDown", ref onMouseDown);
-                if (found) mOnMouseDown = mProperties.Set<string>(onMouseDown, 6);
+                if (found) mOnMouseDown = mProperties.Set<string>(onMouseDown, PropertyIndex.OnMouseDownIndex);
             }
             if (resetMissing && !found) ResetOnMouseDown();
 
             found = false;
-            if (mProperties.ShouldSerialize(reader, 7))
+            if (mProperties.ShouldSerialize(reader, PropertyIndex.OnMouseUpIndex))
             {
                 onMouseUp = null;
                 found = reader.Read("OnMouseUp", ref onMouseUp);
-                if (found) mOnMouseUp = mProperties.Set<string>(onMouseUp, 7);
+                if (found) mOnMouseUp = mProperties.Set<string>(onMouseUp, PropertyIndex.OnMouseUpIndex);
             }
             if (resetMissing && !found) ResetOnMouseUp();
 
             found = false;
-            if (mProperties.ShouldSerialize(reader, 8))
+            if (mProperties.ShouldSerialize(reader, PropertyIndex.OnContextMenuIndex))
             {
                 onContextMenu = null;
                 found = reader.Read("OnContextMenu", ref onContextMenu);
-                if (found) mOnContextMenu = mProperties.Set<string>(onContextMenu, 8);
+                if (found) mOnContextMenu = mProperties.Set<string>(onContextMenu, PropertyIndex.OnContextMenuIndex);
             }
             if (resetMissing && !found) ResetOnContextMenu();
 
@@ -291,7 +291,7 @@ namespace SysaVo.WinForms
             if (verbose)
             {
                 found = false;
-                if (mProperties.ShouldSerialize(reader, 10))
+                if (mProperties.ShouldSerialize(reader, PropertyIndex.ReloadIndex))
                 {
                     // The new flag value is worked out even when "Reload" is absent, because reload
                     // starts false. It is applied only when the key was found, so a missing key
@@ -302,19 +302,19 @@ namespace SysaVo.WinForms
                         flags = Flags | LinkFlags.Reload2;
                     else
                         flags = Flags & ~LinkFlags.Reload2;
-                    if (found) Flags = mProperties.Set<LinkFlags>(flags, 10);
+                    if (found) Flags = mProperties.Set<LinkFlags>(flags, PropertyIndex.ReloadIndex);
                 }
                 if (resetMissing && !found) ResetReload();
             }
             else
             {
                 found = false;
-                if (mProperties.ShouldSerialize(reader, 9))
+                if (mProperties.ShouldSerialize(reader, PropertyIndex.FlagsIndex))
                 {
                     // The stored enum is read back and cast through int into LinkFlags, which
                     // matches the int-based enum declared above.
                     flags = (LinkFlags)(int)reader.ReadEnum("Flags", typeof(LinkFlags), out found);
-                    if (found) Flags = mProperties.Set<LinkFlags>(flags, 9);
+                    if (found) Flags = mProperties.Set<LinkFlags>(flags, PropertyIndex.FlagsIndex);
                 }
                 if (resetMissing && !found) ResetFlags();
             }
@@ -324,116 +324,116 @@ namespace SysaVo.WinForms
 
         private bool ShouldSerializeUrl()
         {
-            return mProperties.IsSet(0);
+            return mProperties.IsSet(PropertyIndex.UrlIndex);
 
         }
 
         [EditorBrowsable(EditorBrowsableState.Never)]
         public void ResetUrl()
         {
-            mUrl = mProperties.Reset<string>(0, null);
+            mUrl = mProperties.Reset<string>(PropertyIndex.UrlIndex, null);
         }
 
         private bool ShouldSerializeTarget()
         {
-            return mProperties.IsSet(1);
+            return mProperties.IsSet(PropertyIndex.TargetIndex);
 
         }
 
         [EditorBrowsable(EditorBrowsableState.Never)]
         public void ResetTarget()
         {
-            mTarget = mProperties.Reset<string>(1, null);
+            mTarget = mProperties.Reset<string>(PropertyIndex.TargetIndex, null);
         }
 
         private bool ShouldSerializePostBackUrl()
         {
-            return mProperties.IsSet(2);
+            return mProperties.IsSet(PropertyIndex.PostBackUrlIndex);
 
         }
 
         [EditorBrowsable(EditorBrowsableState.Never)]
         public void ResetPostBackUrl()
         {
-            mPostBackUrl = mProperties.Reset<string>(2, null);
+            mPostBackUrl = mProperties.Reset<string>(PropertyIndex.PostBackUrlIndex, null);
         }
 
         private bool ShouldSerializeOnMouseOver()
         {
-            return mProperties.IsSet(3);
+            return mProperties.IsSet(PropertyIndex.OnMouseOverIndex);
 
         }
 
         [EditorBrowsable(EditorBrowsableState.Never)]
         public void ResetOnMouseOver()
         {
-            mOnMouseOver = mProperties.Reset<string>(3, null);
+            mOnMouseOver = mProperties.Reset<string>(PropertyIndex.OnMouseOverIndex, null);
         }
 
         private bool ShouldSerializeOnMouseOut()
         {
-            return mProperties.IsSet(4);
+            return mProperties.IsSet(PropertyIndex.OnMouseOutIndex);
 
         }
 
         [EditorBrowsable(EditorBrowsableState.Never)]
         public void ResetOnMouseOut()
         {
-            mOnMouseOut = mProperties.Reset<string>(4, null);
+            mOnMouseOut = mProperties.Reset<string>(PropertyIndex.OnMouseOutIndex, null);
         }
 
         private bool ShouldSerializeOnClick()
         {
-            return mProperties.IsSet(5);
+            return mProperties.IsSet(PropertyIndex.OnClickIndex);
 
         }
 
         [EditorBrowsable(EditorBrowsableState.Never)]
         public void ResetOnClick()
         {
-            mOnClick = mProperties.Reset<string>(5, null);
+            mOnClick = mProperties.Reset<string>(PropertyIndex.OnClickIndex, null);
         }
 
         private bool ShouldSerializeOnMouseDown()
         {
-            return mProperties.IsSet(6);
+            return mProperties.IsSet(PropertyIndex.OnMouseDownIndex);
 
         }
 
         [EditorBrowsable(EditorBrowsableState.Never)]
         public void ResetOnMouseDown()
         {
-            mOnMouseDown = mProperties.Reset<string>(6, null);
+            mOnMouseDown = mProperties.Reset<string>(PropertyIndex.OnMouseDownIndex, null);
         }
 
         private bool ShouldSerializeOnMouseUp()
         {
-            return mProperties.IsSet(7);
+            return mProperties.IsSet(PropertyIndex.OnMouseUpIndex);
 
         }
 
         [EditorBrowsable(EditorBrowsableState.Never)]
         public void ResetOnMouseUp()
         {
-            mOnMouseUp = mProperties.Reset<string>(7, null);
+            mOnMouseUp = mProperties.Reset<string>(PropertyIndex.OnMouseUpIndex, null);
         }
 
         private bool ShouldSerializeOnContextMenu()
         {
-            return mProperties.IsSet(8);
+            return mProperties.IsSet(PropertyIndex.OnContextMenuIndex);
 
         }
 
         [EditorBrowsable(EditorBrowsableState.Never)]
         public void ResetOnContextMenu()
         {
-            mOnContextMenu = mProperties.Reset<string>(8, null);
+            mOnContextMenu = mProperties.Reset<string>(PropertyIndex.OnContextMenuIndex, null);
         }
 
 
         private bool ShouldSerializeFlags()
         {
-            return mProperties.IsSet(9);
+            return mProperties.IsSet(PropertyIndex.FlagsIndex);
         }
 
         [EditorBrowsable(EditorBrowsableState.Never)]
@@ -441,12 +441,12 @@ namespace SysaVo.WinForms
         {
             // Sets every flag to zero, including the placeholder bit, until the address is
             // assigned again.
-            Flags = mProperties.Reset<LinkFlags>(9, 0);
+            Flags = mProperties.Reset<LinkFlags>(PropertyIndex.FlagsIndex, 0);
         }
 
         private bool ShouldSerializeReload()
         {
-            return mProperties.IsSet(10);
+            return mProperties.IsSet(PropertyIndex.ReloadIndex);
 
         }
 
@@ -455,7 +455,7 @@ namespace SysaVo.WinForms
         {
             // Clears only the reload bit and keeps the placeholder bit, unlike ResetFlags, which
             // sets every bit to zero.
-            Flags = mProperties.Reset<LinkFlags>(10, Flags & ~LinkFlags.Reload2);
+            Flags = mProperties.Reset<LinkFlags>(PropertyIndex.ReloadIndex, Flags & ~LinkFlags.Reload2);
         }
 
         public Link()
@@ -657,7 +657,7 @@ namespace SysaVo.WinForms
             {
                 // The placeholder bit and the host flag are recomputed after every assignment, so
                 // they follow the new address.
-                mUrl = mProperties.Set<string>(value, 0);
+                mUrl = mProperties.Set<string>(value, PropertyIndex.UrlIndex);
                 UpdateFlagMakeAbsolute();
                 UpdateLinkHasUrls();
             }
@@ -674,7 +674,7 @@ namespace SysaVo.WinForms
             }
             set
             {
-                mTarget = mProperties.Set<string>(value, 1);
+                mTarget = mProperties.Set<string>(value, PropertyIndex.TargetIndex);
             }
         }
 
@@ -693,12 +693,12 @@ namespace SysaVo.WinForms
                 // "Flags". This lets either persistence style find it marked as set.
                 LinkFlags flags = Flags;
 
-                if (mProperties.Set<bool>(value, 10))
+                if (mProperties.Set<bool>(value, PropertyIndex.ReloadIndex))
                     flags |= LinkFlags.Reload2;
                 else
                     flags &= ~LinkFlags.Reload2;
 
-                Flags = mProperties.Set<LinkFlags>(flags, 9);
+                Flags = mProperties.Set<LinkFlags>(flags, PropertyIndex.FlagsIndex);
             }
         }
 
@@ -719,7 +719,7 @@ namespace SysaVo.WinForms
             set
             {
                 // A post-back address also counts toward the host's HasUrls flag.
-                mPostBackUrl = mProperties.Set<string>(value, 2);
+                mPostBackUrl = mProperties.Set<string>(value, PropertyIndex.PostBackUrlIndex);
                 UpdateLinkHasUrls();
             }
         }
@@ -737,7 +737,7 @@ namespace SysaVo.WinForms
             set
             {
                 // This recomputes the placeholder bit from the address, not from the handler text.
-                mOnMouseOver = mProperties.Set<string>(value, 3);
+                mOnMouseOver = mProperties.Set<string>(value, PropertyIndex.OnMouseOverIndex);
                 UpdateFlagMakeAbsolute();
             }
         }
@@ -754,7 +754,7 @@ namespace SysaVo.WinForms
             }
             set
             {
-                mOnMouseOut = mProperties.Set<string>(value, 4);
+                mOnMouseOut = mProperties.Set<string>(value, PropertyIndex.OnMouseOutIndex);
                 UpdateFlagMakeAbsolute();
             }
         }
@@ -771,7 +771,7 @@ namespace SysaVo.WinForms
             }
             set
             {
-                mOnClick = mProperties.Set<string>(value, 5);
+                mOnClick = mProperties.Set<string>(value, PropertyIndex.OnClickIndex);
                 UpdateFlagMakeAbsolute();
             }
         }
@@ -788,7 +788,7 @@ namespace SysaVo.WinForms
             }
             set
             {
-                mOnMouseDown = mProperties.Set<string>(value, 6);
+                mOnMouseDown = mProperties.Set<string>(value, PropertyIndex.OnMouseDownIndex);
                 UpdateFlagMakeAbsolute();
             }
         }
@@ -805,7 +805,7 @@ namespace SysaVo.WinForms
             }
             set
             {
-                mOnMouseUp = mProperties.Set<string>(value, 7);
+                mOnMouseUp = mProperties.Set<string>(value, PropertyIndex.OnMouseUpIndex);
                 UpdateFlagMakeAbsolute();
             }
         }
@@ -822,7 +822,7 @@ namespace SysaVo.WinForms
             }
             set
             {
-                mOnContextMenu = mProperties.Set<string>(value, 8);
+                mOnContextMenu = mProperties.Set<string>(value, PropertyIndex.OnContextMenuIndex);
                 UpdateFlagMakeAbsolute();
             }
         }           
