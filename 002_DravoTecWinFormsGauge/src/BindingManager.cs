@@ -1,177 +1,188 @@
-namespace DravoTec.WinForms.Gauge {
-  using Customization;
-  using Internal;
-  using Primitives;
-  using System;
-  using System.Collections;
-  using System.ComponentModel;
-  using System.Reflection;
+using System;
+using System.Collections;
+using System.ComponentModel;
+using DravoTec.WinForms.Gauge.Primitives;
+using DravoTec.WinForms.Gauge.Designer;
 
-  /// <summary>
-  /// Null-object provider that always reports no bindable properties.
-  /// </summary>
-  internal class EmptyBindablePropertyProvider : IBindablePropertyProvider {
-#pragma warning disable IDE1006
-    public static EmptyBindablePropertyProvider Empty = new EmptyBindablePropertyProvider();
-#pragma warning restore IDE1006
+namespace DravoTec.WinForms.Gauge
+{
+	/// <summary>
+	/// Summary description for BindingManager.
+	/// </summary>
+	internal class BindingManager
+	{
+		public BindingManager(BaseGauge gauge)
+		{
+			m_gauge = gauge;
+		}
 
-    private EmptyBindablePropertyProvider() {
-    }
-
-    BindablePropertyDescriptor[] IBindablePropertyProvider.GetBindableProperties() {
-      return new BindablePropertyDescriptor[0];
-    }
-  }
-
-  internal class RunTimeBindablePropertyProvider : IBindablePropertyProvider {
-    private readonly BaseGauge m_gauge;
-
-    public RunTimeBindablePropertyProvider(BaseGauge gauge) {
-      m_gauge = gauge;
-    }
-
-    /// <summary>
-    /// Only properties that ShareUtils.IsDataBindable accepts are returned, in TypeDescriptor
-    /// order.
-    /// </summary>
-    public static PropertyDescriptor[] GetBindableProperties(Type elementType) {
-      ArrayList properties = new ArrayList();
-      PropertyDescriptorCollection allProperties = TypeDescriptor.GetProperties(elementType);
-      foreach (PropertyDescriptor property in allProperties) {
-        if (ShareUtils.IsDataBindable(property)) {
-          properties.Add(property);
-        }
-      }
-      return (PropertyDescriptor[])properties.ToArray(typeof(PropertyDescriptor));
-    }
-
-    private static ArrayList GetDelayedReferencesForScaleElement(Scale scale) {
-      ArrayList delayedReferences = new ArrayList();
-      foreach (DelayedReferenceType type in new DelayedReferenceType[] { DelayedReferenceType.Indicator, DelayedReferenceType.Section, DelayedReferenceType.Strip }) {
-        int elementsCount;
-        Type scaleElementType;
-        switch (type) {
-          case DelayedReferenceType.Indicator:
-            elementsCount = scale.Indicators.Count;
-            scaleElementType = typeof(Indicator);
-            break;
-          case DelayedReferenceType.Section:
-            elementsCount = scale.Sections.Count;
-            scaleElementType = typeof(Section);
-            break;
-          case DelayedReferenceType.Strip:
-            elementsCount = scale.GetStripes().Count;
-            scaleElementType = typeof(Strip);
-            break;
-          default:
-            throw new ArgumentException(type + " is not a valid type for a scale element");
+        private IBindablePropertyProvider BindablePropertyProvider
+        {
+            get { return m_gauge.BindingAdapter.BindablePropertyProvider; }
         }
 
-        // The scale position in the gauge's scale list is stored in each reference, so reordering
-        // the scales changes what an existing reference points to.
-        int scaleIndex = ((Gauge)scale.RelatedGauge).GetScales().IndexOf(scale);
-        for (int index = 0; index < elementsCount; index++) {
-          foreach (PropertyDescriptor property in GetBindableProperties(scaleElementType)) {
-            delayedReferences.Add(new DirectDelayedReference(type, property.Name, scaleIndex, index, GetInnerGaugeIndex(scale)));
-          }
+        private IPlatformBindingAdapter BindingAdapter
+        {
+            get { return m_gauge.BindingAdapter; }
         }
-      }
-      return delayedReferences;
-    }
 
-    private static int GetInnerGaugeIndex(IElement element) {
-      BaseGauge gauge = element.RelatedGauge;
-      // -1 marks a top-level gauge with no outer gauge.
-      if (gauge.OuterGauge == null) {
-        return -1;
-      }
-      return gauge.OuterGauge.InnerGauges.IndexOf(gauge.RelatedInnerGauge);
-    }
+        #region Public methods
+		
+		public bool HasDataBindings
+		{
+			get
+			{
+				// Asks the adapter each time; no binding list is kept here.
+				return !(BindingAdapter.GetAllBindings().Length == 0);
+			}
+		}
 
-    /// <summary>
-    /// Gauge-level references are produced only for inner gauges. Main references come before the
-    /// direct per-scale and per-element references.
-    /// </summary>
-    private static ArrayList GetDelayedReferences(BaseGauge gauge) {
-      ArrayList delayedReferences = new ArrayList();
-      if (gauge.OuterGauge != null) {
-        foreach (PropertyDescriptor property in GetBindableProperties(gauge.GetType())) {
-          delayedReferences.Add(new DirectDelayedReference(DelayedReferenceType.Gauge, property.Name, -1, -1, GetInnerGaugeIndex(gauge)));
+        /// <summary>
+        /// Bindings are matched by the descriptor's composed Name; a null property yields no
+        /// binding.
+        /// </summary>
+        private IPlatformBinding FindBinding(BindablePropertyDescriptor property)
+        {
+            IPlatformBinding result = null;
+            if (property != null)
+            {
+                foreach (IPlatformBinding b in BindingAdapter.GetAllBindings())
+                {
+                    if (b.PropertyName == property.Name)
+                    {
+                        result = b;
+                        break;
+                    }
+                }
+            }
+
+            return result;
         }
-      }
-      if (gauge is Gauge) {
-        foreach (PropertyDescriptor property in GetBindableProperties(typeof(Indicator))) {
-          delayedReferences.Add(new MainDelayedReference(DelayedReferenceType.Indicator, property.Name, GetInnerGaugeIndex(gauge)));
-        }
-        foreach (PropertyDescriptor property in GetBindableProperties(typeof(Scale))) {
-          delayedReferences.Add(new MainDelayedReference(DelayedReferenceType.Scale, property.Name, GetInnerGaugeIndex(gauge)));
-        }
-        foreach (Scale scale in ((Gauge)gauge).GetScales()) {
-          delayedReferences.AddRange(GetDelayedReferencesForScaleElement(scale));
-          foreach (PropertyDescriptor property in GetBindableProperties(typeof(Scale))) {
-            delayedReferences.Add(new DirectDelayedReference(DelayedReferenceType.Scale, property.Name, ((Gauge)gauge).GetScales().IndexOf(scale), -1, GetInnerGaugeIndex(scale)));
-          }
-        }
-      }
-      return delayedReferences;
-    }
 
-    BindablePropertyDescriptor[] IBindablePropertyProvider.GetBindableProperties() {
-      ArrayList properties = new ArrayList();
-      foreach (BaseDelayedReference delayedReference in GetDelayedReferences(m_gauge)) {
-        properties.Add(new BindablePropertyDescriptor(delayedReference, m_gauge));
-      }
-      // Inner-gauge descriptors are built against the outer gauge, m_gauge, and their inner gauge
-      // index tells them apart.
-      foreach (InnerBaseGauge gauge in m_gauge.InnerGauges) {
-        foreach (BaseDelayedReference delayedReference in GetDelayedReferences(gauge.GetInnerGauge())) {
-          properties.Add(new BindablePropertyDescriptor(delayedReference, m_gauge));
-        }
-      }
-      return (BindablePropertyDescriptor[])properties.ToArray(typeof(BindablePropertyDescriptor));
-    }
-  }
+        /// <summary>
+        /// Builds a throwaway reference for the element and property, then returns the listed
+        /// descriptor resolving to the same target, or null when none does.
+        /// </summary>
+        private BindablePropertyDescriptor FindBindableProperty(IElement element, string propertyName)
+		{
+			Internal.ResolvedReference reference = new Internal.ResolvedReference(new Internal.DirectDelayedReference(propertyName, element), m_gauge);
+			PropertyDescriptorCollection properties = GetDataBindableProperties(BindablePropertyOption.IncludeRootBindableProperties);
+			foreach (BindablePropertyDescriptor p in properties)
+			{
+				if (p.ResolvedReference.IsEquivalent(reference))
+					return p;
+			}
+            return null;
+		}
 
-  internal class SerializedBindablePropertyProvider : IBindablePropertyProvider {
-    private readonly BaseGauge m_gauge;
+		public void AddDataBindingExpression(IElement element, string propertyName, string expression)
+		{
+			AddDataBindingExpression(FindBindableProperty(element, propertyName), expression);
+		}
 
-    public SerializedBindablePropertyProvider(BaseGauge gauge) {
-      m_gauge = gauge;
-    }
+		public void AddDataBindingExpression (BindablePropertyDescriptor property, string expression)
+		{
+			AddDataBinding(property, null, null, expression);
+		}
 
-    BindablePropertyDescriptor[] IBindablePropertyProvider.GetBindableProperties() {
-      DelayedReferenceCollection delayedReferences = m_gauge.BeforeDataBinding;
-      ArrayList properties = new ArrayList();
-      for (int index = 0; index < delayedReferences.Count; index++) {
-        BaseDelayedReference delayedReference = delayedReferences[index];
-        properties.Add(new BindablePropertyDescriptor(delayedReference, m_gauge));
-      }
-      return (BindablePropertyDescriptor[])properties.ToArray(typeof(BindablePropertyDescriptor));
-    }
-  }
+		public void AddDataBinding(IElement element, string propertyName, object dataSource, string dataMember)
+		{
+			AddDataBinding(FindBindableProperty(element, propertyName), dataSource, dataMember);
+		}
 
-  /// <summary>
-  /// Serialized references are listed before the run-time ones. Both providers are created lazily
-  /// on the first call and then reused.
-  /// </summary>
-  internal class CompositeBindablePropertyProvider : IBindablePropertyProvider {
-    private readonly BaseGauge m_gauge;
-    private IBindablePropertyProvider m_runTimeProvider;
-    private IBindablePropertyProvider m_serializedProvider;
+		public void AddDataBinding(BindablePropertyDescriptor property, object dataSource, string dataMember)
+		{
+			AddDataBinding(property, dataSource, dataMember, null);
+		}
 
-    public CompositeBindablePropertyProvider(BaseGauge gauge) {
-      m_gauge = gauge;
-    }
+		/// <summary>
+		/// Any existing binding for the property is removed first, so a property never holds two
+		/// bindings. A data source binding wins over an expression; if neither is usable the call
+		/// only removes.
+		/// </summary>
+		private void AddDataBinding(BindablePropertyDescriptor property, object dataSource, string dataMember, string expression)
+		{
+            IPlatformBinding binding = FindBinding(property);
+            if (binding != null)
+                BindingAdapter.RemoveBinding(binding);
+			if (dataMember != string.Empty && dataMember != null && dataSource != null)
+                BindingAdapter.AddBinding(property, dataSource, dataMember);
+			else if (expression != string.Empty && expression != null)
+                BindingAdapter.AddBindingExpression(property, expression);
+		}
 
-    BindablePropertyDescriptor[] IBindablePropertyProvider.GetBindableProperties() {
-      if (m_serializedProvider == null) {
-        m_serializedProvider = new SerializedBindablePropertyProvider(m_gauge);
-        m_runTimeProvider = new RunTimeBindablePropertyProvider(m_gauge);
-      }
-      ArrayList properties = new ArrayList();
-      properties.AddRange(m_serializedProvider.GetBindableProperties());
-      properties.AddRange(m_runTimeProvider.GetBindableProperties());
-      return (BindablePropertyDescriptor[])properties.ToArray(typeof(BindablePropertyDescriptor));
-    }
-  }
+		public void RemoveDataBinding(IElement element, string propertyName)
+		{
+			RemoveDataBinding(FindBindableProperty(element, propertyName));
+		}
+
+		public void RemoveDataBinding(BindablePropertyDescriptor property)
+		{
+			// Passing no data source or member reduces AddDataBinding to removal.
+			AddDataBinding(property, null, null);
+		}
+
+		public BindingState GetDataBinding(IElement element, string propertyName)
+		{
+			return GetDataBinding(FindBindableProperty(element, propertyName));
+		}
+
+		public BindingState GetDataBinding(BindablePropertyDescriptor property)
+		{
+			IPlatformBinding binding = FindBinding(property);
+			if (binding == null)
+				return null;
+			return binding.State;
+		}
+
+		public bool HasDataBinding(IElement element, string propertyName)
+		{
+			return HasDataBinding(FindBindableProperty(element, propertyName));
+		}
+
+
+		public bool HasDataBinding(BindablePropertyDescriptor property)
+		{
+			IPlatformBinding binding = FindBinding(property);
+			return (binding != null);
+		}
+
+		/// <summary>
+		/// Root gauge properties are added as gauge-type references with every index at NullIndex;
+		/// duplicates across both sources are then removed.
+		/// </summary>
+		public PropertyDescriptorCollection GetDataBindableProperties(BindablePropertyOption option)
+		{
+			ArrayList properties = new ArrayList();
+			properties.AddRange(BindablePropertyProvider.GetBindableProperties());
+			if (option == BindablePropertyOption.IncludeRootBindableProperties)
+			{
+				foreach (PropertyDescriptor pd in RunTimeBindablePropertyProvider.GetBindableProperties(m_gauge.GetType()))
+				{
+					Internal.DirectDelayedReference directReference = new Internal.DirectDelayedReference(Internal.DelayedReferenceType.Gauge, pd.Name, Internal.BaseDelayedReference.NullIndex, Internal.BaseDelayedReference.NullIndex, Internal.BaseDelayedReference.NullIndex);
+					properties.Add(new BindablePropertyDescriptor(directReference, m_gauge));
+				}
+			}
+			PropertyDescriptorCollection collection = new PropertyDescriptorCollection((PropertyDescriptor[])properties.ToArray(typeof(PropertyDescriptor)));
+			collection = ShareUtils.RemoveDuplicateProperties(collection);
+			return collection;
+		}
+
+		/// <summary>
+		/// Bindable properties come first, followed by the gauge's ordinary properties filtered by
+		/// the given attributes.
+		/// </summary>
+		public PropertyDescriptorCollection GetProperties(Attribute[] attributes)
+		{
+			ArrayList prop = new ArrayList();
+			prop.AddRange(GetDataBindableProperties(BindablePropertyOption.None));
+			prop.AddRange(TypeDescriptor.GetProperties(m_gauge, attributes, true));
+			PropertyDescriptorCollection properties = new PropertyDescriptorCollection((PropertyDescriptor[])prop.ToArray(typeof(PropertyDescriptor)));
+			return properties;
+		}
+		
+		#endregion
+
+		readonly BaseGauge m_gauge;
+	}
 }

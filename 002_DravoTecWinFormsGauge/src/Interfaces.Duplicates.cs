@@ -1,4 +1,4 @@
-// Second copies of IAppliedAnglesInput (built from RadialScale.cs) and IDrawingTrace (built from
+// Second copies of IAppliedAnglesInput (built from AppliedAnglesInput.cs) and IDrawingTrace (built from
 // DrawingTrace.cs), moved here from Interfaces.cs. This file is left out of the build in the project file.
 using System;
 using System.Drawing;

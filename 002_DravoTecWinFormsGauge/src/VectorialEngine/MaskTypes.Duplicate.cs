@@ -1,4 +1,4 @@
-// Second copy of MaskTypes, moved here from VectorialImage.2.cs. The live MaskTypes is in MaskTypes.cs;
+// Second copy of MaskTypes, moved here from Mask.cs. The live MaskTypes is in MaskTypes.cs;
 // this file is left out of the build in the project file.
 using System;
 using System.Reflection;
