@@ -79,7 +79,6 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 			float x = ReadNumber(path, ref i);
 
 			// Skip
-			int j = i;
 			// Moves past any separators until a digit, '.' or leading '-' is found. This stops on
 			// the first character that could start the y value.
 			for (; i < path.Length; i++)
