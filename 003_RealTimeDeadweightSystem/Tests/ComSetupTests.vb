@@ -6,7 +6,7 @@ Imports Settings = RealTimeDeadweightSystem.My.MySettings
 ''' <summary>
 ''' Communication Setup against the device stand-in (stubs/start-device.sh) on COM3 in a fresh
 ''' working folder, as the program opens it: ComSetup's Load lists and opens the port into
-''' MainForm.MasterPort, and its OK runs the sequence of program.md section 5 with the
+''' MainForm.MasterPort, and its OK runs the modem setup sequence with the
 ''' Master_*.Pro files of the program's folder. The process must run with the pseudo-terminal
 ''' shim in LD_PRELOAD (.ci/run does so).
 ''' </summary>

@@ -2,7 +2,7 @@ Imports Program = RealTimeDeadweightSystem.My.MyProject
 Imports Settings = RealTimeDeadweightSystem.My.MySettings
 
 ''' <summary>
-''' A reading frame as a remote streams it (program.md section 5), parsed and converted by the
+''' A reading frame as a remote streams it, parsed and converted by the
 ''' program's ParseReading and ConvertReading.
 ''' </summary>
 Public Class ReadingTests
