@@ -6,7 +6,7 @@ set -euo pipefail
 root=$(cd "$(dirname "$0")" && pwd)
 bash "$root/stubs/start-printer.sh"
 dotnet build "$root/RealTimeDeadweightSystem.sln" -c Release -nologo -v q
-cd "$root/003_RealTimeDeadweightSystem/src/bin/Release/net48"
+cd "$root/RealTimeDeadweightSystem/src/bin/Release/net48"
 shim=$(bash "$root/stubs/start-device.sh" . COM3)
 trap 'kill "$(cat .COM3.pid)" 2>/dev/null || true' EXIT
 xvfb=(); [ -n "${DISPLAY:-}" ] || xvfb=(xvfb-run -a)

@@ -1,5 +1,5 @@
 // Stands in for the WMI classes of Windows' System.Management that GetSerialPorts
-// (003_RealTimeDeadweightSystem/src/Utilities.vb) uses: ManagementClass("WIN32_PnPEntity"),
+// (RealTimeDeadweightSystem/src/Utilities.vb) uses: ManagementClass("WIN32_PnPEntity"),
 // GetInstances(), and the indexer of each ManagementObject. Mono's own System.Management throws
 // NotImplementedException.
 //
