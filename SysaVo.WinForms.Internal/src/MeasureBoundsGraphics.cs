@@ -203,11 +203,19 @@ namespace SysaVo.WinForms.Internal
 		public void DrawString(string s, Font font, Brush brush, System.Drawing.RectangleF r, StringFormat format)
 		{
 			SizeF size = Graphics.MeasureString(s, font, r.Size, format);
-            // The anchor is the rectangle's point that matches the alignment; the rectangle's own
-            // size also limits how the text wraps.
-            float ax = format.Alignment == StringAlignment.Near ? r.X : format.Alignment == StringAlignment.Far ? r.Right : r.X + r.Width / 2;
-            float ay = format.LineAlignment == StringAlignment.Near ? r.Y : format.LineAlignment == StringAlignment.Far ? r.Bottom : r.Y + r.Height / 2;
-            MeasureString(ax, ay, size, format.Alignment, format.LineAlignment);
+            // The rectangle's own size also limits how the text wraps.
+            PointF anchor = AlignedAnchor(r, format);
+            MeasureString(anchor.X, anchor.Y, size, format.Alignment, format.LineAlignment);
+		}
+
+		/// <summary>
+		/// The rectangle's point that matches the format's alignment, around which the text is placed.
+		/// </summary>
+		private static PointF AlignedAnchor(RectangleF r, StringFormat format)
+		{
+			float ax = format.Alignment == StringAlignment.Near ? r.X : format.Alignment == StringAlignment.Far ? r.Right : r.X + r.Width / 2;
+			float ay = format.LineAlignment == StringAlignment.Near ? r.Y : format.LineAlignment == StringAlignment.Far ? r.Bottom : r.Y + r.Height / 2;
+			return new PointF(ax, ay);
 		}
 
 		public void DrawString(string s, Font font, Brush brush, float x, float y, StringFormat format)
@@ -256,9 +264,8 @@ namespace SysaVo.WinForms.Internal
 		#region Rotated strings support
 		public void DrawStringAngle(string s, System.Drawing.Font font, System.Drawing.Brush brush, System.Drawing.RectangleF rect, StringFormat format, float angle, System.Drawing.PointF ptCenter)
 		{
-			float ax = format.Alignment == StringAlignment.Near ? rect.X : format.Alignment == StringAlignment.Far ? rect.Right : rect.X + rect.Width / 2;
-			float ay = format.LineAlignment == StringAlignment.Near ? rect.Y : format.LineAlignment == StringAlignment.Far ? rect.Bottom : rect.Y + rect.Height / 2;
-			Point ptTemp = new Point((int)ax, (int)ay);
+			PointF anchor = AlignedAnchor(rect, format);
+			Point ptTemp = new Point((int)anchor.X, (int)anchor.Y);
 			Size sz;
 			// A zero width means unwrapped text, as in MeasureString above.
 			if (rect.Width == 0)

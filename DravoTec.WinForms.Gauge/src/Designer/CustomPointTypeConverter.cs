@@ -115,7 +115,7 @@ namespace DravoTec.WinForms.Gauge.Designer {
 
 			if (destType == typeof(string)) {
 				// Uses the invariant culture, matching the parsing in ConvertFrom.
-				return string.Format(CultureInfo.InvariantCulture, "{0}, {1}", value1, value2);
+				return Format(value1, value2);
 			}
 			if (destType == typeof(InstanceDescriptor)) {
 				var ci = this.GetConstructor(value.GetType());
@@ -126,7 +126,7 @@ namespace DravoTec.WinForms.Gauge.Designer {
 		}
 
 		public static string Format(object value1, object value2) {
-			return string.Format("{0}, {1}", value1, value2);
+			return string.Format(CultureInfo.InvariantCulture, "{0}, {1}", value1, value2);
 		}
 	}
 }
