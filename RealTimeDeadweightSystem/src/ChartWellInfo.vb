@@ -131,6 +131,8 @@ Public Class ChartWellInfo
     End Sub
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         DialogResult = DialogResult.Cancel
+        iSampleRate = SampleSeconds(Me.OrigRateIndex)
+        My.Settings.mySampleIndex = Me.OrigRateIndex
         MainForm.paStatus.Value = "Chart/Well Setup Cancelled"
         Close()
     End Sub
