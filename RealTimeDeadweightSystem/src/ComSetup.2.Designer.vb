@@ -90,7 +90,7 @@ Partial Class ComSetup
         '
         'btnBrowseDat
         '
-        Me.btnBrowseDat.Location = New System.Drawing.Point(199, 134)
+        Me.btnBrowseDat.Location = New System.Drawing.Point(350, 134)
         Me.btnBrowseDat.Name = "btnBrowseDat"
         Me.btnBrowseDat.Size = New System.Drawing.Size(35, 23)
         Me.btnBrowseDat.TabIndex = 11
