@@ -259,6 +259,7 @@ Public Class ReportOptions
         '*************************************************************
 
         objStreamreader = New StreamReader(txtReportFile.Text)
+        Try
 
         For i = 1 To 10            'Read header only into array
             strHeader(i) = CType(objStreamreader.ReadLine(), String)
@@ -349,8 +350,10 @@ Public Class ReportOptions
         Start = strLine.Split(","c)
         lblStart.Text = "Start Date/Time: " & Start(0)
 
-        objStreamreader.Close()
         Erase Start
+        Finally
+            objStreamreader.Close()
+        End Try
 
         grpReportSampleRate.Enabled = True
         grpChartOptions.Enabled = True
@@ -427,6 +430,7 @@ Public Class ReportOptions
         FileName = SavePrintOutFileDialog.FileName
         ' OpenMode.Output replaces any existing file of that name.
         FileOpen(FileNum, FileName, OpenMode.Output)
+        Try
 
         objStreamreader = New StreamReader(txtReportFile.Text)
 
@@ -590,10 +594,10 @@ Public Class ReportOptions
 
         End While
 
-        objStreamreader.Close()
-
-
-        FileClose(FileNum)
+        Finally
+            objStreamreader.Close()
+            FileClose(FileNum)
+        End Try
 
         ' *** OPEN NOTEPAD TO VIEW THE FINALIZED REPORTING FILE
         NotePadProcessId = Shell("NotePad.EXE """ & FileName & """", AppWinStyle.MaximizedFocus)
