@@ -72,4 +72,37 @@ Public Class FileTests
                       "2026/12/15 10:00:04         200.00          0.00     first"}, Report)
     End Sub
 
+    ''' <summary>
+    ''' A .DAT that fails to parse is closed again, so it can be moved or written while the
+    ''' program runs: a bad index line in the header, then a bad pressure in a data row.
+    ''' </summary>
+    <Fact>
+    Public Sub ReportFileIsReleasedWhenReadingItFails()
+        Dim Folder As String = Path.Combine(Path.GetTempPath(), "rtds-badreport-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Folder)
+        Dim DatFile As String = Path.Combine(Folder, "bad.DAT")
+        Dim Header() As String = {"Company: Acme", "Well Name: W-1", "Well Location: L", "Well License: 1", "Field: F", "Pool: P",
+            "KB Elevation (m): 1", "CF Elevation (m): 2", "Technician: T", "Comments: C"}
+
+        Program.Forms.MainForm.Show()       ' its Load fills SampleSeconds, as at the program's start
+        Program.Forms.ReportOptions.txtReportFile.Text = DatFile
+        Try
+            File.WriteAllLines(DatFile, Header)
+            File.AppendAllLines(DatFile, {"two", "2", "2", "PX2041,Tubing", "", "2026/12/15 10:00:00,689.4757,"})
+            Assert.Throws(Of FormatException)(Sub() Program.Forms.ReportOptions.GetFileInfo())
+            File.Open(DatFile, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
+
+            ' The chart reads the rows that View Chart shows.
+            File.WriteAllLines(DatFile, Header)
+            File.AppendAllLines(DatFile, {"0", "2", "2", "PX2041,Tubing", "", "2026/12/15 10:00:00,high,"})
+            Program.Forms.ReportOptions.GetFileInfo()
+            Assert.Throws(Of FormatException)(Sub() Program.Forms.Report_Viewer.OpenFile())
+            File.Open(DatFile, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
+        Finally
+            Program.Forms.Report_Viewer.Dispose()
+            Program.Forms.ReportOptions.Dispose()
+            Program.Forms.MainForm.Close()
+        End Try
+    End Sub
+
 End Class

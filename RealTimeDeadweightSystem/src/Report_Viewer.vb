@@ -59,6 +59,7 @@ Public Class Report_Viewer
         Dim sHeader As String = ""
         Dim arrHeader(10) As String
         ln = New StreamReader(ReportFile)
+        Try
         'Write the report header at the top of the chart
         For i = 1 To 10
             arrHeader(i) = ln.ReadLine
@@ -151,7 +152,9 @@ Public Class Report_Viewer
             i = i + 1
             sDateTime = ln.ReadLine
         End While
+        Finally
         ln.Close()
+        End Try
 
         Dim buffer As Double = 0
         ' Pads the axis range by 2% of its span. For example, 100 to 200 becomes 98 to 202. If all
