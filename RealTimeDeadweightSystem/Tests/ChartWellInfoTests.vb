@@ -13,7 +13,7 @@ Public Class ChartWellInfoTests
         Dim OpenRate As Integer = iSampleRate
         Try
             Program.Forms.ChartWellInfo.Show()
-            Program.Forms.ChartWellInfo.cboSampleRate.SelectedIndex = (OpenIndex + 1) Mod 12
+            Program.Forms.ChartWellInfo.cboSampleRate.SelectedIndex = (OpenIndex + 1) Mod Program.Forms.ChartWellInfo.cboSampleRate.Items.Count
             Assert.NotEqual(OpenRate, iSampleRate)
             Program.Forms.ChartWellInfo.btnCancel.PerformClick()
 

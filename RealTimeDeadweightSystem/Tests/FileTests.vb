@@ -6,6 +6,12 @@ Imports Settings = RealTimeDeadweightSystem.My.MySettings
 ''' </summary>
 Public Class FileTests
 
+    ''' <summary>
+    ''' The ten header lines that open every .DAT the program records.
+    ''' </summary>
+    Private Shared ReadOnly Header() As String = {"Company: Acme", "Well Name: W-1", "Well Location: L", "Well License: 1", "Field: F", "Pool: P",
+        "KB Elevation (m): 1", "CF Elevation (m): 2", "Technician: T", "Comments: C"}
+
     <Fact>
     Public Sub ConstantsDatChangesTheNamedConstantsWhateverTheirCase()
         Dim SavedDir As String = ProgramDir, SavedPsi As Double = CONST_PSI, SavedBar As Double = CONST_BAR
@@ -33,9 +39,8 @@ Public Class FileTests
         Dim Folder As String = Path.Combine(Path.GetTempPath(), "rtds-report-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Folder)
         Dim DatFile As String = Path.Combine(Folder, "sample.DAT")
-        File.WriteAllLines(DatFile, {"Company: Acme", "Well Name: W-1", "Well Location: L", "Well License: 1", "Field: F", "Pool: P",
-            "KB Elevation (m): 1", "CF Elevation (m): 2", "Technician: T", "Comments: C",
-            "1", "2", "2", "PX2041,Tubing", "PX3187,Casing",
+        File.WriteAllLines(DatFile, Header)
+        File.AppendAllLines(DatFile, {"1", "2", "2", "PX2041,Tubing", "PX3187,Casing",
             "2026/12/15 10:00:00,689.4757,100,", "2026/12/15 10:00:02,700,110,", "2026/12/15 10:00:04,1378.9514,0,first", "2026/12/15 10:00:06,1,1,"})
 
         Program.Forms.MainForm.Show()       ' its Load fills SampleSeconds, as at the program's start
@@ -81,8 +86,6 @@ Public Class FileTests
         Dim Folder As String = Path.Combine(Path.GetTempPath(), "rtds-badreport-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Folder)
         Dim DatFile As String = Path.Combine(Folder, "bad.DAT")
-        Dim Header() As String = {"Company: Acme", "Well Name: W-1", "Well Location: L", "Well License: 1", "Field: F", "Pool: P",
-            "KB Elevation (m): 1", "CF Elevation (m): 2", "Technician: T", "Comments: C"}
 
         Program.Forms.MainForm.Show()       ' its Load fills SampleSeconds, as at the program's start
         Program.Forms.ReportOptions.txtReportFile.Text = DatFile
