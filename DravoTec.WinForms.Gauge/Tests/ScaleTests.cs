@@ -2,6 +2,7 @@ using System;
 using System.Globalization;
 using System.Reflection;
 using DravoTec.WinForms.Gauge;
+using DravoTec.WinForms.Gauge.Customization;
 using Xunit;
 
 namespace DravoTec.WinForms.Gauge.Tests
@@ -61,6 +62,37 @@ namespace DravoTec.WinForms.Gauge.Tests
 			using (RadialGauge gauge = new RadialGauge())
 			{
 				Assert.Equal(value, GetValue(gauge.GetMainScale(), angle), 3);
+			}
+		}
+
+		// The border allows 330 through 0 to 210, as the semi-circular ones do (their images are
+		// not here, so the shared data of the default border is changed for the test). A scale
+		// that does not fit is laid against the allowable start when its sweep fits there, and
+		// one starting inside runs to the edge its sweep points to.
+		[Theory]
+		[InlineData(270, 200, 10, 200)]
+		[InlineData(340, 250, 340, 230)]
+		public void RadialScale_OnABorderWithAllowableAngles_KeepsItsSweepInsideThem(float start, float sweep, float appliedStart, float appliedSweep)
+		{
+			using (RadialGauge gauge = new RadialGauge())
+			{
+				MetaDataRadialBorder border = (MetaDataRadialBorder)Invoke(typeof(RadialBorder).GetMethod("GetLibraryItem", Internal), gauge.Border);
+				try
+				{
+					border.AdjustSymetricalAllowableAngles(210);
+					RadialScale scale = (RadialScale)gauge.GetMainScale();
+					scale.StartAngle = start;
+					scale.SweepAngle = sweep;
+
+					Assert.Equal(appliedStart, scale.AppliedStartAngle, 3);
+					Assert.Equal(appliedSweep, scale.AppliedSweepAngle, 3);
+				}
+				finally
+				{
+					border.AllowableStartAngle = 360;
+					border.AllowableSweepAngle = 0;
+					border.IgnoreAllowableStartAndSweepAngle = true;
+				}
 			}
 		}
 

@@ -126,16 +126,17 @@ namespace DravoTec.WinForms.Gauge {
         m_results = AllowableAngleResults.StartAngleInRange;
         return;
       }
-      // Models the scale's sweep laid alongside the border's allowable start angle. For example,
-      // with allowable start 30 and sweep 40, the candidate pie is (70, 40).
+      // Models the scale's sweep laid alongside the border's allowable start angle, as
+      // AdjustAngles applies it. For example, with allowable start 30 and sweep 40, the candidate
+      // pie runs from 350 to 30.
       var geometricalPieIfScaleDockAgainstAllowableStartAngle =
-        new GeometricalPie(border.AllowableStartAngle + m_input.SweepAngle, m_input.SweepAngle);
+        new GeometricalPie(border.AllowableStartAngle, -Math.Abs(m_input.SweepAngle));
       if (borderPie.Contains(geometricalPieIfScaleDockAgainstAllowableStartAngle)) {
         m_results = AllowableAngleResults.SweepAngleInRangeIfScaleDockAgainstAllowableStartAngle;
         return;
       }
       var geometricalPieIfScaleDockAgainstAllowableEndAngle =
-        new GeometricalPie(border.AllowableStartAngle + border.AllowableSweepAngle + m_input.SweepAngle, m_input.SweepAngle);
+        new GeometricalPie(border.AllowableStartAngle + border.AllowableSweepAngle, Math.Abs(m_input.SweepAngle));
       if (borderPie.Contains(geometricalPieIfScaleDockAgainstAllowableEndAngle)) {
         m_results = AllowableAngleResults.SweepAngleInRangeIfScaleDockAgainstAllowableEndAngle;
       }
@@ -160,8 +161,8 @@ namespace DravoTec.WinForms.Gauge {
           if (m_input.SweepAngle >= 0) {
             // The applied sweep runs from the scale start to an edge of the border pie, on the
             // side its sign points to. For example, with start 100, allowable start 30 and
-            // positive sweep, the sweep is -70.
-            m_appliedSweepAngle = border.AllowableStartAngle - m_input.StartAngle;
+            // positive sweep, the sweep is 290.
+            m_appliedSweepAngle = ShareUtils.ReduceAngle(border.AllowableStartAngle - m_input.StartAngle);
           }
           else {
             m_appliedSweepAngle = border.AllowableStartAngle + border.AllowableSweepAngle - m_input.StartAngle;
