@@ -168,7 +168,8 @@ namespace DravoTec.WinForms.Gauge.Tests
 		}
 
 		// The loaders read the text files embedded in Res/DigitalMappings.resources and
-		// Res/Palettes.resources; segments run a b c d e f g (top clockwise, middle last).
+		// Res/Palettes.resources; segments run a b c d e f g (top clockwise, middle last). Each
+		// thousand marker style names its own image.
 		[Fact]
 		public void ResourceLibrary_LoadsTheDigitalMappingAndPaletteFromTheEmbeddedResources()
 		{
@@ -188,6 +189,13 @@ namespace DravoTec.WinForms.Gauge.Tests
 			Color character = (Color)Invoke(palette, palette.GetType(), "GetColor", Enum.Parse(targets, "NumericalCharacter"));
 			Assert.Equal(Color.FromArgb(200, 32, 32).ToArgb(), indicator.ToArgb());
 			Assert.Equal(Color.FromArgb(16, 16, 16).ToArgb(), character.ToArgb());
+
+			MetaDataThousandMarker italic = (MetaDataThousandMarker)Invoke(ResourceLibrary.Current, typeof(ResourceLibrary), "GetThousandMarker", ThousandMarkerStyle.Italic);
+			object image = typeof(MetaDataThousandMarker).GetProperty("Image", Members).GetValue(italic, null);
+			Assert.Equal("ThousandMarkerItalic", image.GetType().GetProperty("ImageName").GetValue(image, null));
+			// The event list locks on the library's own lock object.
+			object events = typeof(ResourceLibrary).GetProperty("Events", Members).GetValue(ResourceLibrary.Current, null);
+			Assert.Same(ResourceLibrary.Current.SyncRoot, events.GetType().GetProperty("SyncRoot").GetValue(events, null));
 		}
 	}
 }

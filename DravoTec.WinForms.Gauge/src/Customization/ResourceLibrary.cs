@@ -19,8 +19,8 @@ namespace DravoTec.WinForms.Gauge.Customization
 
         static ResourceLibrary()
         {
-            s_current = new ResourceLibrary();
             s_lock = new object();
+            s_current = new ResourceLibrary();
         }
 
         #endregion
@@ -1169,10 +1169,10 @@ namespace DravoTec.WinForms.Gauge.Customization
             switch ((ThousandMarkerStyle.NativeStyle)style.NativeStyleValue)
             {
                 case ThousandMarkerStyle.NativeStyle.Italic:
-                    thousandMarker = new MetaDataThousandMarker("ThousandMarkerNormal");
+                    thousandMarker = new MetaDataThousandMarker("ThousandMarkerItalic");
                     break;
                 case ThousandMarkerStyle.NativeStyle.Normal:
-                    thousandMarker = new MetaDataThousandMarker("ThousandMarkerItalic");
+                    thousandMarker = new MetaDataThousandMarker("ThousandMarkerNormal");
                     break;                
                 default:
                     throw new InvalidOperationException("ThousandMarker not defined.");
