@@ -323,9 +323,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 				// Both boxes are computed only after every shape has been read; an empty image
 				// never reaches here because of the check above.
 				BoundingBox = ComputeBoudingBox(false, m_factories);
-				// Pen-inclusive bounds; on a shape with its own pen the final value comes from the
-				// plain GetBounds call, so today this box follows the same rule as BoundingBox for
-				// such shapes.
+				// Pen-inclusive bounds: a shape with its own pen adds the width of its stroke.
 				PenBoundingBox = ComputeBoudingBox(true, m_factories);
 
 				// Only a trace; images not placed at the origin still load.
@@ -464,10 +462,10 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine
 					global::System.Drawing.Pen pen = new Pen(factory.Pen.Color, factory.Pen.Thickness);
 					global::System.Drawing.Drawing2D.Matrix originalMatrix = new global::System.Drawing.Drawing2D.Matrix();
 					originalMatrix.Reset();
-					// Bounds widened by the pen width under an identity matrix; the next line
-					// replaces this value with the bounds of the geometry alone.
+					// Bounds widened by the pen width under an identity matrix, joined with the
+					// bounds of the geometry alone.
 					bounds = shapePath.GetBounds(originalMatrix, pen);
-					bounds = shapePath.GetBounds();
+					bounds = RectangleF.Union(bounds, shapePath.GetBounds());
 					originalMatrix.Dispose();
 					pen.Dispose();
 				}
