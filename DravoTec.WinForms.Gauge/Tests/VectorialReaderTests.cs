@@ -16,7 +16,13 @@ namespace DravoTec.WinForms.Gauge.Tests
 	{
 		private const BindingFlags Members = BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic;
 
-		private static RectangleF LoadBounds(string svg)
+		private static RectangleF LoadBounds(string svg, string box = "BoundingBox")
+		{
+			object state = Load(svg);
+			return (RectangleF)state.GetType().GetProperty(box, Members).GetValue(state, null);
+		}
+
+		private static object Load(string svg)
 		{
 			Type type = typeof(BaseGauge).Assembly.GetType("DravoTec.WinForms.Gauge.VectorialEngine.VectorialImageState", true);
 			object state = Activator.CreateInstance(type, true);
@@ -31,7 +37,7 @@ namespace DravoTec.WinForms.Gauge.Tests
 					throw e.InnerException;
 				}
 			}
-			return (RectangleF)type.GetProperty("BoundingBox", Members).GetValue(state, null);
+			return state;
 		}
 
 		// A line break between two points separates them as a space does.
@@ -50,6 +56,26 @@ namespace DravoTec.WinForms.Gauge.Tests
 			RectangleF bounds = LoadBounds("<svg width=\"20\" height=\"20\"><path d=\"M0,0L20, -10L20,10z\"/></svg>");
 
 			Assert.Equal(new RectangleF(0, -10, 20, 20), bounds);
+		}
+
+		// A stroke 4 wide reaches 2 beyond each edge of the shape.
+		[Fact]
+		public void Rect_WithItsOwnStroke_WidensThePenBoundingBox()
+		{
+			RectangleF bounds = LoadBounds("<svg width=\"20\" height=\"10\"><rect width=\"20\" height=\"10\" style=\"stroke:#000000;stroke-width:4\"/></svg>", "PenBoundingBox");
+
+			Assert.Equal(new RectangleF(-2, -2, 24, 14), bounds);
+		}
+
+		// A corner radius given as rx alone rounds both axes of the corners.
+		[Fact]
+		public void Rect_WithCornerRadius_IsRounded()
+		{
+			object state = Load("<svg width=\"20\" height=\"10\"><rect width=\"20\" height=\"10\" rx=\"4\"/></svg>");
+			object shapes = state.GetType().GetField("m_factories", Members).GetValue(state);
+			object rect = shapes.GetType().GetProperty("Item").GetValue(shapes, new object[] { 0 });
+
+			Assert.Equal(new SizeF(4, 4), rect.GetType().GetProperty("RoundSize", Members).GetValue(rect, null));
 		}
 	}
 }

@@ -35,6 +35,7 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 			if (!xmlReader.MoveToFirstAttribute())
 				return;
 			RectangleF rect = RectangleF.Empty;
+			SizeF round = SizeF.Empty;
 			do
 			{
 				string val = xmlReader.Value;
@@ -52,9 +53,14 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 					case "height":
 						rect.Height = float.Parse(val, CultureInfo.InvariantCulture);
 						break;
+					case "rx":
+						round.Width = float.Parse(val, CultureInfo.InvariantCulture);
+						break;
+					case "ry":
+						round.Height = float.Parse(val, CultureInfo.InvariantCulture);
+						break;
 					default:
-						// Attributes other than x, y, width and height, including any corner
-						// radii, go to the shared shape handling. RoundSize is never set here.
+						// Other attributes go to the shared shape handling.
 						ProcessSvgAttribute(xmlReader.Name, xmlReader.Value, groupInfo);
 						break;
 				}
@@ -62,6 +68,9 @@ namespace DravoTec.WinForms.Gauge.VectorialEngine.Readers
 			//loop through the attributes
 			while (xmlReader.MoveToNextAttribute());
 			m_state.Rect = rect;
+			// As in SVG, a corner radius given on one axis only applies to both.
+			if (!round.IsEmpty)
+				m_state.RoundSize = new SizeF(round.Width == 0 ? round.Height : round.Width, round.Height == 0 ? round.Width : round.Height);
 		}
 	}
 }
