@@ -1,5 +1,7 @@
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
+using System.Threading;
 using DravoTec.WinForms.Gauge;
 using DravoTec.WinForms.Gauge.CalculatedValues;
 using Xunit;
@@ -59,6 +61,36 @@ namespace DravoTec.WinForms.Gauge.Tests
 				Assert.Equal(30.0, copy.MainIndicator.Value);
 				Assert.True(scale.Visible);
 				Assert.True(copy.MainIndicator.Visible);
+			}
+		}
+
+		// A gauge saved where the decimal separator is a comma loads where it is a point.
+		[Fact]
+		public void RadialGauge_ExportedUnderOneCulture_KeepsItsCustomLabelsUnderAnother()
+		{
+			CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+			MemoryStream stream = new MemoryStream();
+			try
+			{
+				Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+				using (RadialGauge gauge = new RadialGauge())
+				{
+					gauge.GetMainScale().CustomLabels[2.5] = "low";
+					gauge.Export(FileFormat.Xml, stream);
+				}
+				stream.Position = 0;
+				Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
+
+				using (RadialGauge copy = new RadialGauge())
+				{
+					copy.Import(FileFormat.Xml, stream);
+
+					Assert.Equal("low", copy.GetMainScale().CustomLabels[2.5]);
+				}
+			}
+			finally
+			{
+				Thread.CurrentThread.CurrentCulture = culture;
 			}
 		}
 

@@ -1,6 +1,7 @@
 namespace DravoTec.WinForms.Gauge {
   using System.Collections;
   using System.ComponentModel;
+  using System.Globalization;
   using System.Reflection;
   using System.Text.RegularExpressions;
   using System;
@@ -64,13 +65,14 @@ namespace DravoTec.WinForms.Gauge {
         return m_hash[key] as string;
       }
       // Assigning null removes the key, so a stored value is never null. The gauge is invalidated
-      // even when nothing changed.
+      // even when nothing changed, and the labels count as set, so they are saved.
       set {
         if (value == null) {
           m_hash.Remove(key);
         } else {
           m_hash[key] = value;
         }
+        Properties.Set(PropertyIndex.SerializedValuePrivate);
         InvalidateGauge();
       }
     }
@@ -134,9 +136,9 @@ namespace DravoTec.WinForms.Gauge {
         foreach (double key in keys) {
           string value = this[key];
           if (value != null) {
-            // Keys are formatted and later parsed with the current culture, so text saved under
-            // one culture may not parse under another.
-            sb.AppendFormat("key='{0}', value='{1}'", key, value);
+            // Keys are formatted and later parsed with the invariant culture, so text saved under
+            // one culture parses under another.
+            sb.AppendFormat(CultureInfo.InvariantCulture, "key='{0}', value='{1}'", key, value);
             sb.Append(", ");
           }
         }
@@ -167,7 +169,7 @@ namespace DravoTec.WinForms.Gauge {
           foreach (Match match in matchCollection) {
             double key = 0;
             try {
-              key = double.Parse(match.Groups[1].Value);
+              key = double.Parse(match.Groups[1].Value, CultureInfo.InvariantCulture);
             } catch (Exception exception) {
               ThrowInvalidFormatException(value, exception);
             }
