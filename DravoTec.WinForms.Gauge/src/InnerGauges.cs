@@ -412,7 +412,7 @@ namespace DravoTec.WinForms.Gauge
 				}
 			}
 			if (wasSerializedInLibrariesSection && !isSerialized)
-				m_innerGauge = null;
+				m_innerGauge.Reset();
 		}
 
 		#endregion
