@@ -1,6 +1,9 @@
+using System;
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.Globalization;
 using System.IO;
+using System.Reflection;
 using System.Threading;
 using DravoTec.WinForms.Gauge;
 using DravoTec.WinForms.Gauge.CalculatedValues;
@@ -119,6 +122,29 @@ namespace DravoTec.WinForms.Gauge.Tests
 				Assert.Equal(7, copy.ValuePadding);
 				Assert.Equal(DigitalCharacterStyle.SevenSegments03, copy.Appearance.DigitalCharacterStyle);
 				Assert.True(copy.Appearance.Visible);
+			}
+		}
+
+		// With performance counters on, the category that a thread's counter container creates
+		// holds an average and a base counter for each timer.
+		[Fact]
+		public void PerformanceCounters_AreRegisteredWithTheirCategory()
+		{
+			Assembly assembly = typeof(BaseGauge).Assembly;
+			Type settingsType = assembly.GetType("DravoTec.WinForms.Gauge.AssemblySettings", true);
+			object settings = settingsType.GetProperty("Current").GetValue(null, null);
+			PropertyInfo use = settingsType.GetProperty("UsePerformanceCounter");
+			use.SetValue(settings, true, null);
+			try
+			{
+				assembly.GetType("DravoTec.WinForms.Gauge.Performance.GfxPerformance", true).GetMethod("PerformanceSummary").Invoke(null, null);
+
+				Assert.True(PerformanceCounterCategory.CounterExists("Avg.Drawing", "GaugeFX"));
+				Assert.True(PerformanceCounterCategory.CounterExists("Base.Drawing", "GaugeFX"));
+			}
+			finally
+			{
+				use.SetValue(settings, false, null);
 			}
 		}
 

@@ -256,6 +256,15 @@ namespace DravoTec.WinForms.Gauge.Performance
 				{
 					m_name = name;
 					m_dataCollection = collection;
+					// The average counter and its base counter are added together, average first,
+					// as AverageCount64 and AverageTimer32 each need the base counter that follows
+					// them; the container registers them when it creates the category.
+					m_dataCollection.Add( CreateAverageCategory() );
+
+					CounterCreationData baseCounter = new CounterCreationData();
+					baseCounter.CounterName = "Base." + Name;
+					baseCounter.CounterType = PerformanceCounterType.AverageBase;
+					m_dataCollection.Add( baseCounter );
 				}
 
 				#region IAveragePerformance Members
@@ -272,19 +281,6 @@ namespace DravoTec.WinForms.Gauge.Performance
 					{
 						if( m_baseCounter == null )
 						{
-							// Adding creation data after the category was created in the
-							// constructor does not register new counters; the counters opened here
-							// must already exist.
-							m_dataCollection.Add( CreateAverageCategory() );
-
-							CounterCreationData baseCounter = new CounterCreationData();
-							// The average counter and its base counter are added together, average
-							// first, as AverageCount64 and AverageTimer32 each need the base
-							// counter that follows them.
-							baseCounter.CounterName = "Base." + Name;
-							baseCounter.CounterType = PerformanceCounterType.AverageBase;
-							m_dataCollection.Add( baseCounter );
-							
 							m_baseCounter = new PerformanceCounter( CategoryName,
 								"Base." + Name, false );
 							m_baseCounter.RawValue = 0;
