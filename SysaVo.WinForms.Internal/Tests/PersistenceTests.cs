@@ -1,4 +1,5 @@
 using System.Collections;
+using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Text;
@@ -215,6 +216,61 @@ namespace SysaVo.WinForms.Internal.Tests
             Assert.Equal(2, links.Count);
             Assert.IsType<Link>(links[1]);
             Assert.IsType<NameList>(tail);
+        }
+
+        // A table that stores each item under its position; the item "-" has no place, so it is
+        // written as the null index marker alone and leaves its slot empty when read back.
+        public sealed class IndexedTable : List<string>, IListPersist
+        {
+            int IListPersist.GetIndexes(out string[] names)
+            {
+                names = new[] { "index" };
+                return 1;
+            }
+
+            void IListPersist.EnumeratedItemToIndex(object item, out int[] indexes, out object value)
+            {
+                value = item;
+                indexes = (string)item == "-" ? null : new[] { item == null ? 0 : IndexOf((string)item) };
+            }
+
+            object IListPersist.ItemFromIndex(int[] indexes)
+            {
+                return indexes[0] < Count ? this[indexes[0]] : null;
+            }
+
+            void IListPersist.SetItem(int[] indexes, object item)
+            {
+                while (Count <= indexes[0])
+                    Add(null);
+                this[indexes[0]] = (string)item;
+            }
+        }
+
+        [Fact]
+        public void BinaryRoundTripOfAnIndexedListSkipsAnItemWithoutIndex()
+        {
+            MemoryStream stream = new MemoryStream();
+            using (PersistBinaryWrite writer = new PersistBinaryWrite(stream))
+            {
+                writer.Start(this, Signature);
+                writer.WriteCollection("Table", new IndexedTable { "a", "-", "c" }, typeof(IndexedTable), typeof(string));
+                writer.Write("After", "x");
+            }
+            stream.Position = 0;
+
+            IndexedTable table = new IndexedTable();
+            string after = null;
+            using (PersistBinaryRead reader = new PersistBinaryRead(stream))
+            {
+                Assert.True(reader.Start(null, Signature));
+                bool wasRead;
+                reader.ReadCollection("Table", table, typeof(IndexedTable), typeof(string), out wasRead);
+                Assert.True(reader.Read("After", ref after));
+            }
+
+            Assert.Equal(new[] { "a", null, "c" }, table);
+            Assert.Equal("x", after);
         }
     }
 }

@@ -468,6 +468,9 @@ namespace SysaVo.WinForms.Internal {
 		private Array ProcessArray(Type arrayType, Type itemType) {
 			TypeCode typeCode = Type.GetTypeCode(itemType);
 			int size = reader.ReadInt32();
+			if (size < 0) {
+				return null;
+			}
 			Array result = Array.CreateInstance(arrayType.GetElementType(), size);
 			switch (typeCode) {
 				case TypeCode.DBNull:

@@ -383,8 +383,8 @@ namespace SysaVo.WinForms.Internal
 		private void SaveArrayItems(System.Array array, Type itemType)
 		{
 			// Only the first dimension is counted, so the typed branches below handle
-			// one-dimensional arrays.
-			int count = array.GetLength(0);
+			// one-dimensional arrays. A null array writes only the null marker, a count of -1.
+			int count = array != null ? array.GetLength(0) : -1;
 			lb.Write(count);
 
 			TypeCode typeCode;
