@@ -611,8 +611,9 @@ namespace SysaVo.WinForms
 
         ILink ILink.Clone(IHotSpot owner, ILinkHost host)
         {
-            // The copy is shallow. Strings, flags and the property manager are shared with the
-            // original, and only the owner and host are replaced.
+            // The copy is shallow and starts with the original's strings, flags and property
+            // manager; the manager is a struct, so later sets and resets on one do not reach the
+            // other. Only the owner and host are replaced.
             Link link = (Link)this.MemberwiseClone();
             link.mOwner = owner;
             link.mHost = host;
