@@ -102,7 +102,7 @@ Partial Class ComSetup
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.SystemColors.ButtonFace
-        Me.ClientSize = New System.Drawing.Size(449, 169)
+        Me.ClientSize = New System.Drawing.Size(449, 215)
         Me.ControlBox = False
         Me.Controls.Add(Me.btnBrowseDat)
         Me.Controls.Add(Me.Label1)
