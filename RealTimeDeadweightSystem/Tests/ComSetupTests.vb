@@ -44,6 +44,37 @@ Public Class ComSetupTests
     End Sub
 
     ''' <summary>
+    ''' A port where nothing answers: both tries of Set_PanID go unanswered, so the PAN ID the modem
+    ''' had stays the current one and the next call sends again.
+    ''' </summary>
+    <Fact>
+    Public Sub PanIdThatGetsNoReplyIsNotTakenAsSet()
+        Dim Folder As String = Path.Combine(Path.GetTempPath(), "rtds-silent-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Folder)
+        Dim SavedDir As String = Directory.GetCurrentDirectory()
+        Dim Silent As Process = Process.Start(New ProcessStartInfo("socat", "PTY,link=COM3,raw,echo=0 SYSTEM:""cat >/dev/null""") With {.UseShellExecute = False, .WorkingDirectory = Folder})
+        Try
+            Do Until File.Exists(Path.Combine(Folder, "COM3")) Or Silent.HasExited
+                Thread.Sleep(50)
+            Loop
+            Directory.SetCurrentDirectory(Folder)
+            Program.Forms.MainForm.MasterPort.PortName = "COM3"
+            Program.Forms.MainForm.MasterPort.Open()
+            CurrentPanID = "0120"
+
+            Assert.False(Set_PanID("0121"))
+            Assert.Equal("0120", CurrentPanID)
+        Finally
+            Directory.SetCurrentDirectory(SavedDir)
+            Program.Forms.MainForm.MasterPort.Close()
+            Program.Forms.MainForm = Nothing
+            If Not Silent.HasExited Then Silent.Kill()
+            Silent.WaitForExit()
+            Directory.Delete(Folder, True)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Starts the device, then on a thread of its own shows ComSetup modally as MainForm does,
     ''' enters the two addresses and clicks OK. A message box is noted by its caption and closed;
     ''' once OK has returned with the dialog still open, Cancel closes it. The protocol's waits have

@@ -942,7 +942,7 @@ GetCommandMode:
 
     ''' <summary>
     ''' Only sends when the requested PAN ID differs from CurrentPanID. It sends once more after a
-    ''' missing reply, giving two tries in all.
+    ''' missing reply, giving two tries in all, and records the ID as current only on a reply.
     ''' </summary>
     Function Set_PanID(ByVal tmp As String) As Boolean
         Dim OKtoSend As Boolean = True
@@ -978,7 +978,7 @@ GetCommandMode:
                     If (OKtoSend = False) Then ErrCounter += 1
                 End If
             End While
-            CurrentPanID = tmp
+            If (OKtoSend = True) Then CurrentPanID = tmp
             rtEnable = HoldRealTime
         End If
         Return OKtoSend
