@@ -503,8 +503,10 @@ Timing:
 
         MainForm.dpBSlope.Update()
 
-        LowTimeLimit = LowTime
-        HiTimeLimit = HiTime
+        If (SamePanID = False) Then
+            LowTimeLimit = LowTime
+            HiTimeLimit = HiTime
+        End If
 
         ' A gap inside the limits jumps straight to NowTimed. Adjustments are only made on even
         ' passes, giving the previous push a pass to take effect.
