@@ -255,16 +255,15 @@ namespace DravoTec.WinForms.Gauge.Performance
 				protected BaseAveragePerformance( CounterCreationDataCollection collection, string name )
 				{
 					m_name = name;
-					m_dataCollection = collection;
 					// The average counter and its base counter are added together, average first,
 					// as AverageCount64 and AverageTimer32 each need the base counter that follows
 					// them; the container registers them when it creates the category.
-					m_dataCollection.Add( CreateAverageCategory() );
+					collection.Add( CreateAverageCategory() );
 
 					CounterCreationData baseCounter = new CounterCreationData();
 					baseCounter.CounterName = "Base." + Name;
 					baseCounter.CounterType = PerformanceCounterType.AverageBase;
-					m_dataCollection.Add( baseCounter );
+					collection.Add( baseCounter );
 				}
 
 				#region IAveragePerformance Members
@@ -309,7 +308,6 @@ namespace DravoTec.WinForms.Gauge.Performance
 				protected abstract CounterCreationData CreateAverageCategory();
 				
 				private readonly string m_name;
-				private readonly CounterCreationDataCollection m_dataCollection;
 				private PerformanceCounter m_baseCounter;
 				private int m_baseCount;
 			}
